@@ -1,0 +1,53 @@
+Imports System.IO
+Imports System.Xml.Serialization
+
+Namespace ValsaVex.Data
+Public Class Controllers
+    Public Shared Function GetValsaVexDataObject(ByVal File As String, ByVal DataType As System.Type) As Object
+        Dim Data As String = String.Empty
+        Dim MemoryData As Stream
+        Dim sr As New StreamReader(File)
+        Data = sr.ReadToEnd()
+        sr.Close()
+        ' Re-encoding with the ANSI code page replaces characters it cannot represent before the
+        ' XML is parsed.
+        MemoryData = New MemoryStream(System.Text.Encoding.Default.GetBytes(Data))
+        Return ConverXMLTOObjects(MemoryData, DataType)
+    End Function
+
+    Private Shared Function ConverXMLTOObjects(ByVal FileData As Stream, ByVal DataType As System.Type) As Object
+        Dim returnObject As Object = Nothing
+        Dim objXml As New XmlSerializer(DataType)
+        Return objXml.Deserialize(FileData)
+    End Function
+
+    '---11/06/2017---
+    ' add new Method read from CSV and insert data into DataTable
+    '---------------------------------------------------------------------------
+    'Print data into table from CSV 
+    '---------------------------------------------------------------------------
+    public shared function ReadCSV( ByVal TableName As String, ByVal dt as System.Data.DataTable, ByVal fileName As String) As DataTable
+        Dim sr As StreamReader = New StreamReader(fileName)
+        Try
+            ' False means no header row, so a header line is loaded as data.
+            Dim csvTable As New LumenWorks.Framework.IO.Csv.CsvReader(sr, False)
+            Dim i As Short = 0
+            Do While csvTable.ReadNextRecord()
+                Dim dr As DataRow = dt.NewRow()
+                ' The last field of each record is skipped. With 38 fields, indexes 0 to 36 are
+                ' copied into the first 37 columns by position, not by header name.
+                For j As Short = 0 To csvTable.FieldCount - 2 Step 1
+                    dr(j) = FileUtility.RemoveAsciiChars(csvTable(j))
+                Next
+                dt.Rows.Add(dr)
+                i += 1
+            Loop
+        Catch ex As Exception
+            Throw ex
+        Finally
+            sr.Close()
+        End Try
+        Return dt
+    End Function
+End Class
+End Namespace
