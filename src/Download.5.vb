@@ -579,7 +579,7 @@ Partial Public Class Download
             Select Case FinancialType
                 Case Download.IntegrationType.MYOB
                     Throw New InformationException("" & "[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) not found in MYOB Items List, Please enter the item(s) in to Myob.")
-                Case Download.IntegrationType.QuickBook
+                Case Download.IntegrationType.quickbooks
                     Throw New InformationException("[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) is missing from Quickbooks.  Please create it within Quickbooks")
             End Select
         End If

@@ -14,7 +14,7 @@ Namespace QuickBooksAPI
         ''' The customer name built here must match an existing QuickBooks customer's full name
         ''' exactly, or the memo is rejected.
         ''' </summary>
-        Public Shared Sub BuildCreditMemoAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal _invoice As Invoice)
+        Public Shared Sub BuildCreditMemoAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal _invoice As ValsaVex.Data.Invoice)
             Dim InvoiceAddRq As ICreditMemoAdd = requestMsgSet.AppendCreditMemoAddRq
 
             Dim CustomerName As String = String.Empty
