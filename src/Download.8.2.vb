@@ -675,9 +675,9 @@ Partial Public Class Download
     Public Function IsProcessOpen(ByVal name As String) As Boolean
         Dim sn As String
         For Each clsProcess As Process In Process.GetProcesses()
-            sn = clsProcess.ProcessName
+            Try : sn = clsProcess.ProcessName : Catch ex As InvalidOperationException : Continue For : End Try
             ' Case-sensitive substring match, so a short name can match unrelated processes.
-            If clsProcess.ProcessName.Contains(name) Then
+            If sn.Contains(name) Then
                 Return True
             End If
         Next
