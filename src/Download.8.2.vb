@@ -497,6 +497,8 @@ Partial Public Class Download
             ' Holds every statement attempted so far, including the failing one, for the SQL
             ' tester.
             Me.strLastErrorSql = sb.ToString
+            ' Rolled back first: GetADONETError's query throws while a transaction is pending.
+            If CheckADONETError(oODBCex) Then objODBCTrans.Rollback()
             strError = GetADONETError(oODBCex)
             Me.UpdateStatusMessage(strError)
             Me.Log(strError)
@@ -505,7 +507,6 @@ Partial Public Class Download
             ' 19999 rolls back and rethrows. Any other ODBC error commits what already ran and
             ' reports success, and the remaining statements in the list are not executed.
             If CheckADONETError(oODBCex) Then
-                objODBCTrans.Rollback()
                 Throw oODBCex
             Else
                 objODBCTrans.Commit()

@@ -2,7 +2,7 @@
 -- the stand-in driver (myobodbc.c). It holds the tables and columns the program reads and the
 -- Import_* tables it writes, with a small demo company. As in MYOB, an import adds what it
 -- describes to the company: the triggers below create the cards, jobs and invoices that the
--- program reads back, and apply received payments.
+-- program reads back, apply received payments, and refuse a sale in the locked period.
 
 CREATE TABLE DataFileInformation (LockPeriodDate DATE);
 INSERT INTO DataFileInformation VALUES ('2023-12-31');
@@ -57,6 +57,7 @@ CREATE TABLE Sales (SaleID INTEGER PRIMARY KEY, CardRecordID INTEGER, InvoiceNum
 INSERT INTO Sales VALUES (1, 1, 'INV-4001', '2024-02-01', 220, 220, 'O');
 
 CREATE TABLE ImportErrors (ImportErrorID INTEGER PRIMARY KEY, Description TEXT);
+INSERT INTO ImportErrors VALUES (1, 'The sale is dated in a locked period.');
 CREATE TABLE ImportWarnings (ImportWarningID INTEGER PRIMARY KEY, Description TEXT);
 CREATE TABLE InternalODBCErrors (NativeErrorNumber INTEGER PRIMARY KEY, Description TEXT);
 
@@ -114,6 +115,17 @@ BEGIN
     INSERT INTO Jobs (JobNumber, JobName, IsHeader, PercentComplete)
     VALUES (NEW.JobNumber, NEW.JobName, CASE NEW.Header WHEN 'H' THEN 'Y' ELSE 'N' END,
             CAST(NEW.PercentComplete AS REAL));
+END;
+
+-- An import error: MYOB refuses a sale dated on or before the lock period date and rolls back the
+-- batch. The driver reports the raised '<number> <text>' as native error <number> (10000 + ID).
+CREATE TRIGGER Import_Item_Sale_Locked BEFORE INSERT ON Import_Item_Sales
+WHEN (CASE WHEN NEW.SaleDate LIKE '__/__/____'
+           THEN substr(NEW.SaleDate, 7, 4) || '-' || substr(NEW.SaleDate, 4, 2) || '-'
+                || substr(NEW.SaleDate, 1, 2)
+           ELSE NEW.SaleDate END) <= (SELECT LockPeriodDate FROM DataFileInformation)
+BEGIN
+    SELECT RAISE(ABORT, '10001 The sale is dated in a locked period. Transaction rollback');
 END;
 
 -- Each line adds its total to the invoice of that number and card, which it opens if needed.

@@ -1,14 +1,18 @@
 /*
  * Stand-in for the MYOB ODBC driver, which cannot be had here (MYOB only runs on Windows).
  *
- * unixODBC loads this library as the driver. It exports only SQLExecDirect and SQLPrepare;
- * the driver manager finds every other ODBC function in the SQLite3 ODBC driver this library is
- * linked against, so the company file is a SQLite database (the Database= key of the connection
- * string). Both functions rewrite the statements SQLite does not understand and hand them on:
+ * unixODBC loads this library as the driver. It exports only SQLExecDirect, SQLPrepare and
+ * SQLError; the driver manager finds every other ODBC function in the SQLite3 ODBC driver this
+ * library is linked against, so the company file is a SQLite database (the Database= key of the
+ * connection string). SQLExecDirect and SQLPrepare rewrite the statements SQLite does not
+ * understand and hand them on:
  *   INSERT ... VALUES ((a,b),(c,d))  MYOB's multi-row insert  ->  INSERT ... VALUES (a,b),(c,d)
  *   Call Name  /  { call Name }      a stored procedure       ->  SELECT * FROM Name
  *   END TRANSACTION                  ends a MYOB import batch  ->  a statement that does nothing
  * (SQLite would take END TRANSACTION as COMMIT, and the program's own Rollback would then fail.)
+ * SQLError (which Mono reads errors with) reports MYOB's import errors, which company.sql's
+ * triggers raise as RAISE(ABORT, '<number> <text> Transaction rollback'): native error <number>,
+ * message without the number and without SQLite's " (<code>)" ending.
  */
 #define _GNU_SOURCE
 #include <ctype.h>
@@ -201,4 +205,44 @@ SQLRETURN SQL_API SQLPrepare(SQLHSTMT stmt, SQLCHAR *text, SQLINTEGER length)
 {
     static ExecDirectFn sqlite_prepare;
     return pass_on(&sqlite_prepare, "SQLPrepare", stmt, text, length);
+}
+
+/* "[SQLite]10001 Text. Transaction rollback (19)" -> "[SQLite]Text. Transaction rollback", native 10001 */
+static void rewrite_error(SQLCHAR *text, SQLINTEGER *native, SQLSMALLINT *length)
+{
+    static const char tail[] = "Transaction rollback";
+    char *m, *p, *end;
+    long number;
+    if (!text)
+        return;
+    m = strchr((char *)text, ']');
+    m = m ? m + 1 : (char *)text;
+    number = strtol(m, &p, 10);
+    end = strrchr(p, '(');
+    if (p == m || *p != ' ' || !end || end - p < (long)sizeof tail || end[-1] != ' ' ||
+        strncmp(end - sizeof tail, tail, sizeof tail - 1) != 0)
+        return;
+    end--;
+    memmove(m, p + 1, end - (p + 1));
+    m[end - (p + 1)] = 0;
+    if (native)
+        *native = (SQLINTEGER)number;
+    if (length)
+        *length = (SQLSMALLINT)strlen((char *)text);
+}
+
+typedef SQLRETURN (*ErrorFn)(SQLHENV, SQLHDBC, SQLHSTMT, SQLCHAR *, SQLINTEGER *, SQLCHAR *,
+                             SQLSMALLINT, SQLSMALLINT *);
+
+SQLRETURN SQL_API SQLError(SQLHENV env, SQLHDBC dbc, SQLHSTMT stmt, SQLCHAR *state,
+                           SQLINTEGER *native, SQLCHAR *text, SQLSMALLINT size,
+                           SQLSMALLINT *length)
+{
+    static ErrorFn sqlite_error;
+    if (!sqlite_error)
+        sqlite_error = (ErrorFn)dlsym(RTLD_NEXT, "SQLError");
+    SQLRETURN rc = sqlite_error(env, dbc, stmt, state, native, text, size, length);
+    if (SQL_SUCCEEDED(rc))
+        rewrite_error(text, native, length);
+    return rc;
 }
