@@ -498,7 +498,8 @@ Partial Public Class Download
             ' tester.
             Me.strLastErrorSql = sb.ToString
             ' Rolled back first: GetADONETError's query throws while a transaction is pending.
-            If CheckADONETError(oODBCex) Then objODBCTrans.Rollback()
+            Dim serious As Boolean = CheckADONETError(oODBCex)
+            If serious Then objODBCTrans.Rollback()
             strError = GetADONETError(oODBCex)
             Me.UpdateStatusMessage(strError)
             Me.Log(strError)
@@ -506,7 +507,7 @@ Partial Public Class Download
             ' Only a message ending in "Transaction rollback" or a native error from 10000 to
             ' 19999 rolls back and rethrows. Any other ODBC error commits what already ran and
             ' reports success, and the remaining statements in the list are not executed.
-            If CheckADONETError(oODBCex) Then
+            If serious Then
                 Throw oODBCex
             Else
                 objODBCTrans.Commit()
