@@ -6,6 +6,7 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build src/WindowsApplication1.vbproj -nologo -v q
+dotnet build stubs/ValsaVexService/ValsaVexService.vbproj -nologo -v q
 mkdir -p "run/C:" run/Files
 [ -f run/myob/company.myo ] || bash stubs/myob/setup.sh "$PWD/run/myob/company.myo"
 [ -f run/qb/company.xml ] || { mkdir -p run/qb; cp stubs/Interop.QBFC8/seed-company.xml run/qb/company.xml; }

@@ -9,7 +9,7 @@ here=$(cd "$(dirname "$0")" && pwd)
 company=${1:-$here/../../run/myob/company.myo}
 driver_name="MYOB ODBC"
 driver_lib=/usr/local/lib/odbc/libmyobodbc.so
-sqlite_dir=/usr/lib/x86_64-linux-gnu/odbc
+sqlite_dir=/usr/lib/$(gcc -print-multiarch)/odbc
 
 mkdir -p "$(dirname "$driver_lib")"
 gcc -shared -fPIC -O2 -Wall -o "$driver_lib.tmp" "$here/myobodbc.c" \
