@@ -476,6 +476,25 @@ Public Class Company
         Return New TxnRet(t.Kind & "Ret", t("TxnID"))
     End Function
 
+    ''' <summary>Adds an item line (of a bill, vendor credit, invoice or credit memo) to t; its amount,
+    ''' returned, is the quantity (1 when unset) times the price, which the line names Cost or Rate.</summary>
+    Private Function AddItemLine(t As Rec, itemRef As IQBBaseRef, desc As IQBStringType, quantity As IQBQuanType,
+                                 priceName As String, price As IQBPriceType, classRef As IQBBaseRef, taxRef As IQBBaseRef) As Decimal
+        Dim l As New Rec("Line")
+        SetRef(l, "Item", Resolve(itemRef, "ItemRef", True, "Item"))
+        l("Desc") = Txt(desc)
+        Dim qty = Num(quantity, 1D)
+        Dim unitPrice = Num(price, 0D)
+        l("Quantity") = qty.ToString(Inv)
+        l(priceName) = unitPrice.ToString(Inv)
+        Dim amount = Math.Round(qty * unitPrice, 2, MidpointRounding.AwayFromZero)
+        l("Amount") = Money(amount)
+        SetRef(l, "Class", Resolve(classRef, "ClassRef", False, "Class"))
+        SetRef(l, "SalesTaxCode", Resolve(taxRef, "SalesTaxCodeRef", False, "SalesTaxCode"))
+        t.Lines.Add(l)
+        Return amount
+    End Function
+
     Private Function AddPurchase(rq As PurchaseAddRq, kind As String) As IQBBase
         Dim t As New Rec(kind)
         SetRef(t, "Vendor", Resolve(rq.VendorRef, "VendorRef", True, "Vendor"))
@@ -485,19 +504,7 @@ Public Class Company
         t("RefNumber") = Txt(rq.RefNumber)
         Dim total As Decimal = 0
         For Each line In rq.Lines.Items
-            Dim l As New Rec("Line")
-            SetRef(l, "Item", Resolve(line.ItemRef, "ItemRef", True, "Item"))
-            l("Desc") = Txt(line.Desc)
-            Dim qty = Num(line.Quantity, 1D)
-            Dim cost = Num(line.Cost, 0D)
-            l("Quantity") = qty.ToString(Inv)
-            l("Cost") = cost.ToString(Inv)
-            Dim amount = Math.Round(qty * cost, 2, MidpointRounding.AwayFromZero)
-            l("Amount") = Money(amount)
-            SetRef(l, "Class", Resolve(line.ClassRef, "ClassRef", False, "Class"))
-            SetRef(l, "SalesTaxCode", Resolve(line.SalesTaxCodeRef, "SalesTaxCodeRef", False, "SalesTaxCode"))
-            t.Lines.Add(l)
-            total += amount
+            total += AddItemLine(t, line.ItemRef, line.Desc, line.Quantity, "Cost", line.Cost, line.ClassRef, line.SalesTaxCodeRef)
         Next
         t("Total") = Money(total)
         Return Commit(t)
@@ -519,19 +526,7 @@ Public Class Company
         t("IsToBePrinted") = CStr(rq.IsToBePrinted.GetValue())
         Dim total As Decimal = 0
         For Each line In rq.Lines.Items
-            Dim l As New Rec("Line")
-            SetRef(l, "Item", Resolve(line.ItemRef, "ItemRef", True, "Item"))
-            l("Desc") = Txt(line.Desc)
-            Dim qty = Num(line.Quantity, 1D)
-            Dim rate = Num(line.Rate, 0D)
-            l("Quantity") = qty.ToString(Inv)
-            l("Rate") = rate.ToString(Inv)
-            Dim amount = Math.Round(qty * rate, 2, MidpointRounding.AwayFromZero)
-            l("Amount") = Money(amount)
-            SetRef(l, "Class", Resolve(line.ClassRef, "ClassRef", False, "Class"))
-            SetRef(l, "SalesTaxCode", Resolve(line.SalesTaxCodeRef, "SalesTaxCodeRef", False, "SalesTaxCode"))
-            t.Lines.Add(l)
-            total += amount
+            total += AddItemLine(t, line.ItemRef, line.Desc, line.Quantity, "Rate", line.Rate, line.ClassRef, line.SalesTaxCodeRef)
         Next
         t("Total") = Money(total)
         If kind = "Invoice" Then t("BalanceRemaining") = Money(total)
