@@ -56,6 +56,25 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub AccentedNamesInAUtf8SalesFileKeepTheirLettersUnderTheAnsiCodePage()
+        Dim folder = NewRun()
+        Put(folder, "Sales", "s.xml", "<Invoice><Invoiceno>INV-3</Invoiceno><SaleDate>2024-03-15</SaleDate><SaleLocation>Head Office</SaleLocation>" &
+            "<Customer><CustomerCode>3003</CustomerCode><CoName>Café Zoë</CoName></Customer>" & SaleLine("InvoiceAmts", "WIDGET-A", "100", "10") & "</Invoice>")
+        ' Windows' default encoding is its ANSI code page (1252 here); Mono's is UTF-8.
+        Dim defaultEncoding = GetType(Text.Encoding).GetField("defaultEncoding", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim saved = Text.Encoding.Default
+        defaultEncoding.SetValue(Nothing, Text.Encoding.GetEncoding(1252))
+        Try
+            Using form As New Download()
+                Assert.Null(Integrate(form))
+            End Using
+        Finally
+            defaultEncoding.SetValue(Nothing, saved)
+        End Try
+        Assert.Equal("Café Zoë (3003)", Value(Company(folder).SelectSingleNode("/QBCompany/Invoice[@RefNumber='INV-3']"), "@Customer"))
+    End Sub
+
+    <Fact>
     Public Sub PaymentsApplyRefundAndCreditAndTheUnappliedOnesMakeTheReport()
         Dim folder = NewRun()
         Seed(folder, "<Customer Name='Smith Hardware (1001)' /><Invoice TxnID='T-1' RefNumber='INV-1' Customer='Smith Hardware (1001)' Total='90.00' BalanceRemaining='90.00' />" &

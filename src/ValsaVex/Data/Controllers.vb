@@ -9,9 +9,8 @@ Public Class Controllers
         Dim sr As New StreamReader(File)
         Data = sr.ReadToEnd()
         sr.Close()
-        ' Re-encoding with the ANSI code page replaces characters it cannot represent before the
-        ' XML is parsed.
-        MemoryData = New MemoryStream(System.Text.Encoding.Default.GetBytes(Data))
+        ' Read as UTF-8 and encoded back to UTF-8, so the XML is parsed from the file's own bytes.
+        MemoryData = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Data))
         Return ConverXMLTOObjects(MemoryData, DataType)
     End Function
 
@@ -31,12 +30,12 @@ Public Class Controllers
         Try
             ' False means no header row, so a header line is loaded as data.
             Dim csvTable As New LumenWorks.Framework.IO.Csv.CsvReader(sr, False)
-            Dim i As Short = 0
+            Dim i As Integer = 0
             Do While csvTable.ReadNextRecord()
                 Dim dr As DataRow = dt.NewRow()
-                ' The last field of each record is skipped. With 38 fields, indexes 0 to 36 are
-                ' copied into the first 37 columns by position, not by header name.
-                For j As Short = 0 To csvTable.FieldCount - 2 Step 1
+                ' Fields are copied into the columns by position, not by header name. The field
+                ' after a trailing comma (38 fields for 37 columns) has no column and is skipped.
+                For j As Short = 0 To csvTable.FieldCount - IIf(csvTable.FieldCount > dt.Columns.Count, 2, 1) Step 1
                     dr(j) = FileUtility.RemoveAsciiChars(csvTable(j))
                 Next
                 dt.Rows.Add(dr)

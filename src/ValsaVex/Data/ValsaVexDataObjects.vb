@@ -28,10 +28,9 @@ Namespace ValsaVex.Data
             xmlfileData = sr.ReadToEnd()
             sr.Close()
             Dim FileString As System.IO.Stream
-            ' The text is re-encoded with the machine's ANSI code page before parsing. What the
-            ' serializer decodes therefore depends on that code page and on the encoding named in
-            ' the XML declaration.
-            FileString = New System.IO.MemoryStream(System.Text.Encoding.Default.GetBytes(xmlfileData))
+            ' The text was read as UTF-8, so encoding it back to UTF-8 hands the serializer the
+            ' file's own bytes, as the XML declaration names them.
+            FileString = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlfileData))
             Return ConverXMLTOObjects(FileString, DataType)
         End Function
 
@@ -55,22 +54,21 @@ Namespace ValsaVex.Data
                 ' False means no header row, so the first line is imported as a data record like
                 ' any other.
                 Dim Reader As CsvReader = New CsvReader(sr, False)
-                Dim rowCount As Int16 = 0
+                Dim rowCount As Int32 = 0
 
                 While Reader.ReadNextRecord()
                     Dim dRow As DataRow = dt.NewRow()
                     Dim i As Int16 = 0
-                    ' i indexes dt's columns as well as the record's fields, so a record wider
-                    ' than dt throws on dRow(i).
-                    While i < Reader.FieldCount - 1
+                    ' i indexes dt's columns as well as the record's fields. The field after a
+                    ' trailing comma has no column and is skipped; a record wider than that throws
+                    ' on dRow(i).
+                    While i < Reader.FieldCount - IIf(Reader.FieldCount > dt.Columns.Count, 1, 0)
 
                         dRow(i) = FileUtility.RemoveAsciiChars(Reader(i))
 
                         i = i + 1
                     End While
                     dt.Rows.Add(dRow)
-                    ' rowCount is an Int16, so past 32,767 records this increment throws
-                    ' OverflowException.
                     rowCount = rowCount + 1
                 End While
             Catch ex As Exception
