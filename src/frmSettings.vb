@@ -126,11 +126,11 @@ Public Class frmSettings
             MsgBox("Changes Saved. Please re-open the program, after it closes.")
 
         Catch ex As Exception
-            ' Only InformationException, whether thrown directly or wrapped, produces a message.
-            ' Any other exception closes the form with no notice.
+            ' A wrapped InformationException shows its own message; any other exception shows
+            ' its message, so a failed write is never taken for a save.
             If TypeOf ex.InnerException Is InformationException Then
                 MessageBox.Show(ex.InnerException.Message, "Warning ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            ElseIf TypeOf ex Is InformationException Then
+            Else
                 MessageBox.Show(ex.Message, "Warning ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             End If
 

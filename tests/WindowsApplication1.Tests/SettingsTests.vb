@@ -65,4 +65,16 @@ Public Class SettingsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AConfigThatCannotBeWrittenEndsInAWarning()
+        NewFolder()
+        ' Another program holds the settings file open for reading only.
+        Using held = File.Open(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, FileMode.Open, FileAccess.Read, FileShare.Read),
+              form As New frmSettings(), watcher As New DialogWatcher()
+            form.Show()
+            CallPrivate(form, "Button2_Click", form, EventArgs.Empty)
+            Assert.StartsWith("Sharing violation", watcher.Texts.Single())
+        End Using
+    End Sub
+
 End Class
