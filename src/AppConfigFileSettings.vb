@@ -12,10 +12,9 @@ Public Class AppConfigFileSettings
         Dim xmlConfigFile As New XmlDocument
         xmlConfigFile.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
 
-        Dim xmlAppSetting As XmlElement
+        Dim xmlAppSetting As XmlNode
         Dim xmlNode As XmlNode
 
-        ' Each direct child of the root is cast to XmlElement as it is enumerated.
         For Each xmlAppSetting In xmlConfigFile.DocumentElement
             If xmlAppSetting.Name = "appSettings" Then
 
