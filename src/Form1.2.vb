@@ -28,9 +28,9 @@ Public Class Form1
         Dim warnings As Warning() = Nothing
         Dim bytes As Byte() = ReportViewer1.LocalReport.Render("PDF", Nothing, mimeType, encoding, fileNameExtension, streams, warnings)
         Dim filepath As String = LocalfileName
-        Dim fs As New FileStream(filepath, FileMode.Create)
-        fs.Write(bytes, 0, bytes.Length)
-        fs.Close()
+        Using fs As New FileStream(filepath, FileMode.Create)
+            fs.Write(bytes, 0, bytes.Length)
+        End Using
         ReportViewer1.LocalReport.Refresh()
         Me.ReportViewer1.RefreshReport()
         Me.ReportViewer1.ShowExportButton = True

@@ -34,8 +34,9 @@ Public Class Form1
         Dim warnings As Warning() = Nothing
         bytes = ReportViewer1.LocalReport.Render("PDF", Nothing, mimeType, encoding, extension, streamIds, warnings)
         fs = New FileStream(LocalfileName, FileMode.Create)
-        fs.Write(bytes, 0, bytes.Length)
-        fs.Close()
+        Using fs
+            fs.Write(bytes, 0, bytes.Length)
+        End Using
         ReportViewer1.LocalReport.Refresh()
         ReportViewer1.RefreshReport()
         ReportViewer1.ShowExportButton = True
