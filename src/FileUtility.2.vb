@@ -94,7 +94,7 @@ Public Class FileUtility
     End Function
     Private Sub DeleteServerFile(ByVal srverUrl As String, ByVal fileName As String)
         Dim req As WebRequest
-        req = WebRequest.Create(srverUrl + "?doDelete=true&deleteFileName=" + fileName)
+        req = WebRequest.Create(srverUrl + "?doDelete=true&deleteFileName=" + Uri.EscapeDataString(fileName))
         req.Headers.Add("username", _ComapnyloginCode)
         req.Headers.Add("password", _CompanyPassword)
         Dim resp As WebResponse = req.GetResponse()

@@ -107,7 +107,7 @@ Public Class FileUtility
 
     Private Sub DeleteServerFile(ByVal srverUrl As String, ByVal fileName As String)
         ' The same URL with doDelete and deleteFileName asks the server to remove the file.
-        Dim httprequest = WebRequest.Create(srverUrl + "?doDelete=true&deleteFileName=" + fileName)
+        Dim httprequest = WebRequest.Create(srverUrl + "?doDelete=true&deleteFileName=" + Uri.EscapeDataString(fileName))
         httprequest.Headers.Add("username", _ComapnyloginCode)
         httprequest.Headers.Add("password", _CompanyPassword)
         Dim res = httprequest.GetResponse
