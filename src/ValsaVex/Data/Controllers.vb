@@ -33,9 +33,9 @@ Public Class Controllers
             Dim i As Integer = 0
             Do While csvTable.ReadNextRecord()
                 Dim dr As DataRow = dt.NewRow()
-                ' Fields are copied into the columns by position, not by header name. The field
-                ' after a trailing comma (38 fields for 37 columns) has no column and is skipped.
-                For j As Short = 0 To csvTable.FieldCount - IIf(csvTable.FieldCount > dt.Columns.Count, 2, 1) Step 1
+                ' The last field of each record is skipped. With 38 fields, indexes 0 to 36 are
+                ' copied into the first 37 columns by position, not by header name.
+                For j As Short = 0 To csvTable.FieldCount - 2 Step 1
                     dr(j) = FileUtility.RemoveAsciiChars(csvTable(j))
                 Next
                 dt.Rows.Add(dr)

@@ -59,10 +59,9 @@ Namespace ValsaVex.Data
                 While Reader.ReadNextRecord()
                     Dim dRow As DataRow = dt.NewRow()
                     Dim i As Int16 = 0
-                    ' i indexes dt's columns as well as the record's fields. The field after a
-                    ' trailing comma has no column and is skipped; a record wider than that throws
-                    ' on dRow(i).
-                    While i < Reader.FieldCount - IIf(Reader.FieldCount > dt.Columns.Count, 1, 0)
+                    ' i indexes dt's columns as well as the record's fields, so a record wider
+                    ' than dt throws on dRow(i).
+                    While i < Reader.FieldCount - 1
 
                         dRow(i) = FileUtility.RemoveAsciiChars(Reader(i))
 
