@@ -332,11 +332,11 @@ Partial Public Class Download
                 '<Check Date Period>
                 Dim strClosingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each pRecord In PObject.PurchaseCollection
-                    ' CompareTo > 0 means the closing date is later than the record date, so only
-                    ' records dated strictly earlier are rejected. The whole file is checked
-                    ' before any vendor, class or bill is written, so one early record stops the
-                    ' file untouched.
-                    If strClosingDate.CompareTo(pRecord.Date) > 0 Then
+                    ' CompareTo >= 0 means the closing date is on or after the record's day, so
+                    ' records dated on or before it are rejected (when a closing date is set). The
+                    ' whole file is checked before any vendor, class or bill is written, so one
+                    ' early record stops the file untouched.
+                    If strClosingDate > Date.MinValue AndAlso strClosingDate.CompareTo(pRecord.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Supplier invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", pRecord.Invoiceno))
                     End If
                 Next

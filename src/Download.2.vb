@@ -244,9 +244,9 @@ Partial Public Class Download
                 ' preferences.
                 Dim closingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate
                 For Each purchase As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
-                    ' Any purchase dated earlier than the company closing date stops the whole
-                    ' file before any vendor, class or bill is created.
-                    If closingDate.CompareTo(purchase.Date) > 0 Then
+                    ' Any purchase dated on or before the company closing date (when one is set)
+                    ' stops the whole file before any vendor, class or bill is created.
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(purchase.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Supplier invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", purchase.Invoiceno))
                     End If
                 Next

@@ -81,10 +81,10 @@ Partial Public Class Download
                     ' The closing date is read once and then used for every invoice.
                     Dim closingdate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate
                     For Each iv As Invoice In salesData.InvoiceCollection
-                        ' CompareTo compares full date values, so this fires only when the closing
-                        ' date is later than the sale date. One early invoice aborts the whole
-                        ' file before any customer, class or rep is created.
-                        If closingdate.CompareTo(iv.SaleDate) > 0 Then
+                        ' CompareTo compares the closing date with the sale's day, so this fires
+                        ' when the sale is dated on or before a set closing date. One early invoice
+                        ' aborts the whole file before any customer, class or rep is created.
+                        If closingdate > Date.MinValue AndAlso closingdate.CompareTo(iv.SaleDate.Date) >= 0 Then
                             Throw New InformationException(String.Format("Invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", iv.Invoiceno))
                         End If
                     Next

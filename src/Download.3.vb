@@ -81,10 +81,10 @@ Partial Public Class Download
 
                 Dim closingDate As Date = Preferences.GetAccountingPrefsClosingDate()
                 For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
-                    ' A sale dated earlier than the closing date throws before any item, customer,
-                    ' class, rep or transaction is created, so nothing from this file is imported
-                    ' and the file is not moved.
-                    If closingDate.CompareTo(oInvoice.SaleDate) > 0 Then
+                    ' A sale dated on or before the closing date (when one is set) throws before
+                    ' any item, customer, class, rep or transaction is created, so nothing from
+                    ' this file is imported and the file is not moved.
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(oInvoice.SaleDate.Date) >= 0 Then
                         Throw New InformationException(String.Format("Invoice #{0} has a date that is on or before the closing date of the company data file. " & _
                                                                      "This invoice will NOT be imported and should be processed manually", oInvoice.Invoiceno))
                     End If

@@ -161,10 +161,10 @@ Partial Public Class Download
                 'validate (refund) payment date against to closing date [pref]
                 Dim closingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each payment As ValsaVex.Data.Payment In objPayments.PaymentCollection
-                    ' CompareTo > 0 means the closing date is later than the payment date. The
+                    ' CompareTo >= 0 means a set closing date is on or after the payment's day. The
                     ' first such payment fails the whole file before any customer, list entry or
                     ' transaction is written.
-                    If closingDate.CompareTo(payment.Date) > 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(payment.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Payment for invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", payment.Invoiceno))
                     End If
                 Next
@@ -456,7 +456,7 @@ Partial Public Class Download
                 ' Dates are checked before any class or journal entry is written, so a
                 ' closed-period transfer aborts the whole file with nothing posted.
                 For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
-                    If closingDate.CompareTo(trans.Date) > 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(trans.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("The Transfer #{0} has a date that is on or before the closing date of the company data file. This transfer will NOT be imported and should be processed manually", trans.ConsNo))
                     End If
                 Next

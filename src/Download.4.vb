@@ -148,10 +148,10 @@ Partial Public Class Download
 
                 Dim accClosingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each Payment In PaymentBunches.PaymentCollection
-                    ' Rejects the whole file when the closing date is later than any one payment's
-                    ' date, including its time of day. This runs before any customer, method or
-                    ' class is created, so nothing has been written yet.
-                    If accClosingDate.CompareTo(Payment.Date) > 0 Then
+                    ' Rejects the whole file when any one payment's day is on or before a set
+                    ' closing date. This runs before any customer, method or class is created, so
+                    ' nothing has been written yet.
+                    If accClosingDate > Date.MinValue AndAlso accClosingDate.CompareTo(Payment.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Payment for invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", Payment.Invoiceno))
                     End If
                 Next
@@ -437,9 +437,9 @@ Partial Public Class Download
 
             If Not TransferData Is Nothing Then
                 For Each Transfer In TransferData.TransferCollection
-                    ' As with payments, one transfer dated before the closing date stops the whole
-                    ' file before anything is written.
-                    If accClosingDate.CompareTo(Transfer.Date) > 0 Then
+                    ' As with payments, one transfer dated on or before the closing date stops the
+                    ' whole file before anything is written.
+                    If accClosingDate > Date.MinValue AndAlso accClosingDate.CompareTo(Transfer.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("The Transfer #{0} has a date that is on or before the closing date of the company data file. This transfer will NOT be imported and should be processed manually", Transfer.ConsNo))
                     End If
                 Next

@@ -56,6 +56,14 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub ASaleOnTheClosingDateStopsItsFileUntouched()
+        Dim folder = NewRun()
+        Put(folder, "Sales", "s.xml", "<Invoice><Invoiceno>INV-1</Invoiceno><SaleDate>2024-01-31T14:30:00</SaleDate><Customer><CustomerCode>1001</CustomerCode><Name>John</Name></Customer>" &
+            SaleLine("InvoiceAmts", "WIDGET-A", "100", "10") & "</Invoice>")
+        AssertClosingDateRefused(folder, "Sales", "s.xml", "Invoice #INV-1", "/QBCompany/Customer | /QBCompany/Invoice")
+    End Sub
+
+    <Fact>
     Public Sub PaymentsApplyRefundAndCreditAndTheUnappliedOnesMakeTheReport()
         Dim folder = NewRun()
         Seed(folder, "<Customer Name='Smith Hardware (1001)' /><Invoice TxnID='T-1' RefNumber='INV-1' Customer='Smith Hardware (1001)' Total='90.00' BalanceRemaining='90.00' />" &
@@ -89,6 +97,13 @@ Public Class QuickBooksTests
         Assert.Contains("already paid", text)
         Assert.Contains("not found", text)
         Assert.DoesNotContain("REF-1", text)
+    End Sub
+
+    <Fact>
+    Public Sub APaymentOnTheClosingDateStopsItsFileUntouched()
+        Dim folder = NewRun()
+        Put(folder, "Payments", "pay.xml", Payment("INV-1", "1001", "Smith Hardware", "50", "EFTPOS").Replace("2024-03-20", "2024-01-31"))
+        AssertClosingDateRefused(folder, "Payments", "pay.xml", "Payment for invoice #INV-1", "/QBCompany/Customer | /QBCompany/ReceivePayment")
     End Sub
 
     <Fact>
@@ -129,6 +144,14 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub ATransferOnTheClosingDateStopsItsFileUntouched()
+        Dim folder = NewRun()
+        Put(folder, "Transfers", "t.xml",
+            "<Transfer><Date>2024-01-31</Date><Cost>250.00</Cost><ConsNo>CONS-1</ConsNo><FromLocation>Head Office</FromLocation><ToLocation>Store 2</ToLocation></Transfer>")
+        AssertClosingDateRefused(folder, "Transfers", "t.xml", "The Transfer #CONS-1", "/QBCompany/Class | /QBCompany/JournalEntry")
+    End Sub
+
+    <Fact>
     Public Sub AFailingPaymentRollsBackTheOthersInItsFile()
         Dim folder = NewRun()
         Seed(folder, "<Customer Name='Smith Hardware (1001)' /><Invoice TxnID='T-1' RefNumber='INV-1' Customer='Smith Hardware (1001)' Total='90.00' BalanceRemaining='90.00' />")
@@ -163,6 +186,14 @@ Public Class QuickBooksTests
         Assert.True(File.Exists(Path.Combine(folder, "Purchases", "p.xml")))
     End Sub
 
+    <Fact>
+    Public Sub APurchaseOnTheClosingDateStopsItsFileUntouched()
+        Dim folder = NewRun()
+        Put(folder, "Purchases", "p.xml",
+            "<Purchase><Invoiceno>PI-1</Invoiceno><SupplierCode>Acme</SupplierCode><Date>2024-01-31</Date>" & PurchaseLine("Acme", "WIDGET-A", "100", "10") & "</Purchase>")
+        AssertClosingDateRefused(folder, "Purchases", "p.xml", "Supplier invoice #PI-1", "/QBCompany/Vendor | /QBCompany/Bill")
+    End Sub
+
 #Region "Helpers"
 
     ''' <summary>QuickBooks settings on a fresh copy of the seed company in a new folder (LocalFiles).</summary>
@@ -185,6 +216,20 @@ Public Class QuickBooksTests
             QuickBooksAPI.Utility.CloseConnection()
         End Try
     End Function
+
+    ''' <summary>
+    ''' Runs the import and checks that it refused the file of a record dated on the closing date:
+    ''' the message names the record, nothing that written selects is in the company, the file stays.
+    ''' </summary>
+    Private Shared Sub AssertClosingDateRefused(ByVal folder As String, ByVal kind As String, ByVal name As String, ByVal record As String, ByVal written As String)
+        Dim ex As Exception
+        Using form As New Download()
+            ex = Integrate(form)
+        End Using
+        Assert.StartsWith(record & " has a date that is on or before the closing date", ex?.InnerException?.Message)
+        Assert.Null(Company(folder).SelectSingleNode(written))
+        Assert.True(File.Exists(Path.Combine(folder, kind, name)))
+    End Sub
 
     ''' <summary>Writes folder\kind\name; XML records are wrapped in the valsavex root.</summary>
     Private Shared Sub Put(ByVal folder As String, ByVal kind As String, ByVal name As String, ByVal content As String)
