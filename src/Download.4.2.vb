@@ -452,7 +452,7 @@ Partial Public Class Download
 
             'validate transfer date against to closing date [pref]
             Dim closingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
-            If objTransfers IsNot Nothing Then
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
                 ' Dates are checked before any class or journal entry is written, so a
                 ' closed-period transfer aborts the whole file with nothing posted.
                 For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
@@ -469,7 +469,7 @@ Partial Public Class Download
                 Throw New InformationException(String.Format("No GL Account found for [{0}].  Please create this GL Account or change the account setting within app.config.", ConfigurationManager.AppSettings("AccountGL")))
             End If
 
-            If objTransfers IsNot Nothing Then
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
                 For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
                     ' Both ends of a transfer need a class, and each missing name is added once.
                     If trans.FromLocation <> String.Empty AndAlso Not classes.Contains(trans.FromLocation) Then
@@ -500,9 +500,11 @@ Partial Public Class Download
             'Create message request and append JournalEntryAdd objects to message set
             Dim msgRequest As IMsgSetRequest = QuickBooksAPI.Utility.CreateEmptyMsgSet()
 
-            For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
-                QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(msgRequest, trans)
-            Next
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
+                For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
+                    QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(msgRequest, trans)
+                Next
+            End If
 
             Dim exceptionMsgCollector As String = String.Empty
 

@@ -435,7 +435,7 @@ Partial Public Class Download
             TransferData = CType(ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(ValsaVex.Data.Transfers)), ValsaVex.Data.Transfers)
             Dim accClosingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
 
-            If Not TransferData Is Nothing Then
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
                 For Each Transfer In TransferData.TransferCollection
                     ' As with payments, one transfer dated on or before the closing date stops the
                     ' whole file before anything is written.
@@ -457,7 +457,7 @@ Partial Public Class Download
 
 
             ' Class Reference
-            If Not TransferData Is Nothing Then
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
                 For Each Transfer In TransferData.TransferCollection
 
 
@@ -492,9 +492,11 @@ Partial Public Class Download
 
             ' Generate Journal Entry
             Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = QuickBooksAPI.Utility.CreateEmptyMsgSet()
-            For Each Transfer In TransferData.TransferCollection
-                QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(requestMsgSet, Transfer)
-            Next
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
+                For Each Transfer In TransferData.TransferCollection
+                    QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(requestMsgSet, Transfer)
+                Next
+            End If
 
             Dim errString As String = String.Empty
             Dim rsResponse As Interop.QBFC8.IResponseList = QuickBooksAPI.Utility.DoRequests(requestMsgSet)

@@ -144,6 +144,17 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub ATransfersFileWithNoTransfersIsMovedWithNothingPosted()
+        Dim folder = NewRun()
+        Put(folder, "Transfers", "t.xml", "")
+        Using form As New Download()
+            Assert.Null(Integrate(form))
+        End Using
+        Assert.Null(Company(folder).SelectSingleNode("/QBCompany/Class | /QBCompany/JournalEntry"))
+        Assert.True(File.Exists(Path.Combine(folder, "Transfers", "Audit", "t.xml")))
+    End Sub
+
+    <Fact>
     Public Sub ATransferOnTheClosingDateStopsItsFileUntouched()
         Dim folder = NewRun()
         Put(folder, "Transfers", "t.xml",
