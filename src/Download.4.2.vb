@@ -423,7 +423,7 @@ Partial Public Class Download
                     ' this file stay written.
                     If response Is Nothing OrElse response.StatusCode <> 0 Then
                         Throw New QuickBooksException("Error occurred during insert customer. " & vbNewLine _
-                              & String.Format("[{0}] {1}", response.StatusCode, response.StatusMessage))
+                              & String.Format("[{0}] {1}", response?.StatusCode, response?.StatusMessage))
                     End If
 
                 Next

@@ -407,7 +407,7 @@ Partial Public Class Download
                         returnStatus = QuickBooksAPI.Customer.Insert(Customer)
                     End If
                     If returnStatus Is Nothing OrElse returnStatus.StatusCode <> 0 Then
-                        Throw New QuickBooksAPI.QuickBooksException("Error occurred during insert customer. " & vbCrLf & String.Format("[{0}] {1}", returnStatus.StatusCode, returnStatus.StatusMessage))
+                        Throw New QuickBooksAPI.QuickBooksException("Error occurred during insert customer. " & vbCrLf & String.Format("[{0}] {1}", returnStatus?.StatusCode, returnStatus?.StatusMessage))
                     End If
                 Next
             End If
