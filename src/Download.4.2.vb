@@ -161,10 +161,10 @@ Partial Public Class Download
                 'validate (refund) payment date against to closing date [pref]
                 Dim closingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each payment As ValsaVex.Data.Payment In objPayments.PaymentCollection
-                    ' CompareTo > 0 means the closing date is later than the payment date. The
+                    ' CompareTo >= 0 means a set closing date is on or after the payment's day. The
                     ' first such payment fails the whole file before any customer, list entry or
                     ' transaction is written.
-                    If closingDate.CompareTo(payment.Date) > 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(payment.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Payment for invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", payment.Invoiceno))
                     End If
                 Next
@@ -423,7 +423,7 @@ Partial Public Class Download
                     ' this file stay written.
                     If response Is Nothing OrElse response.StatusCode <> 0 Then
                         Throw New QuickBooksException("Error occurred during insert customer. " & vbNewLine _
-                              & String.Format("[{0}] {1}", response.StatusCode, response.StatusMessage))
+                              & String.Format("[{0}] {1}", response?.StatusCode, response?.StatusMessage))
                     End If
 
                 Next
@@ -452,11 +452,11 @@ Partial Public Class Download
 
             'validate transfer date against to closing date [pref]
             Dim closingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
-            If objTransfers IsNot Nothing Then
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
                 ' Dates are checked before any class or journal entry is written, so a
                 ' closed-period transfer aborts the whole file with nothing posted.
                 For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
-                    If closingDate.CompareTo(trans.Date) > 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(trans.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("The Transfer #{0} has a date that is on or before the closing date of the company data file. This transfer will NOT be imported and should be processed manually", trans.ConsNo))
                     End If
                 Next
@@ -469,7 +469,7 @@ Partial Public Class Download
                 Throw New InformationException(String.Format("No GL Account found for [{0}].  Please create this GL Account or change the account setting within app.config.", ConfigurationManager.AppSettings("AccountGL")))
             End If
 
-            If objTransfers IsNot Nothing Then
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
                 For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
                     ' Both ends of a transfer need a class, and each missing name is added once.
                     If trans.FromLocation <> String.Empty AndAlso Not classes.Contains(trans.FromLocation) Then
@@ -500,9 +500,11 @@ Partial Public Class Download
             'Create message request and append JournalEntryAdd objects to message set
             Dim msgRequest As IMsgSetRequest = QuickBooksAPI.Utility.CreateEmptyMsgSet()
 
-            For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
-                QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(msgRequest, trans)
-            Next
+            If objTransfers IsNot Nothing AndAlso objTransfers.TransferCollection IsNot Nothing Then
+                For Each trans As ValsaVex.Data.Transfer In objTransfers.TransferCollection
+                    QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(msgRequest, trans)
+                Next
+            End If
 
             Dim exceptionMsgCollector As String = String.Empty
 

@@ -148,10 +148,10 @@ Partial Public Class Download
 
                 Dim accClosingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each Payment In PaymentBunches.PaymentCollection
-                    ' Rejects the whole file when the closing date is later than any one payment's
-                    ' date, including its time of day. This runs before any customer, method or
-                    ' class is created, so nothing has been written yet.
-                    If accClosingDate.CompareTo(Payment.Date) > 0 Then
+                    ' Rejects the whole file when any one payment's day is on or before a set
+                    ' closing date. This runs before any customer, method or class is created, so
+                    ' nothing has been written yet.
+                    If accClosingDate > Date.MinValue AndAlso accClosingDate.CompareTo(Payment.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Payment for invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", Payment.Invoiceno))
                     End If
                 Next
@@ -407,7 +407,7 @@ Partial Public Class Download
                         returnStatus = QuickBooksAPI.Customer.Insert(Customer)
                     End If
                     If returnStatus Is Nothing OrElse returnStatus.StatusCode <> 0 Then
-                        Throw New QuickBooksAPI.QuickBooksException("Error occurred during insert customer. " & vbCrLf & String.Format("[{0}] {1}", returnStatus.StatusCode, returnStatus.StatusMessage))
+                        Throw New QuickBooksAPI.QuickBooksException("Error occurred during insert customer. " & vbCrLf & String.Format("[{0}] {1}", returnStatus?.StatusCode, returnStatus?.StatusMessage))
                     End If
                 Next
             End If
@@ -435,11 +435,11 @@ Partial Public Class Download
             TransferData = CType(ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(ValsaVex.Data.Transfers)), ValsaVex.Data.Transfers)
             Dim accClosingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
 
-            If Not TransferData Is Nothing Then
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
                 For Each Transfer In TransferData.TransferCollection
-                    ' As with payments, one transfer dated before the closing date stops the whole
-                    ' file before anything is written.
-                    If accClosingDate.CompareTo(Transfer.Date) > 0 Then
+                    ' As with payments, one transfer dated on or before the closing date stops the
+                    ' whole file before anything is written.
+                    If accClosingDate > Date.MinValue AndAlso accClosingDate.CompareTo(Transfer.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("The Transfer #{0} has a date that is on or before the closing date of the company data file. This transfer will NOT be imported and should be processed manually", Transfer.ConsNo))
                     End If
                 Next
@@ -457,7 +457,7 @@ Partial Public Class Download
 
 
             ' Class Reference
-            If Not TransferData Is Nothing Then
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
                 For Each Transfer In TransferData.TransferCollection
 
 
@@ -492,9 +492,11 @@ Partial Public Class Download
 
             ' Generate Journal Entry
             Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = QuickBooksAPI.Utility.CreateEmptyMsgSet()
-            For Each Transfer In TransferData.TransferCollection
-                QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(requestMsgSet, Transfer)
-            Next
+            If Not TransferData Is Nothing AndAlso Not TransferData.TransferCollection Is Nothing Then
+                For Each Transfer In TransferData.TransferCollection
+                    QuickBooksAPI.JournalEntry.BuildJournalEntryAddRq(requestMsgSet, Transfer)
+                Next
+            End If
 
             Dim errString As String = String.Empty
             Dim rsResponse As Interop.QBFC8.IResponseList = QuickBooksAPI.Utility.DoRequests(requestMsgSet)
