@@ -508,6 +508,8 @@ Partial Public Class Download
 
 
         Catch ex As Exception
+            'Dispose rolls back the transaction so the connection can begin the next one
+            objODBCTransaction.Dispose()
             Log(ex.Message)
             Throw ex
 
@@ -560,14 +562,16 @@ Partial Public Class Download
             UpdateStatusMessage(strErrorMessage)
             Log(strErrorMessage)
 
+            'A serious error rolls back, any other commits what already ran; both are thrown back
             If CheckADONETError(exOEle) Then
                 objODBCTransaction.Rollback()
-                Throw exOEle
             Else
                 objODBCTransaction.Commit()
             End If
-            Return True
+            Throw exOEle
         Catch ex As Exception
+            'Dispose rolls back a transaction still open and leaves a committed one as it is
+            objODBCTransaction.Dispose()
             Log(ex.Message)
             Throw ex
         End Try

@@ -454,6 +454,8 @@ Partial Public Class Download
             Throw oODBCex
 
         Catch ex As Exception
+            ' Disposing rolls the transaction back, so the shared connection can begin the next.
+            objODBCTrans.Dispose()
             Me.Log(ex.Message)
 
             Throw ex
@@ -505,16 +507,14 @@ Partial Public Class Download
             Me.Log(strError)
 
             ' Only a message ending in "Transaction rollback" or a native error from 10000 to
-            ' 19999 rolls back and rethrows. Any other ODBC error commits what already ran and
-            ' reports success, and the remaining statements in the list are not executed.
-            If serious Then
-                Throw oODBCex
-            Else
-                objODBCTrans.Commit()
-                Return True
-            End If
+            ' 19999 rolls back. Any other ODBC error commits what already ran. Either way the
+            ' error is rethrown, and the remaining statements in the list are not executed.
+            If Not serious Then objODBCTrans.Commit()
+            Throw oODBCex
 
         Catch ex As Exception
+            ' Disposing rolls back a transaction still open; a committed one is left as it is.
+            objODBCTrans.Dispose()
             Me.Log(ex.Message)
 
             Throw ex

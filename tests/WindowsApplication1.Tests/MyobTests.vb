@@ -38,6 +38,23 @@ Public Class MyobTests
         AssertAudited("Purchases/p1.xml", "Customers/c1.txt")
     End Sub
 
+    ' A driver error outside MYOB's import errors (here: no import table) keeps what ran, but the
+    ' run fails and the file stays to be imported again.
+    <Fact>
+    Public Sub PaymentTheDriverRefusesFailsTheRunAndStays()
+        Using conn As New OdbcConnection("Driver={MYOB ODBC};Database=" & _company)
+            conn.Open()
+            Call New OdbcCommand("DROP TABLE Import_Receive_Payments", conn).ExecuteNonQuery()
+        End Using
+        Serve("payments/pay1.xml", Doc(Elem("Payment", "Invoiceno=INV-4001;CustomerCode=1001;CustomerName=Smith Hardware;Date=2024-03-20;Subtotal=200;GST=20;Total=220;Type=EFTPOS;Location=Head Office;LocationCode=HO")))
+
+        Using watcher As New DialogWatcher(DialogResult.No), form = Integrate()
+            Assert.Equal({"Integration Failed. Do you want to send Error Report to ValsaVex? "}, watcher.Texts)
+            Assert.Contains("[SQLite]no such table: Import_Receive_Payments (1)", form.txtStatusBox.Text)
+        End Using
+        Assert.True(File.Exists(Path.Combine(_folder, "Payments", "pay1.xml")))
+    End Sub
+
     <Fact>
     Public Sub SalesOfEachKindAndAPaymentLandInMyob()
         Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-5001;CustomerCode=2002;OrderNo=PO-77;SaleDate=2024-03-15;SaleLocation=Store 2;SaleLocationCode=S2",
