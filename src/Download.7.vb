@@ -56,7 +56,6 @@ Partial Public Class Download
                 '2. If the payment amount is zero or NIL type, add to the failed table
                 '3.if an invoice exists, it should only accept payments for invoices with Invoice status Open
                 '4. If the date of payment is before the open of the datafile entered in MYOB, do not accept it.
-                invoiceNumber = ReFormatInvoiceNo(invoiceNumber)
                 If dtSales.Rows.Count <= 0 Then
                     dtCustomerCRPayments.AddNewRow(invoiceNumber, customercode, customername, invDate, subTotal, gst, total, paymentType, warehouse, warehousecode, "Invoice #  Not Found")
 

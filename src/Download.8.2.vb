@@ -51,9 +51,6 @@ Partial Public Class Download
                 ' below assumes the customer exists after that.
                 Dim dtCustomer As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + EscapeSql(strCustomerCode) + "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)" & "values ('" + EscapeSql(strCustomerCode) + "','" & EscapeSql(strCustomerName) & "','3','1','1','0','0','GST','Y','P')")
                 Dim dtOriginalSaleDetails As DataTable = SelectMyob(" select SaleID, InvoiceNumber, OutstandingBalance,InvoiceDate, InvoiceStatusID from Sales where InvoiceNumber='" & EscapeSql(strInvoiceNo) & "' and CardRecordId=" + dtCustomer.Rows(0)("CardRecordId").ToString)
-                ' Applied again after the lookup; a value already 8 characters long passes
-                ' unchanged.
-                strInvoiceNo = ReFormatInvoiceNo(strInvoiceNo)
 
                 If dtOriginalSaleDetails.Rows.Count <= 0 Then
                     dtCustomerCRPayments.AddNewRow(strInvoiceNo, strCustomerCode, strCustomerName, strPaymentDate, strSubTotal, strGST, strTOTAL, strTransactionType, strLocation, strLocationCode, "Invoice #  Not Found")

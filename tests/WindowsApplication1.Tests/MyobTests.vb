@@ -38,6 +38,23 @@ Public Class MyobTests
         AssertAudited("Purchases/p1.xml", "Customers/c1.txt")
     End Sub
 
+    ' The sales import keeps a ten-character invoice number as nine characters (ReFormatInvoiceNo
+    ' drops one); the payment must go to that invoice.
+    <Fact>
+    Public Sub PaymentOfALongInvoiceNumberClosesItsSale()
+        Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-500001;CustomerCode=1001;OrderNo=;SaleDate=2024-03-15;SaleLocation=Head Office;SaleLocationCode=HO",
+            Elem("Customer", "CoName=Smith Hardware;Name=;Surname="),
+            Elem("InvoiceAmts", "ItemCode=WIDGET-A;ItemDescription=Widget A;SalesSubtotal=100;SalesTotal=110"))))
+        Serve("payments/pay1.xml", Doc(Elem("Payment", "Invoiceno=INV-500001;CustomerCode=1001;CustomerName=Smith Hardware;Date=2024-03-20;Subtotal=100;GST=10;Total=110;Type=EFTPOS;Location=Head Office;LocationCode=HO")))
+
+        Using watcher As New DialogWatcher(), form = Integrate()
+            Assert.Empty(watcher.Texts)
+        End Using
+
+        Assert.Equal({"INV500001|INV500001"}, Query("select TransactionID,InvoiceNumber from Import_Receive_Payments"))
+        Assert.Equal({"INV500001|0|C"}, Query("select InvoiceNumber,OutstandingBalance,InvoiceStatusID from Sales where SaleID > 1"))
+    End Sub
+
     ' A driver error outside MYOB's import errors (here: no import table) keeps what ran, but the
     ' run fails and the file stays to be imported again.
     <Fact>
