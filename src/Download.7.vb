@@ -390,10 +390,14 @@ Partial Public Class Download
 
     ''Log function is used for debugging and writes to C:/Log.txt file 
     Public Sub Log(ByVal log As String)
-        Using textwriter As New System.IO.StreamWriter("C:\log.txt", True)
-            textwriter.WriteLine(Date.Now() & " " & log)
-            textwriter.Close()
-        End Using
+        'A user without rights to create the file in the drive root gets no log; the inserts go on
+        Try
+            Using textwriter As New System.IO.StreamWriter("C:\log.txt", True)
+                textwriter.WriteLine(Date.Now() & " " & log)
+                textwriter.Close()
+            End Using
+        Catch ex As UnauthorizedAccessException
+        End Try
     End Sub
 
     'This is function is specifically made only for the SQL Tool.

@@ -375,10 +375,15 @@ Partial Public Class Download
 
     Public Sub Log(ByVal log As String)
         ' Appends with a timestamp, so the file grows across runs and is never trimmed here.
-        Using sw As StreamWriter = New StreamWriter("C:\log.txt", True)
-            sw.WriteLine(Date.Now & " " & log)
-            sw.Close()
-        End Using
+        ' A user without rights to create the file in the drive root gets no log, and the caller
+        ' (every insert) goes on.
+        Try
+            Using sw As StreamWriter = New StreamWriter("C:\log.txt", True)
+                sw.WriteLine(Date.Now & " " & log)
+                sw.Close()
+            End Using
+        Catch ex As UnauthorizedAccessException
+        End Try
 
     End Sub
 
