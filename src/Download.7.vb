@@ -233,11 +233,11 @@ Partial Public Class Download
                 .Append("'").Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(row("CUSTWEB").ToString())).Append("'") _
                 .Append(",") _
             .Append("'")
-                strName = ValsaVex.Data.CommonUtility.ReplaceQuotes(row("NAME").ToString()) & " " & ValsaVex.Data.CommonUtility.ReplaceQuotes(row("SURNAME").ToString())
+                strName = row("NAME").ToString() & " " & row("SURNAME").ToString()
                 If strName.Length > 24 Then
                     strName = FormatNameString(strName, 24)
                 End If
-                .Append(strName)
+                .Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(strName))
             .Append("'") _
                 .Append(",") _
                 .Append("'").Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(row("TITLE").ToString())).Append("'") _
