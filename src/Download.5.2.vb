@@ -97,8 +97,10 @@ Partial Public Class Download
         If Not emailBCC = "" Then
             myMessage.Bcc.Add(New MailAddress(emailBCC))
         End If
-        ' Every message from this overload is also blind-copied to the BCC setting.
-        myMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        ' Every message from this overload is also blind-copied to the BCC setting, when set.
+        If Not ConfigurationManager.AppSettings("BCC") = "" Then
+            myMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        End If
 
         myMessage.IsBodyHtml = isBodyHtml
 

@@ -222,8 +222,10 @@ Partial Public Class Download
             emailMessage.Bcc.Add(New MailAddress(emailBCC))
         End If
 
-        ' The configured BCC address is always added.
-        emailMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        ' The configured BCC address, when set, is added to every message.
+        If ConfigurationManager.AppSettings("BCC") <> "" Then
+            emailMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        End If
         emailMessage.IsBodyHtml = isBodyHtml
         emailMessage.Subject = emailSubject
 
