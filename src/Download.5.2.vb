@@ -78,13 +78,13 @@ Partial Public Class Download
         myMessage.From = New MailAddress(emailFrom)
 
         Dim st_to() As String
-        ' Recipients may be separated by semicolons. A single address goes through MailAddress
-        ' unchanged.
+        ' Recipients may be separated by semicolons; an empty piece (a trailing or doubled
+        ' semicolon) is skipped. A single address goes through MailAddress unchanged.
         st_to = emailTo.Split(";"c)
         Dim i As Integer
         If st_to.Length > 1 Then
             For i = 0 To st_to.Length - 1
-                myMessage.To.Add(st_to(i).ToString)
+                If st_to(i).Trim() <> "" Then myMessage.To.Add(st_to(i).ToString)
 
             Next
         Else

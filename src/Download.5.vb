@@ -200,12 +200,13 @@ Partial Public Class Download
         Dim smtpEmail As New SmtpClient(ConfigurationManager.AppSettings("ExchangeServer"))
 
         emailMessage.From = New MailAddress(emailFrom)
-        ' Accepts a semicolon-separated recipient list.
+        ' Accepts a semicolon-separated recipient list; an empty piece (a trailing or doubled
+        ' semicolon) is skipped.
         Dim semi() As String = emailTo.Split(";"c)
 
         If (semi.Length > 1) Then
             For rowCount As Integer = 0 To semi.Length - 1
-                emailMessage.To.Add(semi(rowCount).ToString())
+                If semi(rowCount).Trim() <> "" Then emailMessage.To.Add(semi(rowCount).ToString())
 
             Next
         Else
