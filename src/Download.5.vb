@@ -200,12 +200,13 @@ Partial Public Class Download
         Dim smtpEmail As New SmtpClient(ConfigurationManager.AppSettings("ExchangeServer"))
 
         emailMessage.From = New MailAddress(emailFrom)
-        ' Accepts a semicolon-separated recipient list.
+        ' Accepts a semicolon-separated recipient list; an empty piece (a trailing or doubled
+        ' semicolon) is skipped.
         Dim semi() As String = emailTo.Split(";"c)
 
         If (semi.Length > 1) Then
             For rowCount As Integer = 0 To semi.Length - 1
-                emailMessage.To.Add(semi(rowCount).ToString())
+                If semi(rowCount).Trim() <> "" Then emailMessage.To.Add(semi(rowCount).ToString())
 
             Next
         Else
@@ -222,8 +223,10 @@ Partial Public Class Download
             emailMessage.Bcc.Add(New MailAddress(emailBCC))
         End If
 
-        ' The configured BCC address is always added.
-        emailMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        ' The configured BCC address, when set, is added to every message.
+        If ConfigurationManager.AppSettings("BCC") <> "" Then
+            emailMessage.Bcc.Add(New MailAddress(ConfigurationManager.AppSettings("BCC")))
+        End If
         emailMessage.IsBodyHtml = isBodyHtml
         emailMessage.Subject = emailSubject
 

@@ -56,7 +56,6 @@ Partial Public Class Download
                 '2. If the payment amount is zero or NIL type, add to the failed table
                 '3.if an invoice exists, it should only accept payments for invoices with Invoice status Open
                 '4. If the date of payment is before the open of the datafile entered in MYOB, do not accept it.
-                invoiceNumber = ReFormatInvoiceNo(invoiceNumber)
                 If dtSales.Rows.Count <= 0 Then
                     dtCustomerCRPayments.AddNewRow(invoiceNumber, customercode, customername, invDate, subTotal, gst, total, paymentType, warehouse, warehousecode, "Invoice #  Not Found")
 
@@ -234,11 +233,11 @@ Partial Public Class Download
                 .Append("'").Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(row("CUSTWEB").ToString())).Append("'") _
                 .Append(",") _
             .Append("'")
-                strName = ValsaVex.Data.CommonUtility.ReplaceQuotes(row("NAME").ToString()) & " " & ValsaVex.Data.CommonUtility.ReplaceQuotes(row("SURNAME").ToString())
+                strName = row("NAME").ToString() & " " & row("SURNAME").ToString()
                 If strName.Length > 24 Then
                     strName = FormatNameString(strName, 24)
                 End If
-                .Append(strName)
+                .Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(strName))
             .Append("'") _
                 .Append(",") _
                 .Append("'").Append(ValsaVex.Data.CommonUtility.ReplaceQuotes(row("TITLE").ToString())).Append("'") _
@@ -391,10 +390,14 @@ Partial Public Class Download
 
     ''Log function is used for debugging and writes to C:/Log.txt file 
     Public Sub Log(ByVal log As String)
-        Using textwriter As New System.IO.StreamWriter("C:\log.txt", True)
-            textwriter.WriteLine(Date.Now() & " " & log)
-            textwriter.Close()
-        End Using
+        'A user without rights to create the file in the drive root gets no log; the inserts go on
+        Try
+            Using textwriter As New System.IO.StreamWriter("C:\log.txt", True)
+                textwriter.WriteLine(Date.Now() & " " & log)
+                textwriter.Close()
+            End Using
+        Catch ex As UnauthorizedAccessException
+        End Try
     End Sub
 
     'This is function is specifically made only for the SQL Tool.
@@ -508,6 +511,8 @@ Partial Public Class Download
 
 
         Catch ex As Exception
+            'Dispose rolls back the transaction so the connection can begin the next one
+            objODBCTransaction.Dispose()
             Log(ex.Message)
             Throw ex
 
@@ -560,14 +565,16 @@ Partial Public Class Download
             UpdateStatusMessage(strErrorMessage)
             Log(strErrorMessage)
 
+            'A serious error rolls back, any other commits what already ran; both are thrown back
             If CheckADONETError(exOEle) Then
                 objODBCTransaction.Rollback()
-                Throw exOEle
             Else
                 objODBCTransaction.Commit()
             End If
-            Return True
+            Throw exOEle
         Catch ex As Exception
+            'Dispose rolls back a transaction still open and leaves a committed one as it is
+            objODBCTransaction.Dispose()
             Log(ex.Message)
             Throw ex
         End Try

@@ -51,9 +51,6 @@ Partial Public Class Download
                 ' below assumes the customer exists after that.
                 Dim dtCustomer As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + EscapeSql(strCustomerCode) + "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)" & "values ('" + EscapeSql(strCustomerCode) + "','" & EscapeSql(strCustomerName) & "','3','1','1','0','0','GST','Y','P')")
                 Dim dtOriginalSaleDetails As DataTable = SelectMyob(" select SaleID, InvoiceNumber, OutstandingBalance,InvoiceDate, InvoiceStatusID from Sales where InvoiceNumber='" & EscapeSql(strInvoiceNo) & "' and CardRecordId=" + dtCustomer.Rows(0)("CardRecordId").ToString)
-                ' Applied again after the lookup; a value already 8 characters long passes
-                ' unchanged.
-                strInvoiceNo = ReFormatInvoiceNo(strInvoiceNo)
 
                 If dtOriginalSaleDetails.Rows.Count <= 0 Then
                     dtCustomerCRPayments.AddNewRow(strInvoiceNo, strCustomerCode, strCustomerName, strPaymentDate, strSubTotal, strGST, strTOTAL, strTransactionType, strLocation, strLocationCode, "Invoice #  Not Found")
@@ -378,10 +375,15 @@ Partial Public Class Download
 
     Public Sub Log(ByVal log As String)
         ' Appends with a timestamp, so the file grows across runs and is never trimmed here.
-        Using sw As StreamWriter = New StreamWriter("C:\log.txt", True)
-            sw.WriteLine(Date.Now & " " & log)
-            sw.Close()
-        End Using
+        ' A user without rights to create the file in the drive root gets no log, and the caller
+        ' (every insert) goes on.
+        Try
+            Using sw As StreamWriter = New StreamWriter("C:\log.txt", True)
+                sw.WriteLine(Date.Now & " " & log)
+                sw.Close()
+            End Using
+        Catch ex As UnauthorizedAccessException
+        End Try
 
     End Sub
 
@@ -454,6 +456,8 @@ Partial Public Class Download
             Throw oODBCex
 
         Catch ex As Exception
+            ' Disposing rolls the transaction back, so the shared connection can begin the next.
+            objODBCTrans.Dispose()
             Me.Log(ex.Message)
 
             Throw ex
@@ -505,16 +509,14 @@ Partial Public Class Download
             Me.Log(strError)
 
             ' Only a message ending in "Transaction rollback" or a native error from 10000 to
-            ' 19999 rolls back and rethrows. Any other ODBC error commits what already ran and
-            ' reports success, and the remaining statements in the list are not executed.
-            If serious Then
-                Throw oODBCex
-            Else
-                objODBCTrans.Commit()
-                Return True
-            End If
+            ' 19999 rolls back. Any other ODBC error commits what already ran. Either way the
+            ' error is rethrown, and the remaining statements in the list are not executed.
+            If Not serious Then objODBCTrans.Commit()
+            Throw oODBCex
 
         Catch ex As Exception
+            ' Disposing rolls back a transaction still open; a committed one is left as it is.
+            objODBCTrans.Dispose()
             Me.Log(ex.Message)
 
             Throw ex
