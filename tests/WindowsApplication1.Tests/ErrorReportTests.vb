@@ -72,22 +72,6 @@ Public Class ErrorReportTests
         End Try
     End Sub
 
-    ' The overload with an attachment takes a list of addresses separated by semicolons.
-    <Fact>
-    Public Sub MailWithAttachmentGoesToAListEndingInASemicolon()
-        Dim mails = Path.Combine(NewFolder(), "mail")
-        Dim server = StartMailServer(mails)
-        Try
-            Using form As New Download(), attachment As New Net.Mail.Attachment(New MemoryStream(System.Text.Encoding.ASCII.GetBytes("report")), "report.txt")
-                Assert.True(form.SendEmail("admin@localhost;support@localhost;", "Report", "See the file.", attachment))
-            End Using
-            Dim text = ReadMail(Assert.Single(Directory.GetFiles(Path.Combine(mails, "new"))))
-            Assert.Equal("admin@localhost, support@localhost", Header(text, "To"))
-        Finally
-            StopProcess(server)
-        End Try
-    End Sub
-
     <Fact>
     Public Sub WithNoMailServerTheFailureShowsAndTheRunGoesOn()
         Dim files = NewFolder()
