@@ -224,7 +224,7 @@ Partial Public Class Download
                         Else
                             strsql.Append("1','")
                         End If
-                        If rsterms.Rows(0).Item("BalanceDueDays").ToString = "" And (rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                        If rsterms.Rows(0).Item("BalanceDueDays").ToString <> "" And (rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                             If rsterms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                 strsql.Append("28")
                             ElseIf rsterms.Rows(0).Item("BalanceDueDays").ToString = "" Then
@@ -457,7 +457,7 @@ Partial Public Class Download
                     Else
                         stItems.Append("1','")
                     End If
-                    If rsterms.Rows(0).Item("BalanceDueDays").ToString = "" And (rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                    If rsterms.Rows(0).Item("BalanceDueDays").ToString <> "" And (rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or rsterms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                         If rsterms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                             stItems.Append("28")
                         ElseIf rsterms.Rows(0).Item("BalanceDueDays").ToString = "" Then

@@ -298,7 +298,7 @@ Partial Public Class Download
                                     .Append("1")
                                     .Append("','")
                                 End If
-                                If retTerms.Rows(0).Item("BalanceDueDays").ToString = "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                                If retTerms.Rows(0).Item("BalanceDueDays").ToString <> "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                                     If retTerms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                         .Append("28")
                                     ElseIf retTerms.Rows(0).Item("BalanceDueDays").ToString = "" Then
@@ -427,7 +427,7 @@ Partial Public Class Download
                                     .Append("1")
                                     .Append("','")
                                 End If
-                                If retTerms.Rows(0).Item("BalanceDueDays").ToString = "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                                If retTerms.Rows(0).Item("BalanceDueDays").ToString <> "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                                     If retTerms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                         .Append("28")
                                     ElseIf retTerms.Rows(0).Item("BalanceDueDays").ToString = "" Then
@@ -553,7 +553,7 @@ Partial Public Class Download
                                     .Append("1")
                                     .Append("','")
                                 End If
-                                If retTerms.Rows(0).Item("BalanceDueDays").ToString = "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                                If retTerms.Rows(0).Item("BalanceDueDays").ToString <> "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                                     If retTerms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                         .Append("28")
                                     ElseIf retTerms.Rows(0).Item("BalanceDueDays").ToString = "" Then
@@ -679,7 +679,7 @@ Partial Public Class Download
                                     .Append("1")
                                     .Append("','")
                                 End If
-                                If retTerms.Rows(0).Item("BalanceDueDays").ToString = "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                                If retTerms.Rows(0).Item("BalanceDueDays").ToString <> "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                                     If retTerms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                         .Append("28")
                                     ElseIf retTerms.Rows(0).Item("BalanceDueDays").ToString = "" Then
@@ -807,7 +807,7 @@ Partial Public Class Download
                                     .Append("1")
                                     .Append("','")
                                 End If
-                                If retTerms.Rows(0).Item("BalanceDueDays").ToString = "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
+                                If retTerms.Rows(0).Item("BalanceDueDays").ToString <> "" And (retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "3" Or retTerms.Rows(0).Item("IMPORTPAYMENTISDUE").ToString = "5") Then
                                     If retTerms.Rows(0).Item("BalanceDueDays").ToString = "EOM" Then
                                         .Append("28")
                                     ElseIf retTerms.Rows(0).Item("BalanceDueDays").ToString = "" Then

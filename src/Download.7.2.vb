@@ -277,7 +277,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -457,7 +457,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -637,7 +637,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -821,7 +821,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -1006,7 +1006,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else

@@ -202,7 +202,7 @@ Partial Public Class Download
                         End If
 
 
-                        If (termsdt.Rows(0)("BalanceDueDays").ToString() = "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
+                        If (termsdt.Rows(0)("BalanceDueDays").ToString() <> "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
                             If termsdt.Rows(0)("BalanceDueDays").ToString() = "EOM" Then
                                 builder.Append("28")
                             ElseIf termsdt.Rows(0)("BalanceDueDays").ToString() = "" Then
@@ -451,7 +451,7 @@ Partial Public Class Download
                         End If
 
 
-                        If (termsdt.Rows(0)("BalanceDueDays").ToString() = "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
+                        If (termsdt.Rows(0)("BalanceDueDays").ToString() <> "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
                             If termsdt.Rows(0)("BalanceDueDays").ToString() = "EOM" Then
                                 builder.Append("28")
                             ElseIf termsdt.Rows(0)("BalanceDueDays").ToString() = "" Then

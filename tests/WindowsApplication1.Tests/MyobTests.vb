@@ -67,6 +67,25 @@ Public Class MyobTests
     End Sub
 
     <Fact>
+    Public Sub SalesKeepTheBalanceDueDayOfTheirTerms()
+        Query("update Terms set ImportPaymentIsDue=3, BalanceDueDays=15 where TermsID=1")
+        Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-5001;CustomerCode=1001;OrderNo=;SaleDate=2024-03-15;SaleLocation=Head Office;SaleLocationCode=HO",
+            Elem("Customer", "CoName=Smith Hardware;Name=;Surname="),
+            Elem("InvoiceAmts", "ItemCode=WIDGET-A;ItemDescription=Widget A;SalesSubtotal=100;SalesTotal=110"))))
+        Serve("sales/SALES_CASH_1.xml", Doc(Elem("Invoice", "Invoiceno=777;CustomerCode=0;OrderNo=;SaleDate=2024-03-16;SaleLocation=Head Office;SaleLocationCode=HO",
+            Elem("Customer", "CoName=;Name=;Surname="),
+            Elem("InvoiceAmts", "ItemCode=GADGET-1;ItemDescription=Gadget;SalesSubtotal=30;SalesTotal=33"))))
+        Serve("sales/SALES_CARRIER_1.xml", Doc(Elem("Invoice", "Invoiceno=C-1;CustomerCode=CARR1;SaleDate=2024-03-17;SaleLocation=Head Office;SaleLocationCode=HO",
+            Elem("CommissionAmts", "ItemCode=COMMISSION;ItemDescription=Commission;SalesSubtotal=20;SalesTotal=22"))))
+
+        Using watcher As New DialogWatcher(), form = Integrate()
+            Assert.Empty(watcher.Texts)
+        End Using
+
+        Assert.Equal({"00000777|15", "00000C-1|15", "INV-5001|15"}, Query("select InvoiceNumber,BalanceDueDays from Import_Item_Sales order by InvoiceNumber"))
+    End Sub
+
+    <Fact>
     Public Sub MissingItemStopsTheFileWithItsMessage()
         Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-5001;CustomerCode=1001;OrderNo=;SaleDate=2024-03-15;SaleLocation=Head Office;SaleLocationCode=HO",
             Elem("Customer", "CoName=Smith Hardware;Name=;Surname="),
