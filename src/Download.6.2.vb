@@ -280,9 +280,9 @@ Partial Public Class Download
         Try
             Dim xmlDoc As New XmlDocument()
             xmlDoc.Load(filename)
-            ' Unlike the account-sale import, a file with no invoices here returns True without
-            ' being moved.
+            ' As in the account-sale import, a file with no invoices is still filed away as done.
             If xmlDoc.SelectNodes("/valsavex/Invoice").Count() = 0 Then
+                MoveFile(filename)
                 Return True
             End If
             Dim xmlNodeList As XmlNodeList
@@ -326,12 +326,8 @@ Partial Public Class Download
 
                 Dim blnFirst As Boolean = True
                 Dim invoiceno As String = xmlnodeInvoice.SelectSingleNode("Invoiceno").InnerText
-                ' An invoice numbered 10101 files the export away and reports success at once.
-                ' Earlier invoices in the file are not inserted and later ones are not read.
-                If invoiceno = "10101" Then
-                    MoveFile(filename)
-                    Return (True)
-                End If
+                ' An invoice numbered 10101 is left out; the other invoices in the file go on.
+                If invoiceno = "10101" Then Continue For
                 invoiceno = ReFormatInvoiceNo(invoiceno)
 
                 Dim Cardid As String = xmlnodeInvoice.SelectSingleNode("CustomerCode").InnerText

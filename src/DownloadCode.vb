@@ -261,6 +261,7 @@ Partial Public Class Download
             doc.Load(filename)
             'REM Reading of the data
             If doc.SelectNodes("/valsavex/Invoice").Count = 0 Then
+                MoveFile(filename)
                 Return True
             End If
             Dim myxml As XmlNodeList = doc.SelectNodes("/valsavex/Invoice")
@@ -301,8 +302,7 @@ Partial Public Class Download
 
                     Invno = node.SelectSingleNode("Invoiceno").InnerText
                     If Invno = "10101" Then
-                        MoveFile(filename)
-                        Return True
+                        Continue For
                     End If
                     Invno = ReFormatInvoiceNo(Invno)
                     code = node.SelectSingleNode("CustomerCode").InnerText

@@ -86,6 +86,23 @@ Public Class MyobTests
     End Sub
 
     <Fact>
+    Public Sub CashSaleNumbered10101IsLeftOutAndTheOthersLand()
+        Dim customer = Elem("Customer", "CoName=;Name=;Surname=")
+        Dim line = Elem("InvoiceAmts", "ItemCode=GADGET-1;ItemDescription=Gadget;SalesSubtotal=30;SalesTotal=33")
+        Serve("sales/SALES_CASH_1.xml", Doc(
+            Elem("Invoice", "Invoiceno=777;CustomerCode=0;OrderNo=;SaleDate=2024-03-16;SaleLocation=Head Office;SaleLocationCode=HO", customer, line),
+            Elem("Invoice", "Invoiceno=10101;CustomerCode=0;OrderNo=;SaleDate=2024-03-16;SaleLocation=Head Office;SaleLocationCode=HO", customer, line),
+            Elem("Invoice", "Invoiceno=778;CustomerCode=0;OrderNo=;SaleDate=2024-03-16;SaleLocation=Head Office;SaleLocationCode=HO", customer, line)))
+
+        Using watcher As New DialogWatcher(), form = Integrate()
+            Assert.Empty(watcher.Texts)
+        End Using
+
+        Assert.Equal({"00000777", "00000778"}, Query("select InvoiceNumber from Import_Item_Sales order by InvoiceNumber"))
+        AssertAudited("Sales/SALES_CASH_1.xml")
+    End Sub
+
+    <Fact>
     Public Sub MissingItemStopsTheFileWithItsMessage()
         Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-5001;CustomerCode=1001;OrderNo=;SaleDate=2024-03-15;SaleLocation=Head Office;SaleLocationCode=HO",
             Elem("Customer", "CoName=Smith Hardware;Name=;Surname="),
