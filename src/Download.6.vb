@@ -78,6 +78,7 @@ Partial Public Class Download
                     ' Turning "&  " into "& " lets a code exported with two spaces after an
                     ' ampersand match the stored item number.
                     RebateItemCode = salesnode.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
+                    If RebateItemCode = "" Then RebateItemCode = paramMiscStock
                     If salesnode.SelectNodes("ItemCode").Count > 0 Then
                         RebateItemCode = salesnode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
@@ -165,10 +166,11 @@ Partial Public Class Download
                         salesRebateTotal = salesnode.SelectSingleNode("RebateAmts/SalesSubtotal").InnerText
                         totalSale = salesnode.SelectSingleNode("RebateAmts/SalesTotal").InnerText
 
-                        ' A section produces a row only when its SalesSubtotal is above zero. The
-                        ' value is still XML text, so this late-bound comparison converts it to a
-                        ' number, and empty or non-numeric text throws here.
-                        If salesRebateTotal > 0 Then
+                        ' A section produces a row only when its SalesSubtotal is not zero (below
+                        ' zero it is a credit line). The value is still XML text, so this
+                        ' late-bound comparison converts it to a number, and empty or non-numeric
+                        ' text throws here.
+                        If salesRebateTotal <> 0 Then
                             If FirstItemFlag Then
                                 ' The first row of an invoice writes the column list and opens
                                 ' VALUES. Each later row only adds a comma before its own
@@ -199,7 +201,7 @@ Partial Public Class Download
                             .Append("','")
                             ' An empty rebate item code is written as paramMiscStock.
                             itemnumber = salesnode.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            Dim xRebate As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
+                            Dim xRebate As DataTable = SelectMyob("select * from Items where ItemNumber='" & paramMiscStock.Replace("'", "''") & "'")
                             If itemnumber <> "" Then
                                 xRebate = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
                                 If xRebate.Rows.Count = 0 Then
@@ -336,7 +338,7 @@ Partial Public Class Download
                         salesCommissionTotal = salesnode.SelectSingleNode("CommissionAmts/SalesSubtotal").InnerText
                         totalSale = salesnode.SelectSingleNode("CommissionAmts/SalesTotal").InnerText
 
-                        If salesCommissionTotal > 0 Then
+                        If salesCommissionTotal <> 0 Then
                             If FirstItemFlag Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -462,7 +464,7 @@ Partial Public Class Download
                         salesTotal = salesnode.SelectSingleNode("AddDedAmts/SalesSubtotal").InnerText
                         totalSale = salesnode.SelectSingleNode("AddDedAmts/SalesTotal").InnerText
 
-                        If salesTotal > 0 Then
+                        If salesTotal <> 0 Then
                             If FirstItemFlag Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -586,7 +588,7 @@ Partial Public Class Download
                         salesTotal = salesnode.SelectSingleNode("BonusAmts/SalesSubtotal").InnerText
                         totalSale = salesnode.SelectSingleNode("BonusAmts/SalesTotal").InnerText
 
-                        If salesTotal > 0 Then
+                        If salesTotal <> 0 Then
                             If FirstItemFlag Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -708,8 +710,7 @@ Partial Public Class Download
                         End If
                     End If
                     ' The fallback row applies only when none of the four sections exists at all.
-                    ' A section that is present but has a subtotal of zero or less still
-                    ' suppresses it.
+                    ' A section that is present but has a subtotal of zero still suppresses it.
                     If salesnode.SelectNodes("RebateAmts").Count = 0 And salesnode.SelectNodes("CommissionAmts").Count = 0 And salesnode.SelectNodes("AddDedAmts").Count = 0 And salesnode.SelectNodes("BonusAmts").Count = 0 Then
                         ' Both prices come from TotalSale, so the ex-tax and inc-tax values match
                         ' and GSTAmount is 0. Example: TotalSale 50 gives ExTaxPrice 50,

@@ -42,6 +42,7 @@ Partial Public Class Download
 
                     If Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText IsNot Nothing Then
                         ItemCode = Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
+                        If ItemCode = "" Then ItemCode = paramMiscStock
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
@@ -127,7 +128,7 @@ Partial Public Class Download
                         Dim RebateTaxEx As Object = Invoices.SelectSingleNode("RebateAmts/SalesSubtotal").InnerText
                         Dim RebateTaxIn As Object = Invoices.SelectSingleNode("RebateAmts/SalesTotal").InnerText
 
-                        If RebateTaxEx > 0 Then
+                        If RebateTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -157,7 +158,7 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + paramMiscStock + "'")
                             If ItemCode <> "" Then
                                 dtMyob = SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
                                 If dtMyob.Rows.Count = 0 Then
@@ -319,7 +320,7 @@ Partial Public Class Download
                         Dim CommssioinTaxEx As Object = Invoices.SelectSingleNode("CommissionAmts/SalesSubtotal").InnerText
                         Dim CommissionTaxIn As Object = Invoices.SelectSingleNode("CommissionAmts/SalesTotal").InnerText
 
-                        If CommssioinTaxEx > 0 Then
+                        If CommssioinTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -501,7 +502,7 @@ Partial Public Class Download
                         Dim SidelineTaxEx As Object = Invoices.SelectSingleNode("AddDedAmts/SalesSubtotal").InnerText
                         Dim SidelineTaxIn As Object = Invoices.SelectSingleNode("AddDedAmts/SalesTotal").InnerText
 
-                        If SidelineTaxEx > 0 Then
+                        If SidelineTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -680,7 +681,7 @@ Partial Public Class Download
                         Dim BonusTaxEx As Object = Invoices.SelectSingleNode("BonusAmts/SalesSubtotal").InnerText
                         Dim BonusTaxIn As Object = Invoices.SelectSingleNode("BonusAmts/SalesTotal").InnerText
 
-                        If BonusTaxEx > 0 Then
+                        If BonusTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")

@@ -103,6 +103,22 @@ Public Class MyobTests
     End Sub
 
     <Fact>
+    Public Sub CarrierRebatesWithoutItemCodeOrBelowZeroLand()
+        Serve("sales/SALES_CARRIER_1.xml", Doc(
+            Elem("Invoice", "Invoiceno=C-1;CustomerCode=CARR1;SaleDate=2024-03-17;SaleLocation=Head Office;SaleLocationCode=HO",
+                 Elem("RebateAmts", "ItemCode=;ItemDescription=Rebate;SalesSubtotal=10;SalesTotal=11")),
+            Elem("Invoice", "Invoiceno=C-2;CustomerCode=CARR1;SaleDate=2024-03-17;SaleLocation=Head Office;SaleLocationCode=HO",
+                 Elem("RebateAmts", "ItemCode=REBATE;ItemDescription=Rebate back;SalesSubtotal=-10;SalesTotal=-11"))))
+
+        Using watcher As New DialogWatcher(), form = Integrate()
+            Assert.Empty(watcher.Texts)
+        End Using
+
+        Assert.Equal({"00000C-1|MISC|1|11", "00000C-2|REBATE|-1|-11"}, Query("select InvoiceNumber,ItemNumber,Quantity,IncTaxTotal from Import_Item_Sales order by InvoiceNumber"))
+        AssertAudited("Sales/SALES_CARRIER_1.xml")
+    End Sub
+
+    <Fact>
     Public Sub MissingItemStopsTheFileWithItsMessage()
         Serve("sales/s1.xml", Doc(Elem("Invoice", "Invoiceno=INV-5001;CustomerCode=1001;OrderNo=;SaleDate=2024-03-15;SaleLocation=Head Office;SaleLocationCode=HO",
             Elem("Customer", "CoName=Smith Hardware;Name=;Surname="),
