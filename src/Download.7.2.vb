@@ -46,7 +46,7 @@ Partial Public Class Download
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -63,7 +63,7 @@ Partial Public Class Download
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -79,7 +79,7 @@ Partial Public Class Download
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -113,8 +113,8 @@ Partial Public Class Download
                     If customercardID.Length > 15 Then
                         Throw New System.Exception(String.Format("CartID -'{0}' exceed the maximum (15) characters", customercardID))
                     End If
-                    CustomerCardDetail = Me.InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + customercardID + "'", _
-                        "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" + customercardID + "','" + customercardID + "','3','1','1','0','0','GST','Y','P')")
+                    CustomerCardDetail = Me.InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + customercardID.Replace("'", "''") + "'", _
+                        "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" + customercardID.Replace("'", "''") + "','" + customercardID.Replace("'", "''") + "','3','1','1','0','0','GST','Y','P')")
 
 
                     If CustomerCardDetail.Rows(0)("TermsId").ToString = "" Then
@@ -141,11 +141,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -158,13 +158,13 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + paramMiscStock + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + paramMiscStock.Replace("'", "''") + "'")
                             If ItemCode <> "" Then
-                                dtMyob = SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                                dtMyob = SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                                 If dtMyob.Rows.Count = 0 Then
                                     Throw New InformationException(" " + ItemCode + "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                                 End If
-                                .Append(ItemCode)
+                                .Append(CStr(ItemCode).Replace("'", "''"))
                             Else
                                 If dtMyob.Rows.Count = 0 Then
                                     Throw New InformationException(paramMiscStock + " Item not found in MYOB Items List, Please enter the item in to Myob.")
@@ -182,7 +182,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("RebateAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("RebateAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
 
                             'taxcode
@@ -218,7 +218,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -226,7 +226,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -295,7 +295,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -332,11 +332,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -349,11 +349,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("CommissionAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -364,7 +364,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("CommissionAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("CommissionAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
                             Dim TaxCode As Object
                             TaxCode = GetTaxCode(dtMyob.Rows(0)("SellTaxCodeID").ToString)
@@ -396,7 +396,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -404,7 +404,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -475,7 +475,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -514,11 +514,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -531,11 +531,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("AddDedAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ", "")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -546,7 +546,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("AddDedAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("AddDedAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
                             Dim TaxCode As Object
                             TaxCode = GetTaxCode(dtMyob.Rows(0)("SellTaxCodeID").ToString)
@@ -578,7 +578,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -586,7 +586,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -655,7 +655,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -693,11 +693,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -710,12 +710,12 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("BonusAmts/ItemCode").InnerText
-                            dtMyob = SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
 
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB. Please create it within MYOB ", "")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -726,7 +726,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("BonusAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("BonusAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
 
                             'taxcode
@@ -762,7 +762,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -770,7 +770,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -839,7 +839,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -879,11 +879,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -896,11 +896,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = paramMiscStock
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -946,7 +946,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -954,7 +954,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -1024,7 +1024,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
