@@ -391,6 +391,7 @@ Partial Public Class Download
                         End If
                         stItems.Append(QuoteSqlText(itemnumber))
                     Else
+                        rs2 = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
                         If rs2.Rows.Count = 0 Then
                             Throw New InformationException(Me.paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
