@@ -42,10 +42,11 @@ Partial Public Class Download
 
                     If Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText IsNot Nothing Then
                         ItemCode = Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
+                        If ItemCode = "" Then ItemCode = paramMiscStock
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -62,7 +63,7 @@ Partial Public Class Download
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -78,7 +79,7 @@ Partial Public Class Download
                         If Invoices.SelectNodes("ItemCode").Count > 0 Then
                             ItemCode = Invoices.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
-                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + ItemCode + "'")
+                        dtMyob = Me.SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" + CStr(ItemCode).Replace("'", "''") + "'")
                         If dtMyob.Rows.Count = 0 Then
                             If arrItemCodeErr.Contains(ItemCode) = False Then
                                 arrItemCodeErr.Add(ItemCode)
@@ -112,8 +113,8 @@ Partial Public Class Download
                     If customercardID.Length > 15 Then
                         Throw New System.Exception(String.Format("CartID -'{0}' exceed the maximum (15) characters", customercardID))
                     End If
-                    CustomerCardDetail = Me.InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + customercardID + "'", _
-                        "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" + customercardID + "','" + customercardID + "','3','1','1','0','0','GST','Y','P')")
+                    CustomerCardDetail = Me.InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" + customercardID.Replace("'", "''") + "'", _
+                        "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" + customercardID.Replace("'", "''") + "','" + customercardID.Replace("'", "''") + "','3','1','1','0','0','GST','Y','P')")
 
 
                     If CustomerCardDetail.Rows(0)("TermsId").ToString = "" Then
@@ -127,7 +128,7 @@ Partial Public Class Download
                         Dim RebateTaxEx As Object = Invoices.SelectSingleNode("RebateAmts/SalesSubtotal").InnerText
                         Dim RebateTaxIn As Object = Invoices.SelectSingleNode("RebateAmts/SalesTotal").InnerText
 
-                        If RebateTaxEx > 0 Then
+                        If RebateTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -140,11 +141,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -157,13 +158,13 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("RebateAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + paramMiscStock.Replace("'", "''") + "'")
                             If ItemCode <> "" Then
-                                dtMyob = SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                                dtMyob = SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                                 If dtMyob.Rows.Count = 0 Then
                                     Throw New InformationException(" " + ItemCode + "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                                 End If
-                                .Append(ItemCode)
+                                .Append(CStr(ItemCode).Replace("'", "''"))
                             Else
                                 If dtMyob.Rows.Count = 0 Then
                                     Throw New InformationException(paramMiscStock + " Item not found in MYOB Items List, Please enter the item in to Myob.")
@@ -181,7 +182,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("RebateAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("RebateAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
 
                             'taxcode
@@ -217,7 +218,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -225,7 +226,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -277,7 +278,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -294,7 +295,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -319,7 +320,7 @@ Partial Public Class Download
                         Dim CommssioinTaxEx As Object = Invoices.SelectSingleNode("CommissionAmts/SalesSubtotal").InnerText
                         Dim CommissionTaxIn As Object = Invoices.SelectSingleNode("CommissionAmts/SalesTotal").InnerText
 
-                        If CommssioinTaxEx > 0 Then
+                        If CommssioinTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -331,11 +332,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -348,11 +349,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("CommissionAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -363,7 +364,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("CommissionAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("CommissionAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
                             Dim TaxCode As Object
                             TaxCode = GetTaxCode(dtMyob.Rows(0)("SellTaxCodeID").ToString)
@@ -395,7 +396,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -403,7 +404,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -457,7 +458,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -474,7 +475,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -501,7 +502,7 @@ Partial Public Class Download
                         Dim SidelineTaxEx As Object = Invoices.SelectSingleNode("AddDedAmts/SalesSubtotal").InnerText
                         Dim SidelineTaxIn As Object = Invoices.SelectSingleNode("AddDedAmts/SalesTotal").InnerText
 
-                        If SidelineTaxEx > 0 Then
+                        If SidelineTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -513,11 +514,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -530,11 +531,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("AddDedAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ", "")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -545,7 +546,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("AddDedAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("AddDedAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
                             Dim TaxCode As Object
                             TaxCode = GetTaxCode(dtMyob.Rows(0)("SellTaxCodeID").ToString)
@@ -577,7 +578,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -585,7 +586,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -637,7 +638,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -654,7 +655,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -680,7 +681,7 @@ Partial Public Class Download
                         Dim BonusTaxEx As Object = Invoices.SelectSingleNode("BonusAmts/SalesSubtotal").InnerText
                         Dim BonusTaxIn As Object = Invoices.SelectSingleNode("BonusAmts/SalesTotal").InnerText
 
-                        If BonusTaxEx > 0 Then
+                        If BonusTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -692,11 +693,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -709,12 +710,12 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = Invoices.SelectSingleNode("BonusAmts/ItemCode").InnerText
-                            dtMyob = SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
 
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB. Please create it within MYOB ", "")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -725,7 +726,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'Description
-                            .Append(Invoices.SelectSingleNode("BonusAmts/ItemDescription").InnerText)
+                            .Append(Invoices.SelectSingleNode("BonusAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
 
                             'taxcode
@@ -761,7 +762,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -769,7 +770,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -821,7 +822,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -838,7 +839,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT
@@ -878,11 +879,11 @@ Partial Public Class Download
                             .Append("('")
 
                             'CoLastName
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'InvoiceNumber
-                            .Append(invoiceno)
+                            .Append(invoiceno.Replace("'", "''"))
                             .Append("','")
 
                             'SaleDate
@@ -895,11 +896,11 @@ Partial Public Class Download
 
                             'ItemNumber
                             ItemCode = paramMiscStock
-                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + ItemCode + "'")
+                            dtMyob = Me.SelectMyob("select * from Items where ItemNumber='" + CStr(ItemCode).Replace("'", "''") + "'")
                             If dtMyob.Rows.Count = 0 Then
                                 Throw New InformationException(ItemCode + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
-                            .Append(ItemCode)
+                            .Append(CStr(ItemCode).Replace("'", "''"))
                             .Append("','")
 
                             'QtySold
@@ -945,7 +946,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'memo
-                            .Append("Carrier " + customercardID)
+                            .Append("Carrier " + customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'GSTAMount
@@ -953,7 +954,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'CardID
-                            .Append(customercardID)
+                            .Append(customercardID.Replace("'", "''"))
                             .Append("','")
 
                             'Freight tax code
@@ -1006,7 +1007,7 @@ Partial Public Class Download
 
 
                             'BalanceDueDays 
-                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString = "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
+                            If (dtMyob2.Rows(0)("BalanceDueDays").ToString <> "") And ((dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "3") Or (dtMyob2.Rows(0)("IMPORTPAYMENTISDUE").ToString = "5")) Then
                                 If dtMyob2.Rows(0)("BalanceDueDays").ToString = "EOM" Then
                                     .Append("28")
                                 Else
@@ -1023,7 +1024,7 @@ Partial Public Class Download
 
                             InsertJob(LocationCodeValsaVex, LocationName)
 
-                            .Append(LocationCodeValsaVex)
+                            .Append(LocationCodeValsaVex.Replace("'", "''"))
                             .Append("','")
 
                             'FreightnonGSTLCT

@@ -202,7 +202,7 @@ Partial Public Class Download
                         End If
 
 
-                        If (termsdt.Rows(0)("BalanceDueDays").ToString() = "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
+                        If (termsdt.Rows(0)("BalanceDueDays").ToString() <> "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
                             If termsdt.Rows(0)("BalanceDueDays").ToString() = "EOM" Then
                                 builder.Append("28")
                             ElseIf termsdt.Rows(0)("BalanceDueDays").ToString() = "" Then
@@ -261,6 +261,7 @@ Partial Public Class Download
             doc.Load(filename)
             'REM Reading of the data
             If doc.SelectNodes("/valsavex/Invoice").Count = 0 Then
+                MoveFile(filename)
                 Return True
             End If
             Dim myxml As XmlNodeList = doc.SelectNodes("/valsavex/Invoice")
@@ -301,8 +302,7 @@ Partial Public Class Download
 
                     Invno = node.SelectSingleNode("Invoiceno").InnerText
                     If Invno = "10101" Then
-                        MoveFile(filename)
-                        Return True
+                        Continue For
                     End If
                     Invno = ReFormatInvoiceNo(Invno)
                     code = node.SelectSingleNode("CustomerCode").InnerText
@@ -451,7 +451,7 @@ Partial Public Class Download
                         End If
 
 
-                        If (termsdt.Rows(0)("BalanceDueDays").ToString() = "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
+                        If (termsdt.Rows(0)("BalanceDueDays").ToString() <> "") And (termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "3" Or termsdt.Rows(0)("IMPORTPAYMENTISDUE").ToString() = "5") Then
                             If termsdt.Rows(0)("BalanceDueDays").ToString() = "EOM" Then
                                 builder.Append("28")
                             ElseIf termsdt.Rows(0)("BalanceDueDays").ToString() = "" Then
