@@ -58,19 +58,19 @@ Namespace QuickBooksAPI
             If Not _item Is Nothing Then
                 Select Case _item.ortype
                     Case ENORItemRet.orirItemInventoryRet
-                        If Not _item Is Nothing AndAlso Not _item.ItemInventoryRet Is Nothing Then
+                        If Not _item Is Nothing AndAlso Not _item.ItemInventoryRet Is Nothing AndAlso Not _item.ItemInventoryRet.SalesTaxCodeRef Is Nothing Then
                             taxCode = _item.ItemInventoryRet.SalesTaxCodeRef.FullName.GetValue
                         End If
                     Case ENORItemRet.orirItemNonInventoryRet
-                        If Not _item Is Nothing AndAlso Not _item.ItemNonInventoryRet Is Nothing Then
+                        If Not _item Is Nothing AndAlso Not _item.ItemNonInventoryRet Is Nothing AndAlso Not _item.ItemNonInventoryRet.SalesTaxCodeRef Is Nothing Then
                             taxCode = _item.ItemNonInventoryRet.SalesTaxCodeRef.FullName.GetValue
                         End If
                     Case ENORItemRet.orirItemServiceRet
-                        If Not _item Is Nothing AndAlso Not _item.ItemServiceRet Is Nothing Then
+                        If Not _item Is Nothing AndAlso Not _item.ItemServiceRet Is Nothing AndAlso Not _item.ItemServiceRet.SalesTaxCodeRef Is Nothing Then
                             taxCode = _item.ItemServiceRet.SalesTaxCodeRef.FullName.GetValue
                         End If
                     Case ENORItemRet.orirItemOtherChargeRet
-                        If Not _item Is Nothing AndAlso Not _item.ItemOtherChargeRet Is Nothing Then
+                        If Not _item Is Nothing AndAlso Not _item.ItemOtherChargeRet Is Nothing AndAlso Not _item.ItemOtherChargeRet.SalesTaxCodeRef Is Nothing Then
                             taxCode = _item.ItemOtherChargeRet.SalesTaxCodeRef.FullName.GetValue
                         End If
                     Case Else

@@ -75,19 +75,19 @@ Public Class Items
         If Not qbItem Is Nothing Then
             Select Case qbItem.ortype
                 Case ENORItemRet.orirItemInventoryRet
-                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemInventoryRet Is Nothing Then
+                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemInventoryRet Is Nothing AndAlso Not qbItem.ItemInventoryRet.SalesTaxCodeRef Is Nothing Then
                         itemsTaxCode = qbItem.ItemInventoryRet.SalesTaxCodeRef.FullName.GetValue()
                     End If
                 Case ENORItemRet.orirItemNonInventoryRet
-                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemNonInventoryRet Is Nothing Then
+                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemNonInventoryRet Is Nothing AndAlso Not qbItem.ItemNonInventoryRet.SalesTaxCodeRef Is Nothing Then
                         itemsTaxCode = qbItem.ItemNonInventoryRet.SalesTaxCodeRef.FullName.GetValue()
                     End If
                 Case ENORItemRet.orirItemServiceRet
-                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemServiceRet Is Nothing Then
+                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemServiceRet Is Nothing AndAlso Not qbItem.ItemServiceRet.SalesTaxCodeRef Is Nothing Then
                         itemsTaxCode = qbItem.ItemServiceRet.SalesTaxCodeRef.FullName.GetValue()
                     End If
                 Case ENORItemRet.orirItemOtherChargeRet
-                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemOtherChargeRet Is Nothing Then
+                    If Not qbItem Is Nothing AndAlso Not qbItem.ItemOtherChargeRet Is Nothing AndAlso Not qbItem.ItemOtherChargeRet.SalesTaxCodeRef Is Nothing Then
                         itemsTaxCode = qbItem.ItemOtherChargeRet.SalesTaxCodeRef.FullName.GetValue()
                     End If
                 Case Else

@@ -320,7 +320,7 @@ Public Class Company
     Private Function ItemToRet(item As Rec) As ORItemRet
         Dim name As New QBStringType
         name.SetValue(item("Name"))
-        Dim salesTax = TaxCodeRef(item("SalesTaxCode"))
+        Dim salesTax = If(item("SalesTaxCode") = "", Nothing, TaxCodeRef(item("SalesTaxCode")))
         Select Case item("ItemType")
             Case "Inventory"
                 Dim purchaseTax = If(item("PurchaseTaxCode") = "", Nothing, TaxCodeRef(item("PurchaseTaxCode")))

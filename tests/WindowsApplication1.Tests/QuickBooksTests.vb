@@ -56,6 +56,19 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub SalesOfAnItemWithoutASalesTaxCodePostTheLineWithoutOne()
+        Dim folder = NewRun()
+        Seed(folder, "<Item Name='FREIGHT' ItemType='Service' />")
+        Put(folder, "Sales", "SALES_CARRIER_1.xml",
+            "<Invoice><Invoiceno>INV-1</Invoiceno><SaleDate>2024-03-15</SaleDate><SaleLocation>Head Office</SaleLocation>" &
+            "<Customer><CustomerCode>1001</CustomerCode><CoName>Smith Hardware</CoName></Customer>" & SaleLine("InvoiceAmts", "FREIGHT", "40", "4") & "</Invoice>")
+        Using form As New Download()
+            Assert.Null(Integrate(form))
+        End Using
+        Assert.Equal("FREIGHT  40.00", Lines(Company(folder).SelectSingleNode("/QBCompany/Invoice[@RefNumber='INV-1']"), "@Item", "@SalesTaxCode", "@Amount"))
+    End Sub
+
+    <Fact>
     Public Sub PaymentsApplyRefundAndCreditAndTheUnappliedOnesMakeTheReport()
         Dim folder = NewRun()
         Seed(folder, "<Customer Name='Smith Hardware (1001)' /><Invoice TxnID='T-1' RefNumber='INV-1' Customer='Smith Hardware (1001)' Total='90.00' BalanceRemaining='90.00' />" &
