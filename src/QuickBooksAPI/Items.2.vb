@@ -128,7 +128,7 @@ Namespace QuickBooksAPI
                         End If
                     Case Else
                         If Not _item Is Nothing AndAlso Not _item.ItemSalesTaxRet Is Nothing Then
-                            taxCodeRef = CType(_item.ItemSalesTaxRet, IQBBaseRef)
+                            taxCodeRef = TryCast(_item.ItemSalesTaxRet, IQBBaseRef)
                         End If
                 End Select
 

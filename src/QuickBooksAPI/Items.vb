@@ -117,7 +117,8 @@ Public Class Items
     End Function
 
     ''' <summary>
-    ''' Uses the same branches as GetItemsTaxCode but returns the reference instead of its name.
+    ''' Uses the same branches as GetItemsTaxCode but returns the reference instead of its name. A
+    ''' sales-tax item is no reference, so it gives Nothing.
     ''' </summary>
     Public Shared Function GetItemsTaxCodeRef(ByVal ItemNumber As String) As IQBBaseRef
         Dim itemsTaxCodeRef As IQBBaseRef = Nothing
@@ -142,7 +143,7 @@ Public Class Items
                     End If
                 Case Else
                     If Not qbItem Is Nothing AndAlso Not qbItem.ItemSalesTaxRet Is Nothing Then
-                        itemsTaxCodeRef = CType(qbItem.ItemSalesTaxRet, IQBBaseRef)
+                        itemsTaxCodeRef = TryCast(qbItem.ItemSalesTaxRet, IQBBaseRef)
                     End If
             End Select
         End If
