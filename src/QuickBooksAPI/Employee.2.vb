@@ -86,12 +86,13 @@ Public Class Employee
         Dim EmployeeAdd As IEmployeeAdd = requestMsgSet.AppendEmployeeAddRq()
 
         EmployeeAdd.IsActive.SetValue(True)
-        ' The name is split on single spaces. The first token becomes the first name, the second
-        ' the last name, and any further tokens are dropped. For example, "Mary Ann Smith" gives
-        ' "Mary" and "Ann". A name with no space goes into the first name only.
+        ' The name is split at its first space. The first token becomes the first name and the
+        ' rest the last name, so the employee's full name is the name looked up. For example,
+        ' "Mary Ann Smith" gives "Mary" and "Ann Smith". A name with no space goes into the first
+        ' name only.
         If FullName.Split(" "c).Length > 1 Then
             EmployeeAdd.FirstName.SetValue(FullName.Split(" "c)(0).Trim())
-            EmployeeAdd.LastName.SetValue(FullName.Split(" "c)(1).Trim())
+            EmployeeAdd.LastName.SetValue(FullName.Split({" "c}, 2)(1).Trim())
         Else
             EmployeeAdd.FirstName.SetValue(FullName)
         End If

@@ -100,11 +100,11 @@ Public Class Employee
         employeeAdd.IsActive.SetValue(True)
         'Set field value for FirstName and LastName 
         If FullName.Split(" "c).Length > 1 Then
-            ' The split is on single spaces and only the first two parts are used. "Mary Ann Lee"
-            ' gives Mary and Ann, and "Jo  Lee" with two spaces gives an empty last name. A name
-            ' without spaces goes wholly into FirstName.
+            ' The split is at the first space: "Mary Ann Lee" gives Mary and Ann Lee, so the
+            ' employee's full name is the name looked up. A name without spaces goes wholly into
+            ' FirstName.
             employeeAdd.FirstName.SetValue(FullName.Split(" "c)(0).Trim)
-            employeeAdd.LastName.SetValue(FullName.Split(" "c)(1).Trim)
+            employeeAdd.LastName.SetValue(FullName.Split({" "c}, 2)(1).Trim)
         Else
             employeeAdd.FirstName.SetValue(FullName)
         End If

@@ -69,6 +69,22 @@ Public Class QuickBooksTests
     End Sub
 
     <Fact>
+    Public Sub ARepOfThreeNamesMadeByOneSaleIsFoundByTheNext()
+        Dim folder = NewRun()
+        For Each invoiceNo In {"INV-1", "INV-2"}
+            Put(folder, "Sales", "SALES_CARRIER_" & invoiceNo & ".xml",
+                "<Invoice><Invoiceno>" & invoiceNo & "</Invoiceno><SaleDate>2024-03-15</SaleDate><SaleLocation>Head Office</SaleLocation><SalesRep>Mary Ann Smith</SalesRep>" &
+                "<Customer><CustomerCode>1001</CustomerCode><CoName>Smith Hardware</CoName></Customer>" & SaleLine("InvoiceAmts", "WIDGET-A", "100", "10") & "</Invoice>")
+            Using form As New Download()
+                Assert.Null(Integrate(form))
+            End Using
+        Next
+        Dim qb = Company(folder)
+        Assert.Equal("Mary Ann Smith", Value(qb.SelectSingleNode("/QBCompany/Employee"), "@Name"))
+        Assert.Equal(Value(qb.SelectSingleNode("/QBCompany/Invoice[@RefNumber='INV-1']"), "@SalesRepListID"), Value(qb.SelectSingleNode("/QBCompany/Invoice[@RefNumber='INV-2']"), "@SalesRepListID"))
+    End Sub
+
+    <Fact>
     Public Sub PaymentsApplyRefundAndCreditAndTheUnappliedOnesMakeTheReport()
         Dim folder = NewRun()
         Seed(folder, "<Customer Name='Smith Hardware (1001)' /><Invoice TxnID='T-1' RefNumber='INV-1' Customer='Smith Hardware (1001)' Total='90.00' BalanceRemaining='90.00' />" &
