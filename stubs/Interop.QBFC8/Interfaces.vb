@@ -1,5 +1,5 @@
 ' Stand-in for the QuickBooks SDK (Interop.QBFC8), which cannot be had here: the interfaces the program
-' calls, member for member (read off src/QuickBooksAPI and Download.2-4). Root namespace Interop.QBFC8.
+' calls, member for member (read off src/QuickBooksAPI and src/Download.*). Root namespace Interop.QBFC8.
 
 Public Interface IQBSessionManager
     Sub OpenConnection2(AppID As String, AppName As String, connType As ENConnectionType)
