@@ -15,7 +15,6 @@ Public Class Controllers
     End Function
 
     Private Shared Function ConverXMLTOObjects(ByVal FileData As Stream, ByVal DataType As System.Type) As Object
-        Dim returnObject As Object = Nothing
         Dim objXml As New XmlSerializer(DataType)
         Return objXml.Deserialize(FileData)
     End Function

@@ -35,7 +35,6 @@ Namespace ValsaVex.Data
         End Function
 
         Private Shared Function ConverXMLTOObjects(ByVal FileData As System.IO.Stream, ByVal DataType As System.Type) As Object
-            Dim objObject As Object = Nothing
             Dim serializer As XmlSerializer
             serializer = New XmlSerializer(DataType)
             ' Malformed XML, or a root element that does not match DataType, raises
