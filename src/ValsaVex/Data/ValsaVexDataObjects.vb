@@ -27,11 +27,11 @@ Namespace ValsaVex.Data
 
             xmlfileData = sr.ReadToEnd()
             sr.Close()
-            Dim FileString As System.IO.Stream
+            Dim MemoryData As System.IO.Stream
             ' The text was read as UTF-8, so encoding it back to UTF-8 hands the serializer the
             ' file's own bytes, as the XML declaration names them.
-            FileString = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlfileData))
-            Return ConverXMLTOObjects(FileString, DataType)
+            MemoryData = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlfileData))
+            Return ConverXMLTOObjects(MemoryData, DataType)
         End Function
 
         Private Shared Function ConverXMLTOObjects(ByVal FileData As System.IO.Stream, ByVal DataType As System.Type) As Object
