@@ -547,18 +547,18 @@ Public Class Customer
         ''' </summary>
         Private Shared Function LoadObject(ByVal dr As DataRow) As Customer
             Dim custObj As Customer = New Customer
-            Dim cols() As Reflection.PropertyInfo = GetType(Customer).GetProperties()
-            If Not cols Is Nothing AndAlso cols.Length > 0 Then
-                For Each col As System.Reflection.PropertyInfo In cols
-                    If col.Name.ToLower = "customercode" Then
+            Dim propInfos() As Reflection.PropertyInfo = GetType(Customer).GetProperties()
+            If Not propInfos Is Nothing AndAlso propInfos.Length > 0 Then
+                For Each propInfo As System.Reflection.PropertyInfo In propInfos
+                    If propInfo.Name.ToLower = "customercode" Then
                         If Not dr("CODE") Is System.DBNull.Value Then
-                            col.SetValue(custObj, dr("CODE"), Nothing)
+                            propInfo.SetValue(custObj, dr("CODE"), Nothing)
                         End If
                     Else
                         ' DBNull cells are skipped, so the property keeps its String.Empty
                         ' default.
-                        If Not dr(col.Name) Is System.DBNull.Value Then
-                            col.SetValue(custObj, dr(col.Name), Nothing)
+                        If Not dr(propInfo.Name) Is System.DBNull.Value Then
+                            propInfo.SetValue(custObj, dr(propInfo.Name), Nothing)
                         End If
                     End If
 
