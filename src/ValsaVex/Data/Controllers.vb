@@ -28,14 +28,14 @@ Public Class Controllers
         Dim sr As StreamReader = New StreamReader(fileName)
         Try
             ' False means no header row, so a header line is loaded as data.
-            Dim csvTable As New LumenWorks.Framework.IO.Csv.CsvReader(sr, False)
+            Dim Reader As New LumenWorks.Framework.IO.Csv.CsvReader(sr, False)
             Dim i As Integer = 0
-            Do While csvTable.ReadNextRecord()
+            Do While Reader.ReadNextRecord()
                 Dim dr As DataRow = dt.NewRow()
                 ' The last field of each record is skipped. With 38 fields, indexes 0 to 36 are
                 ' copied into the first 37 columns by position, not by header name.
-                For j As Short = 0 To csvTable.FieldCount - 2 Step 1
-                    dr(j) = FileUtility.RemoveAsciiChars(csvTable(j))
+                For j As Short = 0 To Reader.FieldCount - 2 Step 1
+                    dr(j) = FileUtility.RemoveAsciiChars(Reader(j))
                 Next
                 dt.Rows.Add(dr)
                 i += 1
