@@ -27,15 +27,14 @@ Namespace ValsaVex.Data
 
             xmlfileData = sr.ReadToEnd()
             sr.Close()
-            Dim FileString As System.IO.Stream
+            Dim MemoryData As System.IO.Stream
             ' The text was read as UTF-8, so encoding it back to UTF-8 hands the serializer the
             ' file's own bytes, as the XML declaration names them.
-            FileString = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlfileData))
-            Return ConverXMLTOObjects(FileString, DataType)
+            MemoryData = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlfileData))
+            Return ConverXMLTOObjects(MemoryData, DataType)
         End Function
 
         Private Shared Function ConverXMLTOObjects(ByVal FileData As System.IO.Stream, ByVal DataType As System.Type) As Object
-            Dim objObject As Object = Nothing
             Dim serializer As XmlSerializer
             serializer = New XmlSerializer(DataType)
             ' Malformed XML, or a root element that does not match DataType, raises
@@ -548,18 +547,18 @@ Public Class Customer
         ''' </summary>
         Private Shared Function LoadObject(ByVal dr As DataRow) As Customer
             Dim custObj As Customer = New Customer
-            Dim cols() As Reflection.PropertyInfo = GetType(Customer).GetProperties()
-            If Not cols Is Nothing AndAlso cols.Length > 0 Then
-                For Each col As System.Reflection.PropertyInfo In cols
-                    If col.Name.ToLower = "customercode" Then
+            Dim propInfos() As Reflection.PropertyInfo = GetType(Customer).GetProperties()
+            If Not propInfos Is Nothing AndAlso propInfos.Length > 0 Then
+                For Each propInfo As System.Reflection.PropertyInfo In propInfos
+                    If propInfo.Name.ToLower = "customercode" Then
                         If Not dr("CODE") Is System.DBNull.Value Then
-                            col.SetValue(custObj, dr("CODE"), Nothing)
+                            propInfo.SetValue(custObj, dr("CODE"), Nothing)
                         End If
                     Else
                         ' DBNull cells are skipped, so the property keeps its String.Empty
                         ' default.
-                        If Not dr(col.Name) Is System.DBNull.Value Then
-                            col.SetValue(custObj, dr(col.Name), Nothing)
+                        If Not dr(propInfo.Name) Is System.DBNull.Value Then
+                            propInfo.SetValue(custObj, dr(propInfo.Name), Nothing)
                         End If
                     End If
 
