@@ -7,7 +7,7 @@ Public Class frmSettings
             If Not ConfigurationManager.AppSettings("IntegrationType") Is Nothing AndAlso ConfigurationManager.AppSettings("IntegrationType") <> String.Empty Then
                 ' A missing or empty IntegrationType leaves None. Any other value must parse to an
                 ' IntegrationType member, or Enum.Parse throws and the form fails to load.
-                integrationType = CType(CInt([Enum].Parse(GetType(Download.IntegrationType), ConfigurationManager.AppSettings("IntegrationType").ToLower)), Download.IntegrationType)
+                integrationType = CType([Enum].Parse(GetType(Download.IntegrationType), ConfigurationManager.AppSettings("IntegrationType").ToLower), Download.IntegrationType)
             End If
             Return integrationType
         End Get
