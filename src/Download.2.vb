@@ -261,7 +261,7 @@ Label:
                 ' The button is disabled before the thread starts, so a second click cannot start
                 ' a second concurrent download.
                 EnableInegarteButtonInvoke(False)
-                downloadThread = New Thread(AddressOf DonloadFiles)
+                downloadThread = New Thread(AddressOf DownloadFiles)
                 downloadThread.Start()
         End Select
     End Sub

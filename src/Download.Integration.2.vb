@@ -35,7 +35,7 @@ Partial Public Class Download
     ''' Files are downloaded first and imported afterward. Exceptions are handled here and not
     ''' rethrown, so the Finally cleanup and the report after the Try always run.
     ''' </summary>
-    Protected Sub DonloadFiles()
+    Protected Sub DownloadFiles()
         UpdateStatusMessage("Getting Files...")
         ProgressBar1.Maximum = 100
         UpdateProgressBar(10)
@@ -121,7 +121,7 @@ Partial Public Class Download
 #Region "Myob Implement"
 
     Private Sub MYOBIntegratioinProcess()
-        ' If MYOB cannot be opened, nothing is imported, though the Finally in DonloadFiles still
+        ' If MYOB cannot be opened, nothing is imported, though the Finally in DownloadFiles still
         ' calls CloseMyob.
         If Not OpenMyob() Then Exit Sub
 
@@ -270,7 +270,7 @@ Partial Public Class Download
         End If
         UpdateProgressBar(80)
 
-        ' Only the QuickBooks path imports transfers. DonloadFiles fetches none, so this reads
+        ' Only the QuickBooks path imports transfers. DownloadFiles fetches none, so this reads
         ' whatever files are already in the folder.
         If System.IO.Directory.Exists(LocalDrive & System.Configuration.ConfigurationManager.AppSettings("LocalTransfersFile") & "\") Then
 
@@ -553,7 +553,7 @@ Partial Public Class Download
                     Log(ErrMgs)
                     UpdateStatusMessage(ErrMgs)
                     ' The combined status messages are logged, shown, and then thrown, so the file
-                    ' is not moved and DonloadFiles reports it as a warning.
+                    ' is not moved and DownloadFiles reports it as a warning.
                     Throw New InformationException("Error occurred during create a bill/vendor credit. " & vbNewLine & ErrMgs)
 
                 End If
@@ -572,7 +572,7 @@ Partial Public Class Download
 
         Catch ex2 As Exception
             UpdateStatusMessage(ex2.ToString())
-            ' The original exception is kept as InnerException, because DonloadFiles checks
+            ' The original exception is kept as InnerException, because DownloadFiles checks
             ' InnerException for InformationException. That is how a closing-date or bill failure
             ' in this file reaches the user as a warning and not as error options.
             Throw New Exception("Error Occurred during processing of file " + FileName, ex2)

@@ -26,7 +26,7 @@ Partial Public Class Download
 
     End Sub
 
-    Protected Sub DonloadFiles()
+    Protected Sub DownloadFiles()
         UpdateStatusMessage("Getting Files...")
 
         ProgressBar1.Maximum = 100
@@ -465,7 +465,7 @@ Partial Public Class Download
         Catch ex As Exception
             UpdateStatusMessage(ex.ToString)
             ' Every failure is wrapped in a plain Exception that carries the file name, so an
-            ' InformationException raised here reaches DonloadFiles as the InnerException.
+            ' InformationException raised here reaches DownloadFiles as the InnerException.
             Throw New Exception("Error Occurred during processing of file " & FileName, ex)
         End Try
     End Sub

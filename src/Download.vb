@@ -331,7 +331,7 @@ Partial Public Class Download
         EnableInegarteButtonInvoke(False)
 
         ''start download on a separate thread
-        downloadThread = New Thread(AddressOf DonloadFiles)
+        downloadThread = New Thread(AddressOf DownloadFiles)
         ' Runs on its own thread so the form keeps repainting during a long transfer.
         downloadThread.Start()
 

@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports System.Threading
 
-''' <summary>Integrate's download step (DonloadFiles -> GetFiles -> FileUtility) against the ValsaVex stand-in.</summary>
+''' <summary>Integrate's download step (DownloadFiles -> GetFiles -> FileUtility) against the ValsaVex stand-in.</summary>
 Public Class DownloadTests
 
     <Fact>

@@ -22,7 +22,7 @@ Public Class ErrorReportTests
         Try
             Using form As New Download(), watcher As New DialogWatcher(DialogResult.Yes)
                 form.Show()
-                CallPrivate(form, "DonloadFiles")
+                CallPrivate(form, "DownloadFiles")
                 Assert.Equal({Question}, watcher.Texts.ToArray())
                 Dim mail = Assert.Single(Directory.GetFiles(Path.Combine(mails, "new")))
                 Dim text = ReadMail(mail)
@@ -83,7 +83,7 @@ Public Class ErrorReportTests
         Dim logStart = If(File.Exists(log), New FileInfo(log).Length, 0)
         Using form As New Download(), watcher As New DialogWatcher(DialogResult.Yes)
             form.Show()
-            CallPrivate(form, "DonloadFiles")
+            CallPrivate(form, "DownloadFiles")
             Dim failure = "Failure sending mail to:admin@localhost" & vbCrLf & "Connection refused"
             Assert.Equal({Question, failure}, watcher.Texts.ToArray())
             Assert.Contains("Error:Connection to the server could not be established.", form.txtStatusBox.Text)

@@ -1,7 +1,7 @@
 Imports System.Data.Odbc
 
 ''' <summary>
-''' MYOB imports as Integrate runs them (DonloadFiles: files fetched from the ValsaVex stand-in,
+''' MYOB imports as Integrate runs them (DownloadFiles: files fetched from the ValsaVex stand-in,
 ''' then MYOBIntegratioinProcess) against a fresh stand-in company file.
 ''' </summary>
 Public Class MyobTests
@@ -229,13 +229,13 @@ Public Class MyobTests
         IO.File.WriteAllText(file, text)
     End Sub
 
-    ''' <summary>Runs Integrate's worker (DonloadFiles) on the test thread against the served files.</summary>
+    ''' <summary>Runs Integrate's worker (DownloadFiles) on the test thread against the served files.</summary>
     Private Function Integrate() As Download
         Dim service = StartFileService(Path.Combine(_folder, "server"), "demo", "demo")
         Try
             Dim form As New Download()
             form.Show()
-            CallPrivate(form, "DonloadFiles")
+            CallPrivate(form, "DownloadFiles")
             Return form
         Finally
             StopProcess(service)

@@ -264,7 +264,7 @@ Public Class QuickBooksTests
         Return folder
     End Function
 
-    ''' <summary>Runs the QuickBooks import as DonloadFiles does; returns what it threw, if anything.</summary>
+    ''' <summary>Runs the QuickBooks import as DownloadFiles does; returns what it threw, if anything.</summary>
     Private Shared Function Integrate(ByVal form As Download) As Exception
         Try
             CallPrivate(form, "QuickBooksIntegrationProcess")
