@@ -56,7 +56,7 @@ Partial Public Class Download
             Select Case FinancialType
 
                 Case IntegrationType.myob
-                    MYOBIntegratioinProcess()
+                    MYOBIntegrationProcess()
 
                 Case IntegrationType.quickbooks
                     QuickBooksIntegrationProcess()
@@ -120,7 +120,7 @@ Partial Public Class Download
 
 #Region "Myob Implement"
 
-    Private Sub MYOBIntegratioinProcess()
+    Private Sub MYOBIntegrationProcess()
         ' If MYOB cannot be opened, nothing is imported, though the Finally in DownloadFiles still
         ' calls CloseMyob.
         If Not OpenMyob() Then Exit Sub

@@ -50,7 +50,7 @@ Partial Public Class Download
             ' but still reaches Finally.
             Select Case FinancialType
                 Case IntegrationType.MYOB
-                    MYOBIntegratioinProcess()
+                    MYOBIntegrationProcess()
                 Case IntegrationType.QUICKBOOKS
                     QuickBooksIntegrationProcess()
             End Select
@@ -104,7 +104,7 @@ Partial Public Class Download
 #End Region
 
 #Region "MYOB"
-    Private Sub MYOBIntegratioinProcess()
+    Private Sub MYOBIntegrationProcess()
         ' When MYOB cannot be opened, the process returns quietly and the report still follows.
         If OpenMyob() = False Then Exit Sub
 

@@ -2,7 +2,7 @@ Imports System.Data.Odbc
 
 ''' <summary>
 ''' MYOB imports as Integrate runs them (DownloadFiles: files fetched from the ValsaVex stand-in,
-''' then MYOBIntegratioinProcess) against a fresh stand-in company file.
+''' then MYOBIntegrationProcess) against a fresh stand-in company file.
 ''' </summary>
 Public Class MyobTests
 
