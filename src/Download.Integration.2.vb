@@ -133,14 +133,14 @@ Partial Public Class Download
 
         Dim ProductID As String = GetMYOBProductID()
 
-        ' The comparison ignores case. mutilocation is set False only for these product IDs and
+        ' The comparison ignores case. multiLocation is set False only for these product IDs and
         ' otherwise keeps its current value.
         If ProductID.ToLower = "accounting" Or _
            ProductID.ToLower = "accounting plus" Or _
            ProductID.ToLower = "accounting_plus" Or _
            ProductID.ToLower = "standard" Or _
            ProductID.ToLower = "plus" Then
-            mutilocation = False
+            multiLocation = False
         End If
 
         ' This requires at least one LinkedAccounts row and a matching Accounts row, because

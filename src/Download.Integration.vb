@@ -115,10 +115,10 @@ Partial Public Class Download
         dtdefaultTerms = SelectMyob("SELECT * FROM Terms where TermsID = '" & paramDefaultTerms.ToString.Replace("'", "''") & "'")
 
         Dim MYOBProductID As String = GetMYOBProductID()
-        ' These products turn multi-location off. For any other product, mutilocation keeps its
+        ' These products turn multi-location off. For any other product, multiLocation keeps its
         ' current value.
         If MYOBProductID.ToLower = "accounting" Or MYOBProductID.ToLower = "accounting plus" Or MYOBProductID.ToLower = "accounting_plus" Or MYOBProductID.ToLower = "standard" Or MYOBProductID.ToLower = "plus" Then
-            mutilocation = False
+            multiLocation = False
         End If
 
         ' Only the first LinkedAccounts row is read. An empty result throws here before any file

@@ -63,7 +63,7 @@ Partial Public Class Download
                 If xmlNodeList.Count > 0 Then
                     ' One INSERT is built per invoice, with a row for each InvoiceAmts line. The
                     ' column list and the appended values must keep the same order and count.
-                    strsql.AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(Me.mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
+                    strsql.AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(Me.multiLocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
 
                     strsql.Append("VALUES (")
 
@@ -202,7 +202,7 @@ Partial Public Class Download
                         ' Location was added to the column list only when multi-location is on.
                         ' Both branches append one field, so the values stay aligned with the
                         ' columns: inventoried items get paramLocation and others an empty value.
-                        If Me.mutilocation = True Then
+                        If Me.multiLocation = True Then
                             If rs2.Rows(0).Item("ItemIsInventoried").ToString = "Y" Then
                                 strsql.Append(Me.paramLocation)
                                 strsql.Append("','")
@@ -320,7 +320,7 @@ Partial Public Class Download
                 Dim stItems As New StringBuilder
                 ' Invoices without line items produce no statement.
                 If xmlnodeInvoice.SelectNodes("InvoiceAmts").Count = 0 Then Continue For
-                stItems.AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(Me.mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
+                stItems.AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(Me.multiLocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
 
                 stItems.Append("VALUES (")
 
@@ -432,7 +432,7 @@ Partial Public Class Download
                     stItems.Append("','")
                     stItems.Append("0")
                     stItems.Append("','")
-                    If Me.mutilocation = True Then
+                    If Me.multiLocation = True Then
                         If rs2.Rows(0).Item("ItemIsInventoried").ToString = "Y" Then
                             stItems.Append(Me.paramLocation)
                             stItems.Append("','")

@@ -55,7 +55,7 @@ Partial Public Class Download
                 If xmlList.Count > 0 Then
                     builder.AppendLine(("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice," & _
                     "IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount," & _
-                    "FreightIncTaxAmount,") + IIf(mutilocation, "Location,", "") + _
+                    "FreightIncTaxAmount,") + IIf(multiLocation, "Location,", "") + _
                             ("PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount," & _
                             "FreightLCTAmount,PercentMonthlyCharge,AmountPaid)"))
                     builder.Append("VALUES (")
@@ -174,7 +174,7 @@ Partial Public Class Download
                         builder.Append("0")
                         ' FreightIncTaxAmount
                         builder.Append("','")
-                        If mutilocation Then
+                        If multiLocation Then
                             If tempdt.Rows(0)("ItemIsInventoried").ToString() = "Y" Then
                                 builder.Append(paramLocation)
                                 builder.Append("','")
@@ -294,7 +294,7 @@ Partial Public Class Download
                 If node.SelectNodes("InvoiceAmts").Count <> 0 Then
                     builder.AppendLine(("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice," & _
                     "IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,RecordID,FreightTaxCode,FreightExTaxAmount," & _
-                    "FreightIncTaxAmount,") + IIf(mutilocation, "Location,", "") + _
+                    "FreightIncTaxAmount,") + IIf(multiLocation, "Location,", "") + _
                             ("PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount," & _
                             "FreightLCTAmount,PercentMonthlyCharge,AmountPaid)"))
                     builder.Append("VALUES (")
@@ -424,7 +424,7 @@ Partial Public Class Download
                         builder.Append("0")
                         ' FreightIncTaxAmount
                         builder.Append("','")
-                        If mutilocation Then
+                        If multiLocation Then
                             If tempdt.Rows(0)("ItemIsInventoried").ToString() = "Y" Then
                                 builder.Append(paramLocation)
                                 builder.Append("','")

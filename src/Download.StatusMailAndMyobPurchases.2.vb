@@ -216,7 +216,7 @@ Partial Public Class Download
                         sql.AppendLine("INSERT INTO Import_Item_Purchases (CoLastName,PurchaseDate," _
                                     & IIf(filename.Contains("direct"), "", "SuppliersNumber,") _
                                     & "DeliveryStatus,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Job,Memo,GSTAmount,FreightExTaxAmount,FreightIncTaxAmount,FreightTaxCode,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount," _
-                                    & IIf(mutilocation, "Location,", "") _
+                                    & IIf(multiLocation, "Location,", "") _
                                     & "CardID)")
                     End If
                     If blnFirstRow = True Then
@@ -351,7 +351,7 @@ Partial Public Class Download
                     sql.Append("','")
                     ' Location is filled only for inventoried items and left empty for the rest,
                     ' but the column is always present when multi-location is on.
-                    If mutilocation = True Then
+                    If multiLocation = True Then
                         If drItem Is Nothing Then
                             If drmisc.Item("ItemIsInventoried").ToString = "Y" Then
                                 sql.Append(paramLocation)

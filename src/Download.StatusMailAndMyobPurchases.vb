@@ -374,7 +374,7 @@ Partial Public Class Download
                     If firstAmt = True Then
                         ' Column order here must match the append order below, including the two
                         ' optional columns.
-                        sb.AppendLine("INSERT INTO Import_Item_Purchases (CoLastName,PurchaseDate," + IIf(filename.Contains("direct"), "", "SuppliersNumber,") + "DeliveryStatus,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Job,Memo,GSTAmount,FreightExTaxAmount,FreightIncTaxAmount,FreightTaxCode,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount," + IIf(mutilocation, "Location,", "") + "CardID)")
+                        sb.AppendLine("INSERT INTO Import_Item_Purchases (CoLastName,PurchaseDate," + IIf(filename.Contains("direct"), "", "SuppliersNumber,") + "DeliveryStatus,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Job,Memo,GSTAmount,FreightExTaxAmount,FreightIncTaxAmount,FreightTaxCode,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount," + IIf(multiLocation, "Location,", "") + "CardID)")
                     End If
 
                     If firstAmt = True Then
@@ -518,7 +518,7 @@ Partial Public Class Download
                     sb.Append("','")
 
                     'Location code
-                    If mutilocation Then
+                    If multiLocation Then
                         If bitem Is Nothing Then
                             If drstock("ItemIsInventoried").ToString() = "Y" Then
                                 sb.Append(paramLocation)

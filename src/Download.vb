@@ -59,7 +59,7 @@ Partial Public Class Download
     ''' the form is being constructed.
     ''' </summary>
     Dim LocalDrive As String = IIf(System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString.EndsWith("\"), System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString, System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString & "\")
-    Dim mutilocation As Boolean = True
+    Dim multiLocation As Boolean = True
 #End Region
 
     Dim dtCustomerCRPayments As New CustomerCreditPayment
