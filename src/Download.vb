@@ -11,8 +11,6 @@ Imports Microsoft.Win32
 Partial Public Class Download
     Inherits System.Windows.Forms.Form
 
-    'Begin Start
-
 #Region "Class Level Variable"
     Dim fileUtility As FileUtility
 
