@@ -235,7 +235,7 @@ Partial Public Class Download
         Dim vendorCodeList As New List(Of String)
         Dim locationList As New List(Of String)
         Dim vendorExistedList As New List(Of String)
-        Dim invoiceNoExisted As New ArrayList
+        Dim missingItemCodes As New ArrayList
         Dim Purchases As WindowsApplication1.ValsaVex.Data.Purchases = Nothing
         Try
             Purchases = DirectCast(WindowsApplication1.ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(WindowsApplication1.ValsaVex.Data.Purchases)), WindowsApplication1.ValsaVex.Data.Purchases)
@@ -298,8 +298,8 @@ Partial Public Class Download
                 End If
 
                 If locationList.Count > 0 Then
-                    For Each lociNmae As String In locationList
-                        Dim response As Interop.QBFC8.IResponse = QuickBooksAPI.ClassList.Insert(lociNmae)
+                    For Each locationName As String In locationList
+                        Dim response As Interop.QBFC8.IResponse = QuickBooksAPI.ClassList.Insert(locationName)
                         ' A class insert with a non-zero status fails the file. The vendor inserts
                         ' above do not read a status.
                         If Not response.StatusCode = 0 Then
@@ -310,9 +310,9 @@ Partial Public Class Download
                 End If
 
                 If Not Purchases Is Nothing AndAlso Not (Purchases.PurchaseCollection Is Nothing) Then
-                    For Each PurchsaeTempProdcut As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
-                        If Not PurchsaeTempProdcut.PurchaseAmtsCollection Is Nothing Then
-                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In PurchsaeTempProdcut.PurchaseAmtsCollection
+                    For Each purchase As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
+                        If Not purchase.PurchaseAmtsCollection Is Nothing Then
+                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In purchase.PurchaseAmtsCollection
 
                                 ' This local shadows the field. A line with no item code is given
                                 ' the misc stock code, and that change stays on the line for the
@@ -321,9 +321,9 @@ Partial Public Class Download
                                 If Not PurchaseAmt.ItemCode = String.Empty Then paramMiscStock = PurchaseAmt.ItemCode Else PurchaseAmt.ItemCode = paramMiscStock
 
                                 ' Item codes missing from QuickBooks are collected once each.
-                                If Not paramMiscStock = String.Empty AndAlso Not invoiceNoExisted.Contains(paramMiscStock) Then
+                                If Not paramMiscStock = String.Empty AndAlso Not missingItemCodes.Contains(paramMiscStock) Then
                                     If Not QuickBooksAPI.Items.Existed(paramMiscStock) Then
-                                        invoiceNoExisted.Add(paramMiscStock)
+                                        missingItemCodes.Add(paramMiscStock)
                                     End If
 
                                 End If
@@ -332,7 +332,7 @@ Partial Public Class Download
                     Next
                 End If
 
-                CheckException(invoiceNoExisted)
+                CheckException(missingItemCodes)
 
                 If Not Purchases Is Nothing AndAlso Not (Purchases.PurchaseCollection Is Nothing) Then
                     For Each PurchasePro As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
@@ -354,13 +354,13 @@ Partial Public Class Download
                                 If PurchaseAmt.ItemCode <> String.Empty AndAlso
                                    (PurchaseAmt.ItemCode <> paramMiscStock OrElse PurchaseAmt.TaxCode = String.Empty) Then
                                     'Get Tax Codes
-                                    Dim itemNumberInfoRet As Interop.QBFC8.IQBBaseRef = QuickBooksAPI.Items.GetItemsPurchTaxCodeRef(PurchaseAmt.ItemCode)
+                                    Dim taxCodeRef As Interop.QBFC8.IQBBaseRef = QuickBooksAPI.Items.GetItemsPurchTaxCodeRef(PurchaseAmt.ItemCode)
                                     ' The tax code and its ListID change only when QuickBooks
                                     ' returns a non-empty name, so otherwise the default chosen
                                     ' above is kept.
-                                    If Not itemNumberInfoRet Is Nothing AndAlso itemNumberInfoRet.FullName.GetValue <> String.Empty Then
-                                        PurchaseAmt.TaxCode = itemNumberInfoRet.FullName.GetValue
-                                        PurchaseAmt.TaxCodeId = itemNumberInfoRet.ListID.GetValue
+                                    If Not taxCodeRef Is Nothing AndAlso taxCodeRef.FullName.GetValue <> String.Empty Then
+                                        PurchaseAmt.TaxCode = taxCodeRef.FullName.GetValue
+                                        PurchaseAmt.TaxCodeId = taxCodeRef.ListID.GetValue
                                     End If
                                 End If
                             Next
