@@ -314,16 +314,16 @@ Partial Public Class Download
                         If Not purchase.PurchaseAmtsCollection Is Nothing Then
                             For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In purchase.PurchaseAmtsCollection
 
-                                ' This local shadows the field. A line with no item code is given
+                                ' A line with no item code is given
                                 ' the misc stock code, and that change stays on the line for the
                                 ' tax and bill steps.
-                                Dim paramMiscStock As String = Me.paramMiscStock
-                                If Not PurchaseAmt.ItemCode = String.Empty Then paramMiscStock = PurchaseAmt.ItemCode Else PurchaseAmt.ItemCode = paramMiscStock
+                                Dim itemCode As String = paramMiscStock
+                                If Not PurchaseAmt.ItemCode = String.Empty Then itemCode = PurchaseAmt.ItemCode Else PurchaseAmt.ItemCode = itemCode
 
                                 ' Item codes missing from QuickBooks are collected once each.
-                                If Not paramMiscStock = String.Empty AndAlso Not missingItemCodes.Contains(paramMiscStock) Then
-                                    If Not QuickBooksAPI.Items.Existed(paramMiscStock) Then
-                                        missingItemCodes.Add(paramMiscStock)
+                                If Not itemCode = String.Empty AndAlso Not missingItemCodes.Contains(itemCode) Then
+                                    If Not QuickBooksAPI.Items.Existed(itemCode) Then
+                                        missingItemCodes.Add(itemCode)
                                     End If
 
                                 End If
@@ -348,7 +348,7 @@ Partial Public Class Download
                                     PurchaseAmt.TaxCode = paramDefaultPurchaseTaxFree
                                 End If
 
-                                ' Here paramMiscStock is the field again. Any item other than misc
+                                ' Any item other than misc
                                 ' stock, or misc stock still without a tax code, takes the item's
                                 ' purchase tax code from QuickBooks, which replaces the default.
                                 If PurchaseAmt.ItemCode <> String.Empty AndAlso
