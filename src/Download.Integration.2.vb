@@ -318,25 +318,25 @@ Partial Public Class Download
                 Dim className As String
                 Dim vendName As String
                 Dim response As IResponse
-                Dim strClass As String
+                Dim itemCode As String
                 Dim pRecordStep4 As ValsaVex.Data.Purchase
                 Dim pRecordAmtStep4 As ValsaVex.Data.PurchaseAmts
-                Dim deposittoAccountRef As IQBBaseRef
+                Dim taxCodeRef As IQBBaseRef
                 Dim pRecordStep5 As ValsaVex.Data.Purchase
                 Dim rec As Dictionary(Of String, Decimal)
                 Dim pRecordAmtStep5 As ValsaVex.Data.PurchaseAmts
-                Dim vendoID As String
+                Dim supplier As String
                 Dim aFile As IO.FileInfo
                 '</Dim>
 
                 '<Check Date Period>
-                Dim strClosingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
+                Dim closingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each pRecord In PObject.PurchaseCollection
                     ' CompareTo >= 0 means the closing date is on or after the record's day, so
                     ' records dated on or before it are rejected (when a closing date is set). The
                     ' whole file is checked before any vendor, class or bill is written, so one
                     ' early record stops the file untouched.
-                    If strClosingDate > Date.MinValue AndAlso strClosingDate.CompareTo(pRecord.Date.Date) >= 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(pRecord.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Supplier invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", pRecord.Invoiceno))
                     End If
                 Next
@@ -415,18 +415,18 @@ Partial Public Class Download
                                 ' A blank ItemCode is written back as paramMiscStock, so the tax
                                 ' lookup and bill lines below see the misc item and not an empty
                                 ' code.
-                                strClass = paramMiscStock
+                                itemCode = paramMiscStock
                                 If pRecordAmtStep4.ItemCode <> String.Empty Then
-                                    strClass = pRecordAmtStep4.ItemCode
+                                    itemCode = pRecordAmtStep4.ItemCode
                                 Else
-                                    pRecordAmtStep4.ItemCode = strClass
+                                    pRecordAmtStep4.ItemCode = itemCode
                                 End If
 
                                 ' Only codes missing from QuickBooks are collected, each once, and
                                 ' they are passed to CheckException before any tax or bill work.
-                                If strClass <> String.Empty AndAlso Not itemNameCollection.Contains(strClass) _
-                                    AndAlso Not Items.Existed(strClass) Then
-                                    itemNameCollection.Add(strClass)
+                                If itemCode <> String.Empty AndAlso Not itemNameCollection.Contains(itemCode) _
+                                    AndAlso Not Items.Existed(itemCode) Then
+                                    itemNameCollection.Add(itemCode)
                                 End If
                             Next
                         End If
@@ -455,10 +455,10 @@ Partial Public Class Download
                                     ' it still has no tax code, so a misc line keeps the default
                                     ' chosen above.
                                     If pRecordAmtStep5.ItemCode <> paramMiscStock OrElse pRecordAmtStep5.TaxCode = String.Empty Then
-                                        deposittoAccountRef = Items.GetItemsPurchTaxCodeRef(pRecordAmtStep5.ItemCode)
-                                        If deposittoAccountRef IsNot Nothing AndAlso deposittoAccountRef.FullName.GetValue() <> String.Empty Then
-                                            pRecordAmtStep5.TaxCode = deposittoAccountRef.FullName.GetValue()
-                                            pRecordAmtStep5.TaxCodeId = deposittoAccountRef.ListID.GetValue()
+                                        taxCodeRef = Items.GetItemsPurchTaxCodeRef(pRecordAmtStep5.ItemCode)
+                                        If taxCodeRef IsNot Nothing AndAlso taxCodeRef.FullName.GetValue() <> String.Empty Then
+                                            pRecordAmtStep5.TaxCode = taxCodeRef.FullName.GetValue()
+                                            pRecordAmtStep5.TaxCodeId = taxCodeRef.ListID.GetValue()
                                         End If
                                     End If
                                 End If
@@ -483,7 +483,7 @@ Partial Public Class Download
                             End If
                         Next
 
-                        For Each vendoID In rec.Keys
+                        For Each supplier In rec.Keys
                             ' The missing-date fallback uses the file's last write date. A
                             ' Date.MinValue record only gets this far if the closing-date check
                             ' above let it through.
@@ -497,13 +497,13 @@ Partial Public Class Download
 
                             End If
 
-                            If rec(vendoID) > 0 Then
+                            If rec(supplier) > 0 Then
                                 '-> Bill add
-                                BuildBillAddRq(myMsgSetRq, pRecordStep6, vendoID)
+                                BuildBillAddRq(myMsgSetRq, pRecordStep6, supplier)
 
-                            ElseIf rec(vendoID) < 0 Then
+                            ElseIf rec(supplier) < 0 Then
                                 '-> Credit add
-                                VendorCreditAdd.BuildVendorCreditAddRq(myMsgSetRq, pRecordStep6, vendoID)
+                                VendorCreditAdd.BuildVendorCreditAddRq(myMsgSetRq, pRecordStep6, supplier)
 
                             End If
                         Next
@@ -511,7 +511,7 @@ Partial Public Class Download
                     End If
                 Next
 
-                Dim ErrMgs As String = String.Empty
+                Dim errorMessage As String = String.Empty
 
 
                 ' All bills and credits go out in one message set, and each response is checked
@@ -521,7 +521,7 @@ Partial Public Class Download
                     For i As Integer = 0 To responseSet.Count - 1
                         If responseSet.GetAt(i).StatusCode <> 0 Then
                             needToDeleted = True
-                            ErrMgs += String.Format("[{0}]{1}", responseSet.GetAt(i).StatusCode, responseSet.GetAt(i).StatusMessage) & vbNewLine
+                            errorMessage += String.Format("[{0}]{1}", responseSet.GetAt(i).StatusCode, responseSet.GetAt(i).StatusMessage) & vbNewLine
                         End If
                     Next
                 End If
@@ -550,11 +550,11 @@ Partial Public Class Download
                 '</Delete Bill if one bill error>
 
                 If needToDeleted Then
-                    Log(ErrMgs)
-                    UpdateStatusMessage(ErrMgs)
+                    Log(errorMessage)
+                    UpdateStatusMessage(errorMessage)
                     ' The combined status messages are logged, shown, and then thrown, so the file
                     ' is not moved and DownloadFiles reports it as a warning.
-                    Throw New InformationException("Error occurred during create a bill/vendor credit. " & vbNewLine & ErrMgs)
+                    Throw New InformationException("Error occurred during create a bill/vendor credit. " & vbNewLine & errorMessage)
 
                 End If
 
