@@ -217,8 +217,6 @@ Partial Public Class Download
         ' from an earlier run.
         dtCustomerCRPayments = New CustomerCreditPayment()
 
-        Dim needToDeleted As Boolean = False
-
         QuickBooksAPI.Utility.OpenConnection()
 
         UpdateStatusMessage("Connected Successfully to QuickBooks.")
@@ -299,7 +297,6 @@ Partial Public Class Download
         '###########################################################
         Dim needToDeleted As Boolean = False
 
-        Dim vendorCollection As New List(Of String)
         Dim vendorNameCollection As New List(Of String)
         Dim classNameCollection As New List(Of String)
         Dim itemNameCollection As New ArrayList

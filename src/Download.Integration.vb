@@ -176,7 +176,6 @@ Partial Public Class Download
     Private Sub QuickBooksIntegrationProcess()
         dtCustomerCRPayments = New CustomerCreditPayment
 
-        Dim isException As Boolean = False
         QuickBooksAPI.Utility.OpenConnection()
         UpdateStatusMessage("Connected Successfully to QuickBooks.")
 
@@ -234,7 +233,6 @@ Partial Public Class Download
         ' * Get the list of the class list is not existed 
         Dim vendorCodeList As New List(Of String)
         Dim locationList As New List(Of String)
-        Dim vendorExistedList As New List(Of String)
         Dim missingItemCodes As New ArrayList
         Dim Purchases As WindowsApplication1.ValsaVex.Data.Purchases = Nothing
         Try

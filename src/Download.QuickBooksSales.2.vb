@@ -26,7 +26,6 @@ Partial Public Class Download
         Dim SalesList As New ArrayList()
         Dim classList As New List(Of String)
         Dim salesrepList As New List(Of String)
-        Dim concatenatename As New List(Of String)
         Dim salesData As Sales = Nothing
         Dim customerDict As New Dictionary(Of String, ValsaVex.Data.Customer)
 
