@@ -27,7 +27,7 @@ Partial Public Class Download
 
 #Region "Declare and assign varibale"
         Dim IsError As Boolean = False
-        Dim oCashSale As Sales = Nothing
+        Dim oSales As Sales = Nothing
         Dim ItemList As New ArrayList
         Dim MissingClass As New List(Of String)
         Dim MissingSalesRep As New List(Of String)
@@ -40,12 +40,12 @@ Partial Public Class Download
 #Region "Remove commission, bonus and addDed items from downloaded tran"
             ' If this returns Nothing, every step is skipped and the file is still moved as if it
             ' had been imported.
-            oCashSale = ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(Sales))
-            If oCashSale IsNot Nothing AndAlso oCashSale.InvoiceCollection IsNot Nothing Then
+            oSales = ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(Sales))
+            If oSales IsNot Nothing AndAlso oSales.InvoiceCollection IsNot Nothing Then
                 ' Files whose name contains SALES_CARRIER, in any case, keep their commission,
                 ' bonus, add/ded and rebate lines. All other files post only their sale lines.
                 If Not FileName.ToUpper.Contains("SALES_CARRIER") Then
-                    For Each i As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                    For Each i As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                         i.CommissionAmts = Nothing
                         i.BonusAmts = Nothing
                         i.AddDedAmts = Nothing
@@ -56,10 +56,10 @@ Partial Public Class Download
 #End Region
 
 #Region "Remove tran that have no invoiceAmts or commission, rebate, bonus or addDed item and commission, rebate, bonus or addDed amt"
-            If oCashSale IsNot Nothing AndAlso oCashSale.InvoiceCollection IsNot Nothing Then
+            If oSales IsNot Nothing AndAlso oSales.InvoiceCollection IsNot Nothing Then
                 Dim invoices As List(Of ValsaVex.Data.Invoice)
                 invoices = New List(Of ValsaVex.Data.Invoice)
-                For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                     If oInvoice.InvoiceAmtsCollection IsNot Nothing OrElse oInvoice.RebateAmts IsNot Nothing _
                         OrElse oInvoice.AddDedAmts IsNot Nothing OrElse oInvoice.BonusAmts IsNot Nothing _
                         OrElse oInvoice.CommissionAmts IsNot Nothing Then
@@ -68,19 +68,19 @@ Partial Public Class Download
                 Next
                 ' If no invoice is kept, the collection stays Nothing. The import is then skipped,
                 ' IsError stays False, and the file is still moved.
-                oCashSale.InvoiceCollection = Nothing
+                oSales.InvoiceCollection = Nothing
                 If invoices.Count > 0 Then
-                    oCashSale.InvoiceCollection = invoices.ToArray
+                    oSales.InvoiceCollection = invoices.ToArray
                 End If
             End If
 #End Region
 
-            If oCashSale IsNot Nothing AndAlso oCashSale.InvoiceCollection IsNot Nothing Then
+            If oSales IsNot Nothing AndAlso oSales.InvoiceCollection IsNot Nothing Then
 
 #Region "If Txn date on or before the closing date of the company data file will not be import, should manually process"
 
                 Dim closingDate As Date = Preferences.GetAccountingPrefsClosingDate()
-                For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                     ' A sale dated on or before the closing date (when one is set) throws before
                     ' any item, customer, class, rep or transaction is created, so nothing from
                     ' this file is imported and the file is not moved.
@@ -93,7 +93,7 @@ Partial Public Class Download
 #End Region
 
 #Region "Compose item list and insert item"
-                For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                     If oInvoice.InvoiceAmtsCollection IsNot Nothing Then
                         For Each item As InvoiceAmts In oInvoice.InvoiceAmtsCollection
                             ' A blank item code is replaced by the default item and written back
@@ -163,7 +163,7 @@ Partial Public Class Download
 #End Region
 
 #Region "CompositeSale Tax Code"
-                For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                     ' TotalSale is the sum of SalesSubtotal over the sale lines and the rebate,
                     ' commission, add/ded and bonus lines. For example, 50 + 50 + (-20) = 80.
                     Dim total As Decimal = 0
@@ -233,7 +233,7 @@ Partial Public Class Download
 #End Region
 
 #Region "Prepare customer and class for sale"
-                For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                     If oInvoice.Customer IsNot Nothing Then
                         ' Customer code "0" means a cash sale. The name comes from the
                         ' paramCashSale app setting. If the setting is missing, VB treats Nothing
@@ -338,7 +338,7 @@ Partial Public Class Download
                         ' raises no error.
                         Dim result As IResponse = SalesRep.Insert(employeeListIDs(i), i)
                         If result.StatusCode = 0 Then
-                            For Each oInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                            For Each oInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                                 If oInvoice.SalesRep = i Then
                                     oInvoice.SalesRepID = CType(result.Detail, ISalesRepRet).ListID.GetValue
                                 End If
@@ -349,14 +349,14 @@ Partial Public Class Download
 #End Region
 
 #Region "Build new invoices and check response"
-                If oCashSale.InvoiceCollection IsNot Nothing AndAlso oCashSale.InvoiceCollection.Length > 0 Then
+                If oSales.InvoiceCollection IsNot Nothing AndAlso oSales.InvoiceCollection.Length > 0 Then
                     ' All invoices and credit memos go into one message set and are sent in one
                     ' DoRequests call, so the response list holds one entry per built request.
                     Dim reqSet As IMsgSetRequest = Utility.CreateEmptyMsgSet()
                     ' The sign of TotalSale picks the transaction. For example, lines of 100 plus
                     ' a rebate of -30 give 70 and post an invoice, and -30 alone posts a credit
                     ' memo. A total of exactly zero posts nothing.
-                    For Each OInvoice As ValsaVex.Data.Invoice In oCashSale.InvoiceCollection
+                    For Each OInvoice As ValsaVex.Data.Invoice In oSales.InvoiceCollection
                         If OInvoice.TotalSale > 0 Then
                             QuickBooksAPI.Invoice.BuildInvoiceAddRq(reqSet, OInvoice)
                         ElseIf OInvoice.TotalSale < 0 Then
