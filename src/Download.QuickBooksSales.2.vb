@@ -23,7 +23,7 @@ Partial Public Class Download
         Dim ImportError As Boolean = False
         Dim concatenate As String
         Dim returnMessage As String = String.Empty
-        Dim SalesList As New ArrayList()
+        Dim ItemList As New ArrayList()
         Dim classList As New List(Of String)
         Dim salesrepList As New List(Of String)
         Dim salesData As Sales = Nothing
@@ -107,12 +107,12 @@ Partial Public Class Download
                                     ia.ItemCode = concatenate
                                 End If
                                 If concatenate <> String.Empty Then
-                                    ' SalesList holds each missing code once. This also avoids
+                                    ' ItemList holds each missing code once. This also avoids
                                     ' repeating the Existed lookup for a code already found
                                     ' missing.
-                                    If Not SalesList.Contains(concatenate) Then
+                                    If Not ItemList.Contains(concatenate) Then
                                         If Not QuickBooksAPI.Items.Existed(concatenate) Then
-                                            SalesList.Add(concatenate)
+                                            ItemList.Add(concatenate)
                                         End If
                                     End If
                                 End If
@@ -131,9 +131,9 @@ Partial Public Class Download
                                 iv.RebateAmts.ItemCode = concatenate
                             End If
                             If concatenate <> String.Empty Then
-                                If Not SalesList.Contains(concatenate) Then
+                                If Not ItemList.Contains(concatenate) Then
                                     If Not QuickBooksAPI.Items.Existed(concatenate) Then
-                                        SalesList.Add(concatenate)
+                                        ItemList.Add(concatenate)
                                     End If
                                 End If
                             End If
@@ -148,9 +148,9 @@ Partial Public Class Download
                                 iv.CommissionAmts.ItemCode = concatenate
                             End If
                             If concatenate <> String.Empty Then
-                                If Not SalesList.Contains(concatenate) Then
+                                If Not ItemList.Contains(concatenate) Then
                                     If Not QuickBooksAPI.Items.Existed(concatenate) Then
-                                        SalesList.Add(concatenate)
+                                        ItemList.Add(concatenate)
                                     End If
                                 End If
                             End If
@@ -164,9 +164,9 @@ Partial Public Class Download
                                 iv.AddDedAmts.ItemCode = concatenate
                             End If
                             If concatenate <> String.Empty Then
-                                If Not SalesList.Contains(concatenate) Then
+                                If Not ItemList.Contains(concatenate) Then
                                     If Not QuickBooksAPI.Items.Existed(concatenate) Then
-                                        SalesList.Add(concatenate)
+                                        ItemList.Add(concatenate)
                                     End If
                                 End If
                             End If
@@ -180,9 +180,9 @@ Partial Public Class Download
                                 iv.BonusAmts.ItemCode = concatenate
                             End If
                             If concatenate <> String.Empty Then
-                                If Not SalesList.Contains(concatenate) Then
+                                If Not ItemList.Contains(concatenate) Then
                                     If Not QuickBooksAPI.Items.Existed(concatenate) Then
-                                        SalesList.Add(concatenate)
+                                        ItemList.Add(concatenate)
                                     End If
                                 End If
                             End If
@@ -192,7 +192,7 @@ Partial Public Class Download
 
                     ' Items are only gathered here and never created in this method. The collected
                     ' codes of items not found are passed on.
-                    CheckException(SalesList)
+                    CheckException(ItemList)
                 End If
 
             End If
