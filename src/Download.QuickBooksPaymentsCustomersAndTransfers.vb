@@ -6,18 +6,18 @@ Partial Public Class Download
 
     Public Sub QuickBooksImport_Step3_Payments(ByVal FileName As String)
         Dim isError As Boolean = False
-        Dim PaymentBunches As ValsaVex.Data.Payments = Nothing
+        Dim PaymentData As ValsaVex.Data.Payments = Nothing
         Dim CustomerCollection As New Dictionary(Of String, WindowsApplication1.ValsaVex.Data.Customer)
         Dim PaymentMethodCollection As New List(Of String)
         Dim ClassListCollection As New List(Of String)
         Dim hasExcessPayment As Boolean = False
         Dim hasBitcoin As Boolean = False
         Try
-            PaymentBunches = CType(ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(ValsaVex.Data.Payments)), ValsaVex.Data.Payments)
-            If Not PaymentBunches Is Nothing Then
-                If Not PaymentBunches.PaymentCollection Is Nothing Then
+            PaymentData = CType(ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(ValsaVex.Data.Payments)), ValsaVex.Data.Payments)
+            If Not PaymentData Is Nothing Then
+                If Not PaymentData.PaymentCollection Is Nothing Then
                     Dim datPaymentCollection As New List(Of ValsaVex.Data.Payment)
-                    For Each oPayment In PaymentBunches.PaymentCollection
+                    For Each oPayment In PaymentData.PaymentCollection
                         Dim validatePayment As Boolean = True
                         Dim isExistedInQuickBooks As Boolean = False
                         Dim InvoiceIsPaid As Boolean = False
@@ -113,15 +113,15 @@ Partial Public Class Download
 
                     ' The collection is replaced by the surviving payments, or set to Nothing when
                     ' none survive. In that case nothing is posted, but the file is still moved.
-                    PaymentBunches.PaymentCollection = Nothing
+                    PaymentData.PaymentCollection = Nothing
                     If datPaymentCollection.Count > 0 Then
-                        PaymentBunches.PaymentCollection = datPaymentCollection.ToArray()
+                        PaymentData.PaymentCollection = datPaymentCollection.ToArray()
                     End If
 
                 End If
             End If
 
-            If Not PaymentBunches Is Nothing AndAlso Not PaymentBunches.PaymentCollection Is Nothing Then
+            If Not PaymentData Is Nothing AndAlso Not PaymentData.PaymentCollection Is Nothing Then
                 ' This app stock Item
                 If hasExcessPayment Then
                     ' The bank account is only required when some payment has a negative subtotal.
@@ -147,7 +147,7 @@ Partial Public Class Download
                 End If
 
                 Dim accClosingDate As DateTime = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
-                For Each Payment In PaymentBunches.PaymentCollection
+                For Each Payment In PaymentData.PaymentCollection
                     ' Rejects the whole file when any one payment's day is on or before a set
                     ' closing date. This runs before any customer, method or class is created, so
                     ' nothing has been written yet.
@@ -159,7 +159,7 @@ Partial Public Class Download
 
                 ' Customer, PaymentMethod & Class Reference
 
-                For Each Payment In PaymentBunches.PaymentCollection
+                For Each Payment In PaymentData.PaymentCollection
 
 
                     If Not Payment.CustomerName = String.Empty Then
@@ -263,7 +263,7 @@ Partial Public Class Download
 
                 ' Generate Payments
                 Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = QuickBooksAPI.Utility.CreateEmptyMsgSet()
-                For Each Payment In PaymentBunches.PaymentCollection
+                For Each Payment In PaymentData.PaymentCollection
 
                     ' Bitcoin payments always become credit memos, whatever their sign. Positive
                     ' totals become received payments and negative non-credit-note totals become
