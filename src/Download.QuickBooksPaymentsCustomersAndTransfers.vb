@@ -401,8 +401,8 @@ Partial Public Class Download
                         Dim existing_ListID As String = QuickBooksAPI.Customer.GetListID((qbCustomerName))
                         ' The edit sequence is required by QuickBooks to modify an existing
                         ' record.
-                        Dim existing_TimeCreated As String = QuickBooksAPI.Customer.GetEditSequence((qbCustomerName))
-                        returnStatus = QuickBooksAPI.Customer.Update(existing_ListID, existing_TimeCreated, Customer)
+                        Dim existing_EditSequence As String = QuickBooksAPI.Customer.GetEditSequence((qbCustomerName))
+                        returnStatus = QuickBooksAPI.Customer.Update(existing_ListID, existing_EditSequence, Customer)
                     Else
                         returnStatus = QuickBooksAPI.Customer.Insert(Customer)
                     End If
