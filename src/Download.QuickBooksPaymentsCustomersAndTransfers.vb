@@ -130,7 +130,7 @@ Partial Public Class Download
                         Throw New InformationException("Please select the correct GL account for Bank.  Setting of [BankAccount] is empty.")
                     End If
 
-                    If Not QuickBooksAPI.Accounts.Existed((System.Configuration.ConfigurationManager.AppSettings("BankAccount"))) Then
+                    If Not QuickBooksAPI.Accounts.Existed(System.Configuration.ConfigurationManager.AppSettings("BankAccount")) Then
                         Throw New InformationException(String.Format("Please select the correct GL account for Bank.  Account [{0}] does not exist.", System.Configuration.ConfigurationManager.AppSettings("BankAccount")))
                     End If
                 End If
@@ -141,7 +141,7 @@ Partial Public Class Download
                         Throw New InformationException("Setting of [paramBTCStock] is empty (for BTC Points).")
                     End If
 
-                    If Not QuickBooksAPI.Items.Existed((System.Configuration.ConfigurationManager.AppSettings("paramBTCStock"))) Then
+                    If Not QuickBooksAPI.Items.Existed(System.Configuration.ConfigurationManager.AppSettings("paramBTCStock")) Then
                         Throw New InformationException(String.Format("[{0}] stock item is missing from Quickbooks (for BTC Points).  Please create it within Quickbooks or change this setting to the correct code'", System.Configuration.ConfigurationManager.AppSettings("paramBTCStock")))
                     End If
                 End If
@@ -398,10 +398,10 @@ Partial Public Class Download
 
                     Dim returnStatus As Interop.QBFC8.IResponse = Nothing
                     If QuickBooksAPI.Customer.Existed(qbCustomerName) Then
-                        Dim existing_ListID As String = QuickBooksAPI.Customer.GetListID((qbCustomerName))
+                        Dim existing_ListID As String = QuickBooksAPI.Customer.GetListID(qbCustomerName)
                         ' The edit sequence is required by QuickBooks to modify an existing
                         ' record.
-                        Dim existing_EditSequence As String = QuickBooksAPI.Customer.GetEditSequence((qbCustomerName))
+                        Dim existing_EditSequence As String = QuickBooksAPI.Customer.GetEditSequence(qbCustomerName)
                         returnStatus = QuickBooksAPI.Customer.Update(existing_ListID, existing_EditSequence, Customer)
                     Else
                         returnStatus = QuickBooksAPI.Customer.Insert(Customer)
@@ -451,7 +451,7 @@ Partial Public Class Download
             End If
 
             ' Check Existed
-            If Not QuickBooksAPI.Accounts.Existed((System.Configuration.ConfigurationManager.AppSettings("AccountGL"))) Then
+            If Not QuickBooksAPI.Accounts.Existed(System.Configuration.ConfigurationManager.AppSettings("AccountGL")) Then
                 Throw New InformationException(String.Format("No GL Account found for [{0}].  Please create this GL Account or change the account setting within app.config.", System.Configuration.ConfigurationManager.AppSettings("AccountGL")))
             End If
 
