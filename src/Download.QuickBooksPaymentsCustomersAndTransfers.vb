@@ -542,8 +542,8 @@ Partial Public Class Download
 
     Public Sub InvokeShowReport()
         ' Marshals showReport onto the form's UI thread and blocks the caller until it finishes.
-        Dim oeventhander As New ShowReportCallBack(AddressOf showReport)
-        Me.Invoke(oeventhander)
+        Dim d As New ShowReportCallBack(AddressOf showReport)
+        Me.Invoke(d)
     End Sub
 
     Public Sub showReport()
