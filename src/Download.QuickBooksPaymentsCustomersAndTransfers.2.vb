@@ -18,12 +18,12 @@ Partial Public Class Download
 
         Dim objPayments As Payments = Nothing
         Dim NewPaymentCollection As List(Of ValsaVex.Data.Payment) = Nothing
-        Dim notImportedInvoices As New Dictionary(Of String, ValsaVex.Data.Customer)
+        Dim missingCustomers As New Dictionary(Of String, ValsaVex.Data.Customer)
         Dim paymentMethods As New List(Of String)()
         Dim classes As New List(Of String)()
 
-        Dim isThereAnyPayment As Boolean = False
-        Dim isMatterPay As Boolean = False
+        Dim hasExcessPayment As Boolean = False
+        Dim hasBitcoin As Boolean = False
         Try
             objPayments = CType(ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(Payments)), Payments)
 
@@ -44,7 +44,7 @@ Partial Public Class Download
                     ElseIf payment.Subtotal < 0 Then
                         ' A refund pays out of the bank, so any refund in the file makes the
                         ' BankAccount setting required further down.
-                        isThereAnyPayment = True
+                        hasExcessPayment = True
                     Else
                         isPayment = False
                     End If
@@ -58,7 +58,7 @@ Partial Public Class Download
                     ' This flag is set even if the row is dropped. That only adds the
                     ' paramBTCStock check when other rows remain.
                     If payment.Type.ToLower() = "btc" Then
-                        isMatterPay = True
+                        hasBitcoin = True
                     End If
 
                     If isPayment Then
@@ -140,7 +140,7 @@ Partial Public Class Download
             End If
 
             If objPayments IsNot Nothing AndAlso objPayments.PaymentCollection IsNot Nothing Then
-                If isThereAnyPayment Then
+                If hasExcessPayment Then
                     ' Settings are checked before anything is written to QuickBooks, so a bad
                     ' setting aborts the file with nothing created.
                     If ConfigurationManager.AppSettings("BankAccount") Is Nothing OrElse ConfigurationManager.AppSettings("BankAccount") = String.Empty Then
@@ -150,7 +150,7 @@ Partial Public Class Download
                     End If
                 End If
 
-                If isMatterPay Then
+                If hasBitcoin Then
                     If ConfigurationManager.AppSettings("paramBTCStock") Is Nothing OrElse ConfigurationManager.AppSettings("paramBTCStock") = String.Empty Then
                         Throw New InformationException("Setting of [paramBTCStock] is empty (for BTC Points).")
                     ElseIf Not QuickBooksAPI.Items.Existed(ConfigurationManager.AppSettings("paramBTCStock")) Then
@@ -198,11 +198,11 @@ Partial Public Class Download
                         If Not QuickBooksAPI.Customer.Existed(custName) Then
                             ' Keyed by customer code, so a missing customer with several payments
                             ' is inserted once.
-                            If Not notImportedInvoices.ContainsKey(payment.CustomerCode) Then
+                            If Not missingCustomers.ContainsKey(payment.CustomerCode) Then
                                 Dim custopay As New ValsaVex.Data.Customer
                                 custopay.CustomerCode = payment.CustomerCode
                                 custopay.CoName = payment.CustomerName
-                                notImportedInvoices.Add(payment.CustomerCode, custopay)
+                                missingCustomers.Add(payment.CustomerCode, custopay)
                             End If
                         End If
 
@@ -227,9 +227,9 @@ Partial Public Class Download
 
                 ' Customers, payment methods and classes are inserted before the transactions. The
                 ' rollback below does not remove them.
-                If notImportedInvoices.Count > 0 Then
-                    For Each code_key As String In notImportedInvoices.Keys
-                        Dim response As IResponse = QuickBooksAPI.Customer.Insert(notImportedInvoices(code_key))
+                If missingCustomers.Count > 0 Then
+                    For Each code_key As String In missingCustomers.Keys
+                        Dim response As IResponse = QuickBooksAPI.Customer.Insert(missingCustomers(code_key))
 
                         If response.StatusCode <> 0 Then
                             Throw New QuickBooksException("Error occurred during insert customer. " & vbNewLine & _
