@@ -535,10 +535,10 @@ Partial Public Class Download
                             Select Case responseSet.GetAt(i).Detail.Type.GetAsString()
                                 Case "BillRet"
                                     txnID = (DirectCast(responseSet.GetAt(i).Detail, IBillRet)).TxnID.GetValue()
-                                    TxnDel.Deleted(txnID, ENTxnDelType.ttdtBill)
+                                    TxnDel.Deleted(txnID, ENTxnDelType.tdtBill)
                                 Case "VendorCreditRet"
                                     txnID = (DirectCast(responseSet.GetAt(i).Detail, IVendorCreditRet)).TxnID.GetValue()
-                                    TxnDel.Deleted(txnID, ENTxnDelType.ttdtVendorCredit)
+                                    TxnDel.Deleted(txnID, ENTxnDelType.tdtVendorCredit)
                             End Select
 
                         End If
