@@ -252,11 +252,11 @@ Partial Public Class Download
                     ' For MYOB, this jumps into the Case Else branch, so the download starts only
                     ' after the process check passes. Other integration types skip the check
                     ' entirely.
-                    GoTo Label
+                    GoTo StartDownload
                 End If
 
             Case Else
-Label:
+StartDownload:
                 UpdateStatusMessage("Download Started...")
                 ' The button is disabled before the thread starts, so a second click cannot start
                 ' a second concurrent download.
