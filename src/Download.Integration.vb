@@ -333,9 +333,9 @@ Partial Public Class Download
                 CheckException(missingItemCodes)
 
                 If Not Purchases Is Nothing AndAlso Not (Purchases.PurchaseCollection Is Nothing) Then
-                    For Each PurchasePro As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
-                        If Not PurchasePro.PurchaseAmtsCollection Is Nothing Then
-                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In PurchasePro.PurchaseAmtsCollection
+                    For Each purchase As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
+                        If Not purchase.PurchaseAmtsCollection Is Nothing Then
+                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In purchase.PurchaseAmtsCollection
 
                                 ' A line with GST gets the default purchase tax code when one is
                                 ' set. Every other line gets the tax-free default when that one is
