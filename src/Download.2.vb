@@ -252,16 +252,16 @@ Partial Public Class Download
                     ' For MYOB, this jumps into the Case Else branch, so the download starts only
                     ' after the process check passes. Other integration types skip the check
                     ' entirely.
-                    GoTo Label
+                    GoTo StartDownload
                 End If
 
             Case Else
-Label:
+StartDownload:
                 UpdateStatusMessage("Download Started...")
                 ' The button is disabled before the thread starts, so a second click cannot start
                 ' a second concurrent download.
                 EnableInegarteButtonInvoke(False)
-                downloadThread = New Thread(AddressOf DonloadFiles)
+                downloadThread = New Thread(AddressOf DownloadFiles)
                 downloadThread.Start()
         End Select
     End Sub

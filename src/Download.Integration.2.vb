@@ -35,7 +35,7 @@ Partial Public Class Download
     ''' Files are downloaded first and imported afterward. Exceptions are handled here and not
     ''' rethrown, so the Finally cleanup and the report after the Try always run.
     ''' </summary>
-    Protected Sub DonloadFiles()
+    Protected Sub DownloadFiles()
         UpdateStatusMessage("Getting Files...")
         ProgressBar1.Maximum = 100
         UpdateProgressBar(10)
@@ -56,7 +56,7 @@ Partial Public Class Download
             Select Case FinancialType
 
                 Case IntegrationType.myob
-                    MYOBIntegratioinProcess()
+                    MYOBIntegrationProcess()
 
                 Case IntegrationType.quickbooks
                     QuickBooksIntegrationProcess()
@@ -120,8 +120,8 @@ Partial Public Class Download
 
 #Region "Myob Implement"
 
-    Private Sub MYOBIntegratioinProcess()
-        ' If MYOB cannot be opened, nothing is imported, though the Finally in DonloadFiles still
+    Private Sub MYOBIntegrationProcess()
+        ' If MYOB cannot be opened, nothing is imported, though the Finally in DownloadFiles still
         ' calls CloseMyob.
         If Not OpenMyob() Then Exit Sub
 
@@ -133,14 +133,14 @@ Partial Public Class Download
 
         Dim ProductID As String = GetMYOBProductID()
 
-        ' The comparison ignores case. mutilocation is set False only for these product IDs and
+        ' The comparison ignores case. multiLocation is set False only for these product IDs and
         ' otherwise keeps its current value.
         If ProductID.ToLower = "accounting" Or _
            ProductID.ToLower = "accounting plus" Or _
            ProductID.ToLower = "accounting_plus" Or _
            ProductID.ToLower = "standard" Or _
            ProductID.ToLower = "plus" Then
-            mutilocation = False
+            multiLocation = False
         End If
 
         ' This requires at least one LinkedAccounts row and a matching Accounts row, because
@@ -217,8 +217,6 @@ Partial Public Class Download
         ' from an earlier run.
         dtCustomerCRPayments = New CustomerCreditPayment()
 
-        Dim needToDeleted As Boolean = False
-
         QuickBooksAPI.Utility.OpenConnection()
 
         UpdateStatusMessage("Connected Successfully to QuickBooks.")
@@ -270,7 +268,7 @@ Partial Public Class Download
         End If
         UpdateProgressBar(80)
 
-        ' Only the QuickBooks path imports transfers. DonloadFiles fetches none, so this reads
+        ' Only the QuickBooks path imports transfers. DownloadFiles fetches none, so this reads
         ' whatever files are already in the folder.
         If System.IO.Directory.Exists(LocalDrive & System.Configuration.ConfigurationManager.AppSettings("LocalTransfersFile") & "\") Then
 
@@ -299,7 +297,6 @@ Partial Public Class Download
         '###########################################################
         Dim needToDeleted As Boolean = False
 
-        Dim vendorCollection As New List(Of String)
         Dim vendorNameCollection As New List(Of String)
         Dim classNameCollection As New List(Of String)
         Dim itemNameCollection As New ArrayList
@@ -318,25 +315,25 @@ Partial Public Class Download
                 Dim className As String
                 Dim vendName As String
                 Dim response As IResponse
-                Dim strClass As String
+                Dim itemCode As String
                 Dim pRecordStep4 As ValsaVex.Data.Purchase
                 Dim pRecordAmtStep4 As ValsaVex.Data.PurchaseAmts
-                Dim deposittoAccountRef As IQBBaseRef
+                Dim taxCodeRef As IQBBaseRef
                 Dim pRecordStep5 As ValsaVex.Data.Purchase
                 Dim rec As Dictionary(Of String, Decimal)
                 Dim pRecordAmtStep5 As ValsaVex.Data.PurchaseAmts
-                Dim vendoID As String
+                Dim supplier As String
                 Dim aFile As IO.FileInfo
                 '</Dim>
 
                 '<Check Date Period>
-                Dim strClosingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
+                Dim closingDate As Date = QuickBooksAPI.Preferences.GetAccountingPrefsClosingDate()
                 For Each pRecord In PObject.PurchaseCollection
                     ' CompareTo >= 0 means the closing date is on or after the record's day, so
                     ' records dated on or before it are rejected (when a closing date is set). The
                     ' whole file is checked before any vendor, class or bill is written, so one
                     ' early record stops the file untouched.
-                    If strClosingDate > Date.MinValue AndAlso strClosingDate.CompareTo(pRecord.Date.Date) >= 0 Then
+                    If closingDate > Date.MinValue AndAlso closingDate.CompareTo(pRecord.Date.Date) >= 0 Then
                         Throw New InformationException(String.Format("Supplier invoice #{0} has a date that is on or before the closing date of the company data file. This invoice will NOT be imported and should be processed manually", pRecord.Invoiceno))
                     End If
                 Next
@@ -415,18 +412,18 @@ Partial Public Class Download
                                 ' A blank ItemCode is written back as paramMiscStock, so the tax
                                 ' lookup and bill lines below see the misc item and not an empty
                                 ' code.
-                                strClass = paramMiscStock
+                                itemCode = paramMiscStock
                                 If pRecordAmtStep4.ItemCode <> String.Empty Then
-                                    strClass = pRecordAmtStep4.ItemCode
+                                    itemCode = pRecordAmtStep4.ItemCode
                                 Else
-                                    pRecordAmtStep4.ItemCode = strClass
+                                    pRecordAmtStep4.ItemCode = itemCode
                                 End If
 
                                 ' Only codes missing from QuickBooks are collected, each once, and
                                 ' they are passed to CheckException before any tax or bill work.
-                                If strClass <> String.Empty AndAlso Not itemNameCollection.Contains(strClass) _
-                                    AndAlso Not Items.Existed(strClass) Then
-                                    itemNameCollection.Add(strClass)
+                                If itemCode <> String.Empty AndAlso Not itemNameCollection.Contains(itemCode) _
+                                    AndAlso Not Items.Existed(itemCode) Then
+                                    itemNameCollection.Add(itemCode)
                                 End If
                             Next
                         End If
@@ -455,10 +452,10 @@ Partial Public Class Download
                                     ' it still has no tax code, so a misc line keeps the default
                                     ' chosen above.
                                     If pRecordAmtStep5.ItemCode <> paramMiscStock OrElse pRecordAmtStep5.TaxCode = String.Empty Then
-                                        deposittoAccountRef = Items.GetItemsPurchTaxCodeRef(pRecordAmtStep5.ItemCode)
-                                        If deposittoAccountRef IsNot Nothing AndAlso deposittoAccountRef.FullName.GetValue() <> String.Empty Then
-                                            pRecordAmtStep5.TaxCode = deposittoAccountRef.FullName.GetValue()
-                                            pRecordAmtStep5.TaxCodeId = deposittoAccountRef.ListID.GetValue()
+                                        taxCodeRef = Items.GetItemsPurchTaxCodeRef(pRecordAmtStep5.ItemCode)
+                                        If taxCodeRef IsNot Nothing AndAlso taxCodeRef.FullName.GetValue() <> String.Empty Then
+                                            pRecordAmtStep5.TaxCode = taxCodeRef.FullName.GetValue()
+                                            pRecordAmtStep5.TaxCodeId = taxCodeRef.ListID.GetValue()
                                         End If
                                     End If
                                 End If
@@ -483,7 +480,7 @@ Partial Public Class Download
                             End If
                         Next
 
-                        For Each vendoID In rec.Keys
+                        For Each supplier In rec.Keys
                             ' The missing-date fallback uses the file's last write date. A
                             ' Date.MinValue record only gets this far if the closing-date check
                             ' above let it through.
@@ -497,13 +494,13 @@ Partial Public Class Download
 
                             End If
 
-                            If rec(vendoID) > 0 Then
+                            If rec(supplier) > 0 Then
                                 '-> Bill add
-                                BuildBillAddRq(myMsgSetRq, pRecordStep6, vendoID)
+                                BuildBillAddRq(myMsgSetRq, pRecordStep6, supplier)
 
-                            ElseIf rec(vendoID) < 0 Then
+                            ElseIf rec(supplier) < 0 Then
                                 '-> Credit add
-                                VendorCreditAdd.BuildVendorCreditAddRq(myMsgSetRq, pRecordStep6, vendoID)
+                                VendorCreditAdd.BuildVendorCreditAddRq(myMsgSetRq, pRecordStep6, supplier)
 
                             End If
                         Next
@@ -511,7 +508,7 @@ Partial Public Class Download
                     End If
                 Next
 
-                Dim ErrMgs As String = String.Empty
+                Dim errorMessage As String = String.Empty
 
 
                 ' All bills and credits go out in one message set, and each response is checked
@@ -521,7 +518,7 @@ Partial Public Class Download
                     For i As Integer = 0 To responseSet.Count - 1
                         If responseSet.GetAt(i).StatusCode <> 0 Then
                             needToDeleted = True
-                            ErrMgs += String.Format("[{0}]{1}", responseSet.GetAt(i).StatusCode, responseSet.GetAt(i).StatusMessage) & vbNewLine
+                            errorMessage += String.Format("[{0}]{1}", responseSet.GetAt(i).StatusCode, responseSet.GetAt(i).StatusMessage) & vbNewLine
                         End If
                     Next
                 End If
@@ -538,10 +535,10 @@ Partial Public Class Download
                             Select Case responseSet.GetAt(i).Detail.Type.GetAsString()
                                 Case "BillRet"
                                     txnID = (DirectCast(responseSet.GetAt(i).Detail, IBillRet)).TxnID.GetValue()
-                                    TxnDel.Deleted(txnID, ENTxnDelType.ttdtBill)
+                                    TxnDel.Deleted(txnID, ENTxnDelType.tdtBill)
                                 Case "VendorCreditRet"
                                     txnID = (DirectCast(responseSet.GetAt(i).Detail, IVendorCreditRet)).TxnID.GetValue()
-                                    TxnDel.Deleted(txnID, ENTxnDelType.ttdtVendorCredit)
+                                    TxnDel.Deleted(txnID, ENTxnDelType.tdtVendorCredit)
                             End Select
 
                         End If
@@ -550,11 +547,11 @@ Partial Public Class Download
                 '</Delete Bill if one bill error>
 
                 If needToDeleted Then
-                    Log(ErrMgs)
-                    UpdateStatusMessage(ErrMgs)
+                    Log(errorMessage)
+                    UpdateStatusMessage(errorMessage)
                     ' The combined status messages are logged, shown, and then thrown, so the file
-                    ' is not moved and DonloadFiles reports it as a warning.
-                    Throw New InformationException("Error occurred during create a bill/vendor credit. " & vbNewLine & ErrMgs)
+                    ' is not moved and DownloadFiles reports it as a warning.
+                    Throw New InformationException("Error occurred during create a bill/vendor credit. " & vbNewLine & errorMessage)
 
                 End If
 
@@ -572,7 +569,7 @@ Partial Public Class Download
 
         Catch ex2 As Exception
             UpdateStatusMessage(ex2.ToString())
-            ' The original exception is kept as InnerException, because DonloadFiles checks
+            ' The original exception is kept as InnerException, because DownloadFiles checks
             ' InnerException for InformationException. That is how a closing-date or bill failure
             ' in this file reaches the user as a warning and not as error options.
             Throw New Exception("Error Occurred during processing of file " + FileName, ex2)

@@ -26,7 +26,7 @@ Partial Public Class Download
 
     End Sub
 
-    Protected Sub DonloadFiles()
+    Protected Sub DownloadFiles()
         UpdateStatusMessage("Getting Files...")
 
         ProgressBar1.Maximum = 100
@@ -50,7 +50,7 @@ Partial Public Class Download
             ' but still reaches Finally.
             Select Case FinancialType
                 Case IntegrationType.MYOB
-                    MYOBIntegratioinProcess()
+                    MYOBIntegrationProcess()
                 Case IntegrationType.QUICKBOOKS
                     QuickBooksIntegrationProcess()
             End Select
@@ -104,7 +104,7 @@ Partial Public Class Download
 #End Region
 
 #Region "MYOB"
-    Private Sub MYOBIntegratioinProcess()
+    Private Sub MYOBIntegrationProcess()
         ' When MYOB cannot be opened, the process returns quietly and the report still follows.
         If OpenMyob() = False Then Exit Sub
 
@@ -115,10 +115,10 @@ Partial Public Class Download
         dtdefaultTerms = SelectMyob("SELECT * FROM Terms where TermsID = '" & paramDefaultTerms.ToString.Replace("'", "''") & "'")
 
         Dim MYOBProductID As String = GetMYOBProductID()
-        ' These products turn multi-location off. For any other product, mutilocation keeps its
+        ' These products turn multi-location off. For any other product, multiLocation keeps its
         ' current value.
         If MYOBProductID.ToLower = "accounting" Or MYOBProductID.ToLower = "accounting plus" Or MYOBProductID.ToLower = "accounting_plus" Or MYOBProductID.ToLower = "standard" Or MYOBProductID.ToLower = "plus" Then
-            mutilocation = False
+            multiLocation = False
         End If
 
         ' Only the first LinkedAccounts row is read. An empty result throws here before any file
@@ -176,7 +176,6 @@ Partial Public Class Download
     Private Sub QuickBooksIntegrationProcess()
         dtCustomerCRPayments = New CustomerCreditPayment
 
-        Dim isException As Boolean = False
         QuickBooksAPI.Utility.OpenConnection()
         UpdateStatusMessage("Connected Successfully to QuickBooks.")
 
@@ -234,8 +233,7 @@ Partial Public Class Download
         ' * Get the list of the class list is not existed 
         Dim vendorCodeList As New List(Of String)
         Dim locationList As New List(Of String)
-        Dim vendorExistedList As New List(Of String)
-        Dim invoiceNoExisted As New ArrayList
+        Dim missingItemCodes As New ArrayList
         Dim Purchases As WindowsApplication1.ValsaVex.Data.Purchases = Nothing
         Try
             Purchases = DirectCast(WindowsApplication1.ValsaVex.Data.Controllers.GetValsaVexDataObject(FileName, GetType(WindowsApplication1.ValsaVex.Data.Purchases)), WindowsApplication1.ValsaVex.Data.Purchases)
@@ -298,8 +296,8 @@ Partial Public Class Download
                 End If
 
                 If locationList.Count > 0 Then
-                    For Each lociNmae As String In locationList
-                        Dim response As Interop.QBFC8.IResponse = QuickBooksAPI.ClassList.Insert(lociNmae)
+                    For Each locationName As String In locationList
+                        Dim response As Interop.QBFC8.IResponse = QuickBooksAPI.ClassList.Insert(locationName)
                         ' A class insert with a non-zero status fails the file. The vendor inserts
                         ' above do not read a status.
                         If Not response.StatusCode = 0 Then
@@ -310,20 +308,20 @@ Partial Public Class Download
                 End If
 
                 If Not Purchases Is Nothing AndAlso Not (Purchases.PurchaseCollection Is Nothing) Then
-                    For Each PurchsaeTempProdcut As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
-                        If Not PurchsaeTempProdcut.PurchaseAmtsCollection Is Nothing Then
-                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In PurchsaeTempProdcut.PurchaseAmtsCollection
+                    For Each purchase As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
+                        If Not purchase.PurchaseAmtsCollection Is Nothing Then
+                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In purchase.PurchaseAmtsCollection
 
-                                ' This local shadows the field. A line with no item code is given
+                                ' A line with no item code is given
                                 ' the misc stock code, and that change stays on the line for the
                                 ' tax and bill steps.
-                                Dim paramMiscStock As String = Me.paramMiscStock
-                                If Not PurchaseAmt.ItemCode = String.Empty Then paramMiscStock = PurchaseAmt.ItemCode Else PurchaseAmt.ItemCode = paramMiscStock
+                                Dim itemCode As String = paramMiscStock
+                                If Not PurchaseAmt.ItemCode = String.Empty Then itemCode = PurchaseAmt.ItemCode Else PurchaseAmt.ItemCode = itemCode
 
                                 ' Item codes missing from QuickBooks are collected once each.
-                                If Not paramMiscStock = String.Empty AndAlso Not invoiceNoExisted.Contains(paramMiscStock) Then
-                                    If Not QuickBooksAPI.Items.Existed(paramMiscStock) Then
-                                        invoiceNoExisted.Add(paramMiscStock)
+                                If Not itemCode = String.Empty AndAlso Not missingItemCodes.Contains(itemCode) Then
+                                    If Not QuickBooksAPI.Items.Existed(itemCode) Then
+                                        missingItemCodes.Add(itemCode)
                                     End If
 
                                 End If
@@ -332,12 +330,12 @@ Partial Public Class Download
                     Next
                 End If
 
-                CheckException(invoiceNoExisted)
+                CheckException(missingItemCodes)
 
                 If Not Purchases Is Nothing AndAlso Not (Purchases.PurchaseCollection Is Nothing) Then
-                    For Each PurchasePro As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
-                        If Not PurchasePro.PurchaseAmtsCollection Is Nothing Then
-                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In PurchasePro.PurchaseAmtsCollection
+                    For Each purchase As WindowsApplication1.ValsaVex.Data.Purchase In Purchases.PurchaseCollection
+                        If Not purchase.PurchaseAmtsCollection Is Nothing Then
+                            For Each PurchaseAmt As WindowsApplication1.ValsaVex.Data.PurchaseAmts In purchase.PurchaseAmtsCollection
 
                                 ' A line with GST gets the default purchase tax code when one is
                                 ' set. Every other line gets the tax-free default when that one is
@@ -348,19 +346,19 @@ Partial Public Class Download
                                     PurchaseAmt.TaxCode = paramDefaultPurchaseTaxFree
                                 End If
 
-                                ' Here paramMiscStock is the field again. Any item other than misc
+                                ' Any item other than misc
                                 ' stock, or misc stock still without a tax code, takes the item's
                                 ' purchase tax code from QuickBooks, which replaces the default.
                                 If PurchaseAmt.ItemCode <> String.Empty AndAlso
                                    (PurchaseAmt.ItemCode <> paramMiscStock OrElse PurchaseAmt.TaxCode = String.Empty) Then
                                     'Get Tax Codes
-                                    Dim itemNumberInfoRet As Interop.QBFC8.IQBBaseRef = QuickBooksAPI.Items.GetItemsPurchTaxCodeRef(PurchaseAmt.ItemCode)
+                                    Dim taxCodeRef As Interop.QBFC8.IQBBaseRef = QuickBooksAPI.Items.GetItemsPurchTaxCodeRef(PurchaseAmt.ItemCode)
                                     ' The tax code and its ListID change only when QuickBooks
                                     ' returns a non-empty name, so otherwise the default chosen
                                     ' above is kept.
-                                    If Not itemNumberInfoRet Is Nothing AndAlso itemNumberInfoRet.FullName.GetValue <> String.Empty Then
-                                        PurchaseAmt.TaxCode = itemNumberInfoRet.FullName.GetValue
-                                        PurchaseAmt.TaxCodeId = itemNumberInfoRet.ListID.GetValue
+                                    If Not taxCodeRef Is Nothing AndAlso taxCodeRef.FullName.GetValue <> String.Empty Then
+                                        PurchaseAmt.TaxCode = taxCodeRef.FullName.GetValue
+                                        PurchaseAmt.TaxCodeId = taxCodeRef.ListID.GetValue
                                     End If
                                 End If
                             Next
@@ -465,7 +463,7 @@ Partial Public Class Download
         Catch ex As Exception
             UpdateStatusMessage(ex.ToString)
             ' Every failure is wrapped in a plain Exception that carries the file name, so an
-            ' InformationException raised here reaches DonloadFiles as the InnerException.
+            ' InformationException raised here reaches DownloadFiles as the InnerException.
             Throw New Exception("Error Occurred during processing of file " & FileName, ex)
         End Try
     End Sub

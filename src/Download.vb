@@ -11,8 +11,6 @@ Imports Microsoft.Win32
 Partial Public Class Download
     Inherits System.Windows.Forms.Form
 
-    'Begin Start
-
 #Region "Class Level Variable"
     Dim fileUtility As FileUtility
 
@@ -59,7 +57,7 @@ Partial Public Class Download
     ''' the form is being constructed.
     ''' </summary>
     Dim LocalDrive As String = IIf(System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString.EndsWith("\"), System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString, System.Configuration.ConfigurationManager.AppSettings("LocalFiles").ToString & "\")
-    Dim mutilocation As Boolean = True
+    Dim multiLocation As Boolean = True
 #End Region
 
     Dim dtCustomerCRPayments As New CustomerCreditPayment
@@ -331,7 +329,7 @@ Partial Public Class Download
         EnableInegarteButtonInvoke(False)
 
         ''start download on a separate thread
-        downloadThread = New Thread(AddressOf DonloadFiles)
+        downloadThread = New Thread(AddressOf DownloadFiles)
         ' Runs on its own thread so the form keeps repainting during a long transfer.
         downloadThread.Start()
 
