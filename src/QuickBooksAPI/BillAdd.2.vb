@@ -12,11 +12,11 @@ Public Class BillAdd
         Try
             ' Requests the Australian edition and qbXML 6.1. sessionManager must already hold an
             ' open session before DoRequests runs.
-            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).CreateMsgSetRequest("AU", 6, 1)
+            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = sessionManager.CreateMsgSetRequest("AU", 6, 1)
             requestMsgSet.Attributes.OnError = Interop.QBFC8.ENRqOnError.roeContinue
             BuildBillAddRq(requestMsgSet, _purchase)
 
-            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).DoRequests(requestMsgSet)
+            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = sessionManager.DoRequests(requestMsgSet)
             ' Only one request is appended, so at most one response comes back. If none returns,
             ' the result is Nothing, and callers must also check StatusCode.
             If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
@@ -71,11 +71,11 @@ Public Class BillAdd
     Public Shared Function Insert(_purchase As ValsaVex.Data.Purchase, _purchaseAmt As ValsaVex.Data.PurchaseAmts) As Interop.QBFC8.IResponse
         Dim ret As Interop.QBFC8.IResponse = Nothing
         Try
-            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).CreateMsgSetRequest("AU", 6, 1)
+            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = sessionManager.CreateMsgSetRequest("AU", 6, 1)
             requestMsgSet.Attributes.OnError = Interop.QBFC8.ENRqOnError.roeContinue
             BuildBillAddRq(requestMsgSet, _purchase, _purchaseAmt)
 
-            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).DoRequests(requestMsgSet)
+            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = sessionManager.DoRequests(requestMsgSet)
             If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
                 ret = responseMsgSet.ResponseList.GetAt(0)
             End If

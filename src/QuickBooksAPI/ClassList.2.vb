@@ -12,11 +12,11 @@ Public Class ClassList
     Public Shared Function Existed(ClassName As String) As Boolean
         Dim ret As Boolean = False
         Try
-            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).CreateMsgSetRequest("AU", 6, 1)
+            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = sessionManager.CreateMsgSetRequest("AU", 6, 1)
             requestMsgSet.Attributes.OnError = Interop.QBFC8.ENRqOnError.roeContinue
             BuildClassQueryRq(requestMsgSet, ClassName)
 
-            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).DoRequests(requestMsgSet)
+            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = sessionManager.DoRequests(requestMsgSet)
             If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
                 Dim response As Interop.QBFC8.IResponse = responseMsgSet.ResponseList.GetAt(0)
                 If response.StatusCode = 0 Then
@@ -36,11 +36,11 @@ Public Class ClassList
     Public Shared Function Insert(ClassName As String) As Interop.QBFC8.IResponse
         Dim ret As Interop.QBFC8.IResponse = Nothing
         Try
-            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).CreateMsgSetRequest("AU", 6, 1)
+            Dim requestMsgSet As Interop.QBFC8.IMsgSetRequest = sessionManager.CreateMsgSetRequest("AU", 6, 1)
             requestMsgSet.Attributes.OnError = Interop.QBFC8.ENRqOnError.roeContinue
             BuildClassAddQueryRq(requestMsgSet, ClassName)
 
-            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = DirectCast(sessionManager, Interop.QBFC8.IQBSessionManager).DoRequests(requestMsgSet)
+            Dim responseMsgSet As Interop.QBFC8.IMsgSetResponse = sessionManager.DoRequests(requestMsgSet)
             If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
                 ret = responseMsgSet.ResponseList.GetAt(0)
             End If
