@@ -13,7 +13,7 @@ Public Class CheckAdd
         checkAdd.RefNumber.SetValue(_Payment.Invoiceno)
         checkAdd.TxnDate.SetValue(_Payment.Date)
         ' Cuts the memo to the field's maximum length.
-        If _Payment.Type.ToString.Length < checkAdd.Memo.GetMaxLength Then
+        If _Payment.Type.Length < checkAdd.Memo.GetMaxLength Then
             checkAdd.Memo.SetValue(_Payment.Type)
         Else
             checkAdd.Memo.SetValue(_Payment.Type.Substring(0, checkAdd.Memo.GetMaxLength))

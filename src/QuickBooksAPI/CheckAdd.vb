@@ -19,7 +19,7 @@ Namespace QuickBooksAPI
             CheckAddRq.TxnDate.SetValue(_Payment.Date)
             ' The memo is cut to the field's maximum length. A type exactly that long keeps its
             ' full text.
-            If _Payment.Type.ToString.Length < CheckAddRq.Memo.GetMaxLength Then
+            If _Payment.Type.Length < CheckAddRq.Memo.GetMaxLength Then
                 CheckAddRq.Memo.SetValue(_Payment.Type)
             Else
                 CheckAddRq.Memo.SetValue(_Payment.Type.Substring(0, CheckAddRq.Memo.GetMaxLength))
