@@ -14,7 +14,7 @@ Namespace QuickBooksAPI
         ''' </summary>
         Public Shared Sub BuildInvoiceAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal _invoice As ValsaVex.Data.Invoice)
             Dim invoiceAddRq As IInvoiceAdd = requestMsgSet.AppendInvoiceAddRq()
-            Dim factorycode As String = String.Empty
+            Dim CustomerName As String = String.Empty
 
             ' The customer is referenced by full name, so the built name must match the QuickBooks
             ' customer exactly. Code "0" uses the company name as is, with no suffix. Any other
@@ -22,27 +22,27 @@ Namespace QuickBooksAPI
             ' code 17 gives "Acme (17)", and a 30-character name keeps its first 25 characters
             ' plus " (17)".
             If _invoice.Customer.CustomerCode = "0" Then
-                factorycode = _invoice.Customer.CoName
+                CustomerName = _invoice.Customer.CoName
             Else
                 If _invoice.Customer.CoName.Length > 0 Then
                     If _invoice.Customer.CoName.Length < 25 Then
-                        factorycode = _invoice.Customer.CoName & String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                        CustomerName = _invoice.Customer.CoName & String.Format(" ({0})", _invoice.Customer.CustomerCode)
                     Else
-                        factorycode = _invoice.Customer.CoName.Substring(0, 25) & String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                        CustomerName = _invoice.Customer.CoName.Substring(0, 25) & String.Format(" ({0})", _invoice.Customer.CustomerCode)
                     End If
                 Else
                     ' With no company name, the first and last names are used. Trim drops the
                     ' stray space when either one is empty.
-                    factorycode = String.Format("{0} {1}", _invoice.Customer.Name, _invoice.Customer.Surname).Trim()
+                    CustomerName = String.Format("{0} {1}", _invoice.Customer.Name, _invoice.Customer.Surname).Trim()
 
-                    If factorycode.Length < 25 Then
-                        factorycode += String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                    If CustomerName.Length < 25 Then
+                        CustomerName += String.Format(" ({0})", _invoice.Customer.CustomerCode)
                     Else
-                        factorycode = factorycode.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                        CustomerName = CustomerName.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
                     End If
                 End If
             End If
-            invoiceAddRq.CustomerRef.FullName.SetValue(factorycode)
+            invoiceAddRq.CustomerRef.FullName.SetValue(CustomerName)
 
             invoiceAddRq.ClassRef.FullName.SetValue(_invoice.SaleLocation)
             ' The receivables account, like the terms below, is set only when its setting is
