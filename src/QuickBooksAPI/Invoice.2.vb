@@ -169,7 +169,7 @@ Namespace QuickBooksAPI
         ''' no detail. Any failure is rethrown as a QuickBooksException.
         ''' </summary>
         Public Shared Function Load(ByVal RefNumber As String) As IInvoiceRet
-            Dim item As IInvoiceRet = Nothing
+            Dim result As IInvoiceRet = Nothing
             Try
                 ' The country code and qbXML version passed here must be ones the connected
                 ' QuickBooks accepts. All callers in these classes use the same values.
@@ -180,17 +180,17 @@ Namespace QuickBooksAPI
                 If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 AndAlso responseMsgSet.ResponseList.GetAt(0).Detail IsNot Nothing Then
                     ' Only the first match is returned when several invoices share a reference
                     ' number.
-                    item = DirectCast(responseMsgSet.ResponseList.GetAt(0).Detail, IInvoiceRetList).GetAt(0)
+                    result = DirectCast(responseMsgSet.ResponseList.GetAt(0).Detail, IInvoiceRetList).GetAt(0)
                 End If
             Catch qbEx As Exception
                 Throw New QuickBooksException("Error occurred during loading invoice. " + vbCrLf + qbEx.Message, qbEx)
             End Try
-            Return item
+            Return result
         End Function
 
         Private Shared Sub BuildInvoiceQueryRq(ByVal requestMsgSet As IMsgSetRequest, ByVal RefNumber As String)
-            Dim itemQueryRq As IInvoiceQuery = requestMsgSet.AppendInvoiceQueryRq()
-            itemQueryRq.ORInvoiceQuery.RefNumberList.Add(RefNumber)
+            Dim invoiceQuery As IInvoiceQuery = requestMsgSet.AppendInvoiceQueryRq()
+            invoiceQuery.ORInvoiceQuery.RefNumberList.Add(RefNumber)
         End Sub
     End Class
 End Namespace

@@ -51,16 +51,16 @@ Namespace QuickBooksAPI
         End Function
 
         Private Shared Sub BuildPaymentMethodQueryRq(ByVal requestMsgSet As IMsgSetRequest, ByVal PaymentMethodName As String)
-            Dim itemQueryRq As IPaymentMethodQuery = requestMsgSet.AppendPaymentMethodQueryRq()
+            Dim PaymentMethodQuery As IPaymentMethodQuery = requestMsgSet.AppendPaymentMethodQueryRq()
             ' Set field value for FullName
-            itemQueryRq.ORPaymentMethodListQuery.FullNameList.Add(PaymentMethodName)
+            PaymentMethodQuery.ORPaymentMethodListQuery.FullNameList.Add(PaymentMethodName)
         End Sub
         ''' <summary>
         ''' Only the name is set, so the new method takes QuickBooks defaults for everything else.
         ''' </summary>
         Private Shared Sub BuildPaymentMethodAddQueryRq(ByVal requestMsgSet As IMsgSetRequest, ByVal PaymentMethodName As String)
-            Dim itemQueryRq As IPaymentMethodAdd = requestMsgSet.AppendPaymentMethodAddRq()
-            itemQueryRq.Name.SetValue(PaymentMethodName)
+            Dim PaymentMethodAdd As IPaymentMethodAdd = requestMsgSet.AppendPaymentMethodAddRq()
+            PaymentMethodAdd.Name.SetValue(PaymentMethodName)
         End Sub
 
     End Class
