@@ -198,7 +198,7 @@ Public Class Customer
     ''' Fills a CustomerAdd request. Only ListID is asked back in the response.
     ''' </summary>
     Private Shared Sub BuildCustomerAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal cpCustomer As ValsaVex.Data.Customer)
-        Dim tranDetail, Contact, CustomerAdd As String
+        Dim shAddress, Contact, Address As String
         Dim CustomerName As String = String.Empty
         Dim Add As ICustomerAdd = requestMsgSet.AppendCustomerAddRq
 
@@ -251,9 +251,9 @@ Public Class Customer
 
         ' This joins the two address lines, e.g. "12 High St" and "Unit 4" become "12 High St,
         ' Unit 4". An empty Add2 adds no comma.
-        CustomerAdd = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
-        If CustomerAdd.Length > Add.BillAddress.Addr4.GetMaxLength Then
-            CustomerAdd = CustomerAdd.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
+        Address = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
+        If Address.Length > Add.BillAddress.Addr4.GetMaxLength Then
+            Address = Address.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
         End If
 
         'Set field value for Name
@@ -286,7 +286,7 @@ Public Class Customer
         ' Add1/Add2.
         Add.BillAddress.Addr2.SetValue(Contact)
         Add.BillAddress.Addr3.SetValue(cpCustomer.Add)
-        Add.BillAddress.Addr4.SetValue(CustomerAdd)
+        Add.BillAddress.Addr4.SetValue(Address)
         Add.BillAddress.City.SetValue(cpCustomer.Sub)
         Add.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
 
@@ -320,13 +320,13 @@ Public Class Customer
         End If
 
         If cpCustomer.SHADD1 <> String.Empty Then
-            tranDetail = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
-            If tranDetail.Length > Add.ShipAddress.Addr4.GetMaxLength Then
-                tranDetail = tranDetail.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
+            shAddress = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
+            If shAddress.Length > Add.ShipAddress.Addr4.GetMaxLength Then
+                shAddress = shAddress.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
             End If
-            Add.ShipAddress.Addr4.SetValue(tranDetail)
+            Add.ShipAddress.Addr4.SetValue(shAddress)
         Else
-            Add.ShipAddress.Addr4.SetValue(CustomerAdd)
+            Add.ShipAddress.Addr4.SetValue(Address)
         End If
 
         If cpCustomer.SHSUB <> String.Empty Then
@@ -374,7 +374,7 @@ Public Class Customer
     ''' the differences noted below.
     ''' </summary>
     Private Shared Sub BuildCustomerModRq(ByVal requestMsgSet As IMsgSetRequest, ByVal ListID As String, ByVal EditSequence As String, ByVal cpCustomer As ValsaVex.Data.Customer)
-        Dim tranDetail, Contact, CustomerAdd As String
+        Dim shAddress, Contact, Address As String
         Dim CustomerName As String = String.Empty
 
         Dim Add As ICustomerMod = requestMsgSet.AppendCustomerModRq()
@@ -436,9 +436,9 @@ Public Class Customer
             cpCustomer.Add = cpCustomer.Add.Substring(0, Add.BillAddress.Addr3.GetMaxLength)
         End If
 
-        CustomerAdd = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
-        If CustomerAdd.Length > Add.BillAddress.Addr4.GetMaxLength Then
-            CustomerAdd = CustomerAdd.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
+        Address = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
+        If Address.Length > Add.BillAddress.Addr4.GetMaxLength Then
+            Address = Address.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
         End If
 
         'Set field value for Name
@@ -467,7 +467,7 @@ Public Class Customer
         Add.BillAddress.Addr1.SetValue(cpCustomer.CoName)
         Add.BillAddress.Addr2.SetValue(Contact)
         Add.BillAddress.Addr3.SetValue(cpCustomer.Add)
-        Add.BillAddress.Addr4.SetValue(CustomerAdd)
+        Add.BillAddress.Addr4.SetValue(Address)
         Add.BillAddress.City.SetValue(cpCustomer.Sub)
         Add.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
 
@@ -499,13 +499,13 @@ Public Class Customer
         End If
 
         If cpCustomer.SHADD1 <> String.Empty Then
-            tranDetail = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
-            If tranDetail.Length > Add.ShipAddress.Addr4.GetMaxLength Then
-                tranDetail = tranDetail.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
+            shAddress = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
+            If shAddress.Length > Add.ShipAddress.Addr4.GetMaxLength Then
+                shAddress = shAddress.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
             End If
-            Add.ShipAddress.Addr4.SetValue(tranDetail)
+            Add.ShipAddress.Addr4.SetValue(shAddress)
         Else
-            Add.ShipAddress.Addr4.SetValue(CustomerAdd)
+            Add.ShipAddress.Addr4.SetValue(Address)
         End If
 
         If cpCustomer.SHSUB <> String.Empty Then
