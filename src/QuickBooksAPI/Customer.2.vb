@@ -218,7 +218,7 @@ Public Class Customer
     ''' </summary>
     Private Shared Sub BuildCustomerAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal cpCustomer As WindowsApplication1.ValsaVex.Data.Customer)
         Dim Name As String = String.Empty
-        Dim Name2 As String
+        Dim Contact As String
         Dim Address As String
         Dim CustomerAdd As ICustomerAdd
         CustomerAdd = requestMsgSet.AppendCustomerAddRq()
@@ -248,9 +248,9 @@ Public Class Customer
             End If
         End If
 
-        Name2 = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
-        If Name2.Length > CustomerAdd.BillAddress.Addr2.GetMaxLength Then
-            Name2 = Name2.Substring(0, CustomerAdd.BillAddress.Addr2.GetMaxLength)
+        Contact = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
+        If Contact.Length > CustomerAdd.BillAddress.Addr2.GetMaxLength Then
+            Contact = Contact.Substring(0, CustomerAdd.BillAddress.Addr2.GetMaxLength)
         End If
 
         ' The truncations below write back into cpCustomer, so the caller's object holds the
@@ -294,7 +294,7 @@ Public Class Customer
         CustomerAdd.FirstName.SetValue(cpCustomer.Name)
         CustomerAdd.LastName.SetValue(cpCustomer.Surname)
         CustomerAdd.BillAddress.Addr1.SetValue(cpCustomer.CoName)
-        CustomerAdd.BillAddress.Addr2.SetValue(Name2)
+        CustomerAdd.BillAddress.Addr2.SetValue(Contact)
         CustomerAdd.BillAddress.Addr3.SetValue(cpCustomer.Add)
         CustomerAdd.BillAddress.Addr4.SetValue(Address)
         CustomerAdd.BillAddress.City.SetValue(cpCustomer.Sub)
@@ -318,7 +318,7 @@ Public Class Customer
             End If
             CustomerAdd.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
         Else
-            CustomerAdd.ShipAddress.Addr2.SetValue(Name2)
+            CustomerAdd.ShipAddress.Addr2.SetValue(Contact)
         End If
 
         If cpCustomer.SHADD <> String.Empty Then
@@ -385,12 +385,12 @@ Public Class Customer
     End Sub
 
     ''' <summary>
-    ''' Builds a CustomerMod with the same field rules as the add, with two differences: Name2
+    ''' Builds a CustomerMod with the same field rules as the add, with two differences: Contact
     ''' prefers the company name, and the phones are sent as is, with no fallback.
     ''' </summary>
     Private Shared Sub BuildCustomerModRq(ByVal requestMsgSet As IMsgSetRequest, ByVal ListID As String, ByVal EditSequence As String, ByVal cpCustomer As WindowsApplication1.ValsaVex.Data.Customer)
         Dim Name As String = String.Empty
-        Dim Name2 As String
+        Dim Contact As String
         Dim Address As String
 
         Dim CustomerMod As ICustomerMod
@@ -420,17 +420,17 @@ Public Class Customer
             End If
         End If
 
-        Name2 = String.Empty
+        Contact = String.Empty
         If cpCustomer.CoName.Length > 0 Then
             If cpCustomer.CoName.Length < CustomerMod.BillAddress.Addr1.GetMaxLength Then
-                Name2 = cpCustomer.CoName
+                Contact = cpCustomer.CoName
             Else
-                Name2 = cpCustomer.CoName.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
+                Contact = cpCustomer.CoName.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
             End If
         Else
-            Name2 = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
-            If Name2.Length > CustomerMod.BillAddress.Addr1.GetMaxLength Then
-                Name2 = Name2.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
+            Contact = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
+            If Contact.Length > CustomerMod.BillAddress.Addr1.GetMaxLength Then
+                Contact = Contact.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
             End If
         End If
 
@@ -470,7 +470,7 @@ Public Class Customer
         CustomerMod.FirstName.SetValue(cpCustomer.Name)
         CustomerMod.LastName.SetValue(cpCustomer.Surname)
         CustomerMod.BillAddress.Addr1.SetValue(cpCustomer.CoName)
-        CustomerMod.BillAddress.Addr2.SetValue(Name2)
+        CustomerMod.BillAddress.Addr2.SetValue(Contact)
         CustomerMod.BillAddress.Addr3.SetValue(cpCustomer.Add)
         CustomerMod.BillAddress.Addr4.SetValue(Address)
         CustomerMod.BillAddress.City.SetValue(cpCustomer.Sub)
@@ -491,7 +491,7 @@ Public Class Customer
             End If
             CustomerMod.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
         Else
-            CustomerMod.ShipAddress.Addr2.SetValue(Name2)
+            CustomerMod.ShipAddress.Addr2.SetValue(Contact)
         End If
 
         If cpCustomer.SHADD <> String.Empty Then
