@@ -59,22 +59,22 @@ Namespace QuickBooksAPI
             End If
             If _purchase.PurchaseAmtsCollection IsNot Nothing Then
 
-                For Each _purhcaseAmount As ValsaVex.Data.PurchaseAmts In _purchase.PurchaseAmtsCollection
+                For Each _purchaseAmt As ValsaVex.Data.PurchaseAmts In _purchase.PurchaseAmtsCollection
                     Dim _VendorItemLineAdd As IORItemLineAdd = VendorCreditAdd.ORItemLineAddList.Append()
 
-                    _VendorItemLineAdd.ItemLineAdd.ItemRef.FullName.SetValue(_purhcaseAmount.ItemCode)
-                    _VendorItemLineAdd.ItemLineAdd.Desc.SetValue(_purhcaseAmount.ItemDescription)
+                    _VendorItemLineAdd.ItemLineAdd.ItemRef.FullName.SetValue(_purchaseAmt.ItemCode)
+                    _VendorItemLineAdd.ItemLineAdd.Desc.SetValue(_purchaseAmt.ItemDescription)
                     ' Quantity 1 with the subtotal as unit cost makes the line total equal the
                     ' reversed subtotal. For example, a subtotal of -40 gives a cost and a line
                     ' total of 40.
                     _VendorItemLineAdd.ItemLineAdd.Quantity.SetValue(1)
-                    _VendorItemLineAdd.ItemLineAdd.Cost.SetValue(Convert.ToDouble(_purhcaseAmount.Subtotal * -1))
+                    _VendorItemLineAdd.ItemLineAdd.Cost.SetValue(Convert.ToDouble(_purchaseAmt.Subtotal * -1))
                     ' The purchase location is sent as the QuickBooks class.
-                    _VendorItemLineAdd.ItemLineAdd.ClassRef.FullName.SetValue(_purhcaseAmount.Location)
+                    _VendorItemLineAdd.ItemLineAdd.ClassRef.FullName.SetValue(_purchaseAmt.Location)
 
                     ' An empty tax code leaves the line without a sales tax code.
-                    If _purhcaseAmount.TaxCode <> String.Empty Then
-                        _VendorItemLineAdd.ItemLineAdd.SalesTaxCodeRef.FullName.SetValue(_purhcaseAmount.TaxCode)
+                    If _purchaseAmt.TaxCode <> String.Empty Then
+                        _VendorItemLineAdd.ItemLineAdd.SalesTaxCodeRef.FullName.SetValue(_purchaseAmt.TaxCode)
 
                     End If
                 Next
@@ -158,19 +158,19 @@ Namespace QuickBooksAPI
                 VendorCreditAdd.RefNumber.SetValue(_purchase.Invoiceno)
             End If
             If _purchase.PurchaseAmtsCollection IsNot Nothing Then
-                For Each _purhcaseAmount As ValsaVex.Data.PurchaseAmts In _purchase.PurchaseAmtsCollection
-                    If _purhcaseAmount.SupplierCode = _suppliercode Then
+                For Each _purchaseAmt As ValsaVex.Data.PurchaseAmts In _purchase.PurchaseAmtsCollection
+                    If _purchaseAmt.SupplierCode = _suppliercode Then
                         Dim _VendorItemLineAdd As IORItemLineAdd = VendorCreditAdd.ORItemLineAddList.Append()
 
-                        _VendorItemLineAdd.ItemLineAdd.ItemRef.FullName.SetValue(_purhcaseAmount.ItemCode)
-                        _VendorItemLineAdd.ItemLineAdd.Desc.SetValue(_purhcaseAmount.ItemDescription)
+                        _VendorItemLineAdd.ItemLineAdd.ItemRef.FullName.SetValue(_purchaseAmt.ItemCode)
+                        _VendorItemLineAdd.ItemLineAdd.Desc.SetValue(_purchaseAmt.ItemDescription)
                         _VendorItemLineAdd.ItemLineAdd.Quantity.SetValue(1)
                         'Reverse the value
-                        _VendorItemLineAdd.ItemLineAdd.Cost.SetValue(Convert.ToDouble(_purhcaseAmount.Subtotal * -1))
-                        _VendorItemLineAdd.ItemLineAdd.ClassRef.FullName.SetValue(_purhcaseAmount.Location)
+                        _VendorItemLineAdd.ItemLineAdd.Cost.SetValue(Convert.ToDouble(_purchaseAmt.Subtotal * -1))
+                        _VendorItemLineAdd.ItemLineAdd.ClassRef.FullName.SetValue(_purchaseAmt.Location)
 
-                        If _purhcaseAmount.TaxCode <> String.Empty Then
-                            _VendorItemLineAdd.ItemLineAdd.SalesTaxCodeRef.FullName.SetValue(_purhcaseAmount.TaxCode)
+                        If _purchaseAmt.TaxCode <> String.Empty Then
+                            _VendorItemLineAdd.ItemLineAdd.SalesTaxCodeRef.FullName.SetValue(_purchaseAmt.TaxCode)
 
                         End If
                     End If
