@@ -23,23 +23,23 @@ Namespace QuickBooksAPI
         ''' empty word from a leading or doubled space, makes Substring throw.
         ''' </summary>
         Public Shared Function Insert(ByVal listid As String, ByVal fullname As String) As IResponse
-            Dim intialstring As String = String.Empty
+            Dim Initial As String = String.Empty
             If fullname.Split(" ").Length > 1 Then
-                intialstring = fullname.Split(" ")(0).Substring(0, 1) + fullname.Split(" ")(1).Substring(0, 1)
+                Initial = fullname.Split(" ")(0).Substring(0, 1) + fullname.Split(" ")(1).Substring(0, 1)
             Else
-                intialstring = fullname.Substring(0, 1)
+                Initial = fullname.Substring(0, 1)
             End If
 
             ' If the initial is taken, appends the lowest free number from 1. For example, with
             ' "JS" and "JS1" taken, the result is "JS2".
-            If Existed_Initial(intialstring) Then
+            If Existed_Initial(Initial) Then
                 Dim _num As Integer = 1
-                While Existed_Initial(intialstring + _num.ToString)
+                While Existed_Initial(Initial + _num.ToString)
                     _num += 1
                 End While
-                intialstring += _num.ToString
+                Initial += _num.ToString
             End If
-            Return SalesRepAdd(listid, intialstring)
+            Return SalesRepAdd(listid, Initial)
         End Function
 
         ''' <summary>
