@@ -56,14 +56,14 @@ Namespace QuickBooksAPI
                 Dim responseMsgSet As IMsgSetResponse = Utility.sessionManager.DoRequests(requestMsgSet)
 
                 If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
-                    For num As Integer = 0 To responseMsgSet.ResponseList.Count - 1
-                        Dim response As IResponse = responseMsgSet.ResponseList.GetAt(num)
+                    For x As Integer = 0 To responseMsgSet.ResponseList.Count - 1
+                        Dim response As IResponse = responseMsgSet.ResponseList.GetAt(x)
                         ' Responses with a non-zero status are skipped rather than raised, so a
                         ' failed query reads the same as "not found".
                         If response.StatusCode = 0 Then
                             Dim retList As ISalesRepRetList = response.Detail
-                            For index2 As Integer = 0 To retList.Count - 1
-                                Dim item As ISalesRepRet = retList.GetAt(index2)
+                            For y As Integer = 0 To retList.Count - 1
+                                Dim item As ISalesRepRet = retList.GetAt(y)
                                 ' Reps without an entity reference cannot match and are skipped.
                                 If item IsNot Nothing AndAlso item.SalesRepEntityRef IsNot Nothing Then
                                     If item.SalesRepEntityRef.FullName.GetValue = FullName Then
