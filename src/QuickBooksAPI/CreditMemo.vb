@@ -15,7 +15,7 @@ Namespace QuickBooksAPI
         ''' exactly, or the memo is rejected.
         ''' </summary>
         Public Shared Sub BuildCreditMemoAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal _invoice As ValsaVex.Data.Invoice)
-            Dim InvoiceAddRq As ICreditMemoAdd = requestMsgSet.AppendCreditMemoAddRq
+            Dim CreditMemoAddRq As ICreditMemoAdd = requestMsgSet.AppendCreditMemoAddRq
 
             Dim CustomerName As String = String.Empty
             ' Customer code "0" uses the company name unchanged. Every other customer gets at most
@@ -42,33 +42,33 @@ Namespace QuickBooksAPI
                     End If
                 End If
             End If
-            InvoiceAddRq.CustomerRef.FullName.SetValue(CustomerName)
+            CreditMemoAddRq.CustomerRef.FullName.SetValue(CustomerName)
             ' The header class and every line's class all come from SaleLocation.
-            InvoiceAddRq.ClassRef.FullName.SetValue(_invoice.SaleLocation)
+            CreditMemoAddRq.ClassRef.FullName.SetValue(_invoice.SaleLocation)
 
             If Not ConfigurationManager.AppSettings("AccountsReceivable") Is Nothing AndAlso Not ConfigurationManager.AppSettings("AccountsReceivable") = String.Empty Then
-                InvoiceAddRq.ARAccountRef.FullName.SetValue(ConfigurationManager.AppSettings("AccountsReceivable"))
+                CreditMemoAddRq.ARAccountRef.FullName.SetValue(ConfigurationManager.AppSettings("AccountsReceivable"))
             End If
 
-            InvoiceAddRq.TxnDate.SetValue(_invoice.SaleDate)
-            InvoiceAddRq.RefNumber.SetValue(_invoice.Invoiceno)
-            InvoiceAddRq.IsPending.SetValue(False)
+            CreditMemoAddRq.TxnDate.SetValue(_invoice.SaleDate)
+            CreditMemoAddRq.RefNumber.SetValue(_invoice.Invoiceno)
+            CreditMemoAddRq.IsPending.SetValue(False)
             ' The invoice's order number is posted as the PO number.
-            InvoiceAddRq.PONumber.SetValue(_invoice.OrderNo)
+            CreditMemoAddRq.PONumber.SetValue(_invoice.OrderNo)
             If Not ConfigurationManager.AppSettings("paramDefaultTerms_QB") Is Nothing AndAlso Not ConfigurationManager.AppSettings("paramDefaultTerms_QB") = String.Empty Then
-                InvoiceAddRq.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
+                CreditMemoAddRq.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
             End If
-            InvoiceAddRq.DueDate.SetValue(_invoice.SaleDate)
+            CreditMemoAddRq.DueDate.SetValue(_invoice.SaleDate)
             If Not _invoice.SalesRepID = String.Empty Then
                 ' SalesRepID is used as a ListID, not a name.
-                InvoiceAddRq.SalesRepRef.ListID.SetValue(_invoice.SalesRepID)
+                CreditMemoAddRq.SalesRepRef.ListID.SetValue(_invoice.SalesRepID)
             End If
-            InvoiceAddRq.IsToBePrinted.SetValue(False)
+            CreditMemoAddRq.IsToBePrinted.SetValue(False)
             ' An empty or missing item collection adds no item lines. The extra lines below can
             ' still be added.
             If Not _invoice.InvoiceAmtsCollection Is Nothing AndAlso _invoice.InvoiceAmtsCollection.Length > 0 Then
                 For Each item As InvoiceAmts In _invoice.InvoiceAmtsCollection
-                    Dim OrderDetailLine As IORCreditMemoLineAdd = InvoiceAddRq.ORCreditMemoLineAddList.Append
+                    Dim OrderDetailLine As IORCreditMemoLineAdd = CreditMemoAddRq.ORCreditMemoLineAddList.Append
                     OrderDetailLine.CreditMemoLineAdd.ItemRef.FullName.SetValue(item.ItemCode)
                     OrderDetailLine.CreditMemoLineAdd.Desc.SetValue(item.ItemDescription)
                     ' Every line is quantity 1 with a positive rate, so the sign is dropped:
@@ -90,7 +90,7 @@ Namespace QuickBooksAPI
             ' Commission, rebate, bonus and add/deduct each add one line when present. They follow
             ' the item lines in this fixed order and use the same sign rule.
             If Not _invoice.CommissionAmts Is Nothing Then
-                Dim OrderDetailLine As IORCreditMemoLineAdd = InvoiceAddRq.ORCreditMemoLineAddList.Append
+                Dim OrderDetailLine As IORCreditMemoLineAdd = CreditMemoAddRq.ORCreditMemoLineAddList.Append
                 OrderDetailLine.CreditMemoLineAdd.ItemRef.FullName.SetValue(_invoice.CommissionAmts.ItemCode)
                 OrderDetailLine.CreditMemoLineAdd.ClassRef.FullName.SetValue(_invoice.SaleLocation)
                 OrderDetailLine.CreditMemoLineAdd.Desc.SetValue(_invoice.CommissionAmts.ItemDescription)
@@ -107,7 +107,7 @@ Namespace QuickBooksAPI
                 End If
             End If
             If Not _invoice.RebateAmts Is Nothing Then
-                Dim OrderDetailLine As IORCreditMemoLineAdd = InvoiceAddRq.ORCreditMemoLineAddList.Append
+                Dim OrderDetailLine As IORCreditMemoLineAdd = CreditMemoAddRq.ORCreditMemoLineAddList.Append
                 OrderDetailLine.CreditMemoLineAdd.ItemRef.FullName.SetValue(_invoice.RebateAmts.ItemCode)
                 OrderDetailLine.CreditMemoLineAdd.Desc.SetValue(_invoice.RebateAmts.ItemDescription)
                 If _invoice.RebateAmts.SalesSubtotal < 0 Then
@@ -123,7 +123,7 @@ Namespace QuickBooksAPI
                 End If
             End If
             If Not _invoice.BonusAmts Is Nothing Then
-                Dim OrderDetailLine As IORCreditMemoLineAdd = InvoiceAddRq.ORCreditMemoLineAddList.Append
+                Dim OrderDetailLine As IORCreditMemoLineAdd = CreditMemoAddRq.ORCreditMemoLineAddList.Append
                 OrderDetailLine.CreditMemoLineAdd.ItemRef.FullName.SetValue(_invoice.BonusAmts.ItemCode)
                 OrderDetailLine.CreditMemoLineAdd.Desc.SetValue(_invoice.BonusAmts.ItemDescription)
                 If _invoice.BonusAmts.SalesSubtotal < 0 Then
@@ -139,7 +139,7 @@ Namespace QuickBooksAPI
                 End If
             End If
             If Not _invoice.AddDedAmts Is Nothing Then
-                Dim OrderDetailLine As IORCreditMemoLineAdd = InvoiceAddRq.ORCreditMemoLineAddList.Append
+                Dim OrderDetailLine As IORCreditMemoLineAdd = CreditMemoAddRq.ORCreditMemoLineAddList.Append
                 OrderDetailLine.CreditMemoLineAdd.ItemRef.FullName.SetValue(_invoice.AddDedAmts.ItemCode)
                 OrderDetailLine.CreditMemoLineAdd.Desc.SetValue(_invoice.AddDedAmts.ItemDescription)
                 If _invoice.AddDedAmts.SalesSubtotal < 0 Then
