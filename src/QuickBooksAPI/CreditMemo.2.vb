@@ -13,33 +13,33 @@ Public Class CreditMemo
     ''' </summary>
     Public Shared Sub BuildCreditMemoAddRq(requestMsgSet As Interop.QBFC8.IMsgSetRequest, ByVal _invoice As Invoice)
         Dim creditMemoAdd As Interop.QBFC8.ICreditMemoAdd = requestMsgSet.AppendCreditMemoAddRq()
-        Dim gCustomerName As String = String.Empty
+        Dim CustomerName As String = String.Empty
         ' Customer code "0" uses the company name unchanged. Any other code takes the name cut to
         ' 25 characters and appends " (code)". For example, a 30-character company name with code
         ' 1042 keeps its first 25 characters and ends up 32 characters long. With no company name,
         ' first name and surname are joined and trimmed, then the same rule applies. The result
         ' must match an existing customer's full name.
         If _invoice.Customer.CustomerCode = "0" Then
-            gCustomerName = _invoice.Customer.CoName
+            CustomerName = _invoice.Customer.CoName
         Else
 
             If _invoice.Customer.CoName.Length > 0 Then
                 If _invoice.Customer.CoName.Length < 25 Then
-                    gCustomerName = _invoice.Customer.CoName + String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                    CustomerName = _invoice.Customer.CoName + String.Format(" ({0})", _invoice.Customer.CustomerCode)
                 Else
-                    gCustomerName = _invoice.Customer.CoName.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                    CustomerName = _invoice.Customer.CoName.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
                 End If
             Else
-                gCustomerName = String.Format("{0} {1}", _invoice.Customer.Name, _invoice.Customer.Surname).Trim
-                If gCustomerName.Length < 25 Then
-                    gCustomerName += String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                CustomerName = String.Format("{0} {1}", _invoice.Customer.Name, _invoice.Customer.Surname).Trim
+                If CustomerName.Length < 25 Then
+                    CustomerName += String.Format(" ({0})", _invoice.Customer.CustomerCode)
                 Else
-                    gCustomerName = gCustomerName.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
+                    CustomerName = CustomerName.Substring(0, 25) + String.Format(" ({0})", _invoice.Customer.CustomerCode)
                 End If
 
             End If
         End If
-        creditMemoAdd.CustomerRef.FullName.SetValue(gCustomerName)
+        creditMemoAdd.CustomerRef.FullName.SetValue(CustomerName)
         creditMemoAdd.ClassRef.FullName.SetValue(_invoice.SaleLocation)
         If ConfigurationManager.AppSettings("AccountsReceivable") IsNot Nothing AndAlso ConfigurationManager.AppSettings("AccountsReceivable") <> String.Empty Then
             creditMemoAdd.ARAccountRef.FullName.SetValue(ConfigurationManager.AppSettings("AccountsReceivable"))
