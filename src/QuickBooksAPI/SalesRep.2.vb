@@ -174,12 +174,12 @@ Namespace QuickBooksAPI
             Dim SalesRepQueryRq As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
         End Sub
 
-        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal FullName As String)
+        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal Initial As String)
             Dim SalesRepQueryRq As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
             ' Starts-with rather than exact match, so longer initials sharing the prefix also
             ' satisfy the query.
             SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.MatchCriterion.SetValue(ENMatchCriterion.mcStartsWith)
-            SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(FullName)
+            SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(Initial)
             SalesRepQueryRq.IncludeRetElementList.Add("ListID")
         End Sub
 

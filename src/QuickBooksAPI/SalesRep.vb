@@ -224,10 +224,10 @@ Namespace QuickBooksAPI
             Dim SalesRepQuery As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
         End Sub
 
-        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal FullName As String)
+        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal Initial As String)
             Dim SalesRepQuery As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
             SalesRepQuery.ORListQuery.ListFilter.ORNameFilter.NameFilter.MatchCriterion.SetValue(ENMatchCriterion.mcStartsWith)
-            SalesRepQuery.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(FullName)
+            SalesRepQuery.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(Initial)
 
             'Set Include Rtn List ID as the only return value so that the query will require less processing
             SalesRepQuery.IncludeRetElementList.Add("ListID")
