@@ -200,7 +200,7 @@ Public Class Customer
     Private Shared Sub BuildCustomerAddRq(ByVal requestMsgSet As IMsgSetRequest, ByVal cpCustomer As ValsaVex.Data.Customer)
         Dim shAddress, Contact, Address As String
         Dim CustomerName As String = String.Empty
-        Dim Add As ICustomerAdd = requestMsgSet.AppendCustomerAddRq
+        Dim CustomerAdd As ICustomerAdd = requestMsgSet.AppendCustomerAddRq
 
         ' Code "0" uses the company name unchanged, with no suffix and no cut. Otherwise the first
         ' 25 characters of the company name, or of "Name Surname" when there is no company name,
@@ -228,144 +228,144 @@ Public Class Customer
         ' This is built before Name and Surname are cut, so it uses the full names and is only cut
         ' to the Addr2 limit.
         Contact = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
-        If Contact.Length > Add.BillAddress.Addr2.GetMaxLength Then
-            Contact = Contact.Substring(0, Add.BillAddress.Addr2.GetMaxLength)
+        If Contact.Length > CustomerAdd.BillAddress.Addr2.GetMaxLength Then
+            Contact = Contact.Substring(0, CustomerAdd.BillAddress.Addr2.GetMaxLength)
         End If
 
-        If cpCustomer.CoName.Length > Add.CompanyName.GetMaxLength Then
+        If cpCustomer.CoName.Length > CustomerAdd.CompanyName.GetMaxLength Then
             ' These cuts write the shortened values back into cpCustomer, so the caller's object
             ' is changed after this call, and later fields read the cut values.
-            cpCustomer.CoName = cpCustomer.CoName.Substring(0, Add.CompanyName.GetMaxLength)
+            cpCustomer.CoName = cpCustomer.CoName.Substring(0, CustomerAdd.CompanyName.GetMaxLength)
         End If
-        If cpCustomer.Name.Length > Add.FirstName.GetMaxLength Then
-            cpCustomer.Name = cpCustomer.Name.Substring(0, Add.FirstName.GetMaxLength)
+        If cpCustomer.Name.Length > CustomerAdd.FirstName.GetMaxLength Then
+            cpCustomer.Name = cpCustomer.Name.Substring(0, CustomerAdd.FirstName.GetMaxLength)
         End If
-        If cpCustomer.Surname.Length > Add.LastName.GetMaxLength Then
-            cpCustomer.Surname = cpCustomer.Surname.Substring(0, Add.LastName.GetMaxLength)
+        If cpCustomer.Surname.Length > CustomerAdd.LastName.GetMaxLength Then
+            cpCustomer.Surname = cpCustomer.Surname.Substring(0, CustomerAdd.LastName.GetMaxLength)
         End If
 
 
-        If cpCustomer.Add.Length > Add.BillAddress.Addr3.GetMaxLength Then
-            cpCustomer.Add = cpCustomer.Add.Substring(0, Add.BillAddress.Addr3.GetMaxLength)
+        If cpCustomer.Add.Length > CustomerAdd.BillAddress.Addr3.GetMaxLength Then
+            cpCustomer.Add = cpCustomer.Add.Substring(0, CustomerAdd.BillAddress.Addr3.GetMaxLength)
         End If
 
         ' This joins the two address lines, e.g. "12 High St" and "Unit 4" become "12 High St,
         ' Unit 4". An empty Add2 adds no comma.
         Address = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
-        If Address.Length > Add.BillAddress.Addr4.GetMaxLength Then
-            Address = Address.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
+        If Address.Length > CustomerAdd.BillAddress.Addr4.GetMaxLength Then
+            Address = Address.Substring(0, CustomerAdd.BillAddress.Addr4.GetMaxLength)
         End If
 
         'Set field value for Name
-        Add.Name.SetValue(CustomerName)
+        CustomerAdd.Name.SetValue(CustomerName)
         'Set field value for AccountNumber
-        Add.AccountNumber.SetValue(cpCustomer.CustomerCode)
+        CustomerAdd.AccountNumber.SetValue(cpCustomer.CustomerCode)
         'Set field value for IsActive
         If cpCustomer.INACTIVE.ToLower = "true" Then
             ' Only "true", in any case, marks the customer inactive. "false", empty or any other
             ' text keeps it active. INACTIVE must not be Nothing, since ToLower is called on it.
-            Add.IsActive.SetValue(False)
+            CustomerAdd.IsActive.SetValue(False)
         ElseIf cpCustomer.INACTIVE.ToLower = "false" Then
-            Add.IsActive.SetValue(True)
+            CustomerAdd.IsActive.SetValue(True)
         Else
-            Add.IsActive.SetValue(True)
+            CustomerAdd.IsActive.SetValue(True)
         End If
 
         'Set field value for CompanyName
-        Add.CompanyName.SetValue(cpCustomer.CoName)
+        CustomerAdd.CompanyName.SetValue(cpCustomer.CoName)
         'Set field value for Salutation
-        Add.Salutation.SetValue(cpCustomer.Title)
+        CustomerAdd.Salutation.SetValue(cpCustomer.Title)
         'Set field value for FirstName
-        Add.FirstName.SetValue(cpCustomer.Name)
+        CustomerAdd.FirstName.SetValue(cpCustomer.Name)
         'Set field value for LastName
-        Add.LastName.SetValue(cpCustomer.Surname)
+        CustomerAdd.LastName.SetValue(cpCustomer.Surname)
 
         'Set billing address
-        Add.BillAddress.Addr1.SetValue(cpCustomer.CoName)
+        CustomerAdd.BillAddress.Addr1.SetValue(cpCustomer.CoName)
         ' The billing lines are, in order: company, contact person, Add, then the joined
         ' Add1/Add2.
-        Add.BillAddress.Addr2.SetValue(Contact)
-        Add.BillAddress.Addr3.SetValue(cpCustomer.Add)
-        Add.BillAddress.Addr4.SetValue(Address)
-        Add.BillAddress.City.SetValue(cpCustomer.Sub)
-        Add.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
+        CustomerAdd.BillAddress.Addr2.SetValue(Contact)
+        CustomerAdd.BillAddress.Addr3.SetValue(cpCustomer.Add)
+        CustomerAdd.BillAddress.Addr4.SetValue(Address)
+        CustomerAdd.BillAddress.City.SetValue(cpCustomer.Sub)
+        CustomerAdd.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
 
         ' Each shipping field falls back to its billing counterpart when it is empty. City and
         ' postal code are passed on without a length cut.
         If cpCustomer.SHNAME <> String.Empty Then
-            If cpCustomer.SHNAME.Length > Add.ShipAddress.Addr1.GetMaxLength Then
-                cpCustomer.SHNAME = cpCustomer.SHNAME.Substring(0, Add.ShipAddress.Addr1.GetMaxLength)
+            If cpCustomer.SHNAME.Length > CustomerAdd.ShipAddress.Addr1.GetMaxLength Then
+                cpCustomer.SHNAME = cpCustomer.SHNAME.Substring(0, CustomerAdd.ShipAddress.Addr1.GetMaxLength)
             End If
-            Add.ShipAddress.Addr1.SetValue(cpCustomer.SHNAME)
+            CustomerAdd.ShipAddress.Addr1.SetValue(cpCustomer.SHNAME)
         Else
-            Add.ShipAddress.Addr1.SetValue(cpCustomer.CoName)
+            CustomerAdd.ShipAddress.Addr1.SetValue(cpCustomer.CoName)
         End If
 
         If cpCustomer.SHATTENTION <> String.Empty Then
-            If cpCustomer.SHATTENTION.Length > Add.ShipAddress.Addr2.GetMaxLength Then
-                cpCustomer.SHATTENTION = cpCustomer.SHATTENTION.Substring(0, Add.ShipAddress.Addr2.GetMaxLength)
+            If cpCustomer.SHATTENTION.Length > CustomerAdd.ShipAddress.Addr2.GetMaxLength Then
+                cpCustomer.SHATTENTION = cpCustomer.SHATTENTION.Substring(0, CustomerAdd.ShipAddress.Addr2.GetMaxLength)
             End If
-            Add.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
+            CustomerAdd.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
         Else
-            Add.ShipAddress.Addr2.SetValue(Contact)
+            CustomerAdd.ShipAddress.Addr2.SetValue(Contact)
         End If
 
         If cpCustomer.SHADD <> String.Empty Then
-            If cpCustomer.SHADD.Length > Add.ShipAddress.Addr3.GetMaxLength Then
-                cpCustomer.SHADD = cpCustomer.SHADD.Substring(0, Add.ShipAddress.Addr3.GetMaxLength)
+            If cpCustomer.SHADD.Length > CustomerAdd.ShipAddress.Addr3.GetMaxLength Then
+                cpCustomer.SHADD = cpCustomer.SHADD.Substring(0, CustomerAdd.ShipAddress.Addr3.GetMaxLength)
             End If
-            Add.ShipAddress.Addr3.SetValue(cpCustomer.SHADD)
+            CustomerAdd.ShipAddress.Addr3.SetValue(cpCustomer.SHADD)
         Else
-            Add.ShipAddress.Addr3.SetValue(cpCustomer.Add)
+            CustomerAdd.ShipAddress.Addr3.SetValue(cpCustomer.Add)
         End If
 
         If cpCustomer.SHADD1 <> String.Empty Then
             shAddress = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
-            If shAddress.Length > Add.ShipAddress.Addr4.GetMaxLength Then
-                shAddress = shAddress.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
+            If shAddress.Length > CustomerAdd.ShipAddress.Addr4.GetMaxLength Then
+                shAddress = shAddress.Substring(0, CustomerAdd.ShipAddress.Addr4.GetMaxLength)
             End If
-            Add.ShipAddress.Addr4.SetValue(shAddress)
+            CustomerAdd.ShipAddress.Addr4.SetValue(shAddress)
         Else
-            Add.ShipAddress.Addr4.SetValue(Address)
+            CustomerAdd.ShipAddress.Addr4.SetValue(Address)
         End If
 
         If cpCustomer.SHSUB <> String.Empty Then
-            Add.ShipAddress.City.SetValue(cpCustomer.SHSUB)
+            CustomerAdd.ShipAddress.City.SetValue(cpCustomer.SHSUB)
         Else
-            Add.ShipAddress.City.SetValue(cpCustomer.Sub)
+            CustomerAdd.ShipAddress.City.SetValue(cpCustomer.Sub)
         End If
         If cpCustomer.SHPCODE <> String.Empty Then
-            Add.ShipAddress.PostalCode.SetValue(cpCustomer.SHPCODE)
+            CustomerAdd.ShipAddress.PostalCode.SetValue(cpCustomer.SHPCODE)
         Else
-            Add.ShipAddress.PostalCode.SetValue(cpCustomer.PCODE)
+            CustomerAdd.ShipAddress.PostalCode.SetValue(cpCustomer.PCODE)
         End If
 
         ' Home phone wins over company phone, and work phone wins over mobile. When both of a pair
         ' are empty, that field is left unset.
         If cpCustomer.PhHOME <> String.Empty Then
-            Add.Phone.SetValue(cpCustomer.PhHOME)
+            CustomerAdd.Phone.SetValue(cpCustomer.PhHOME)
         ElseIf cpCustomer.COPH <> String.Empty Then
-            Add.Phone.SetValue(cpCustomer.COPH)
+            CustomerAdd.Phone.SetValue(cpCustomer.COPH)
         End If
         If cpCustomer.PhWORK <> String.Empty Then
-            Add.AltPhone.SetValue(cpCustomer.PhWORK)
+            CustomerAdd.AltPhone.SetValue(cpCustomer.PhWORK)
         ElseIf cpCustomer.CUSTMOB <> String.Empty Then
-            Add.AltPhone.SetValue(cpCustomer.CUSTMOB)
+            CustomerAdd.AltPhone.SetValue(cpCustomer.CUSTMOB)
         End If
-        Add.Fax.SetValue(cpCustomer.CoFax)
-        Add.Email.SetValue(cpCustomer.CoEmail)
+        CustomerAdd.Fax.SetValue(cpCustomer.CoFax)
+        CustomerAdd.Email.SetValue(cpCustomer.CoEmail)
         ' SHATTENTION may already be cut to the ShipAddress.Addr2 limit above. An empty value is
         ' sent as empty.
-        Add.Contact.SetValue(cpCustomer.SHATTENTION)
+        CustomerAdd.Contact.SetValue(cpCustomer.SHATTENTION)
 
         ' Terms are set only when the app setting exists and is non-empty. Its value is sent as
         ' the terms FullName.
         If ConfigurationManager.AppSettings("paramDefaultTerms_QB") IsNot Nothing AndAlso ConfigurationManager.AppSettings("paramDefaultTerms_QB") <> String.Empty Then
-            Add.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
+            CustomerAdd.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
         End If
 
         'Set field value for IncludeRetElementList 
-        Add.IncludeRetElementList.Add("ListID")
+        CustomerAdd.IncludeRetElementList.Add("ListID")
 
     End Sub
 
@@ -377,12 +377,12 @@ Public Class Customer
         Dim shAddress, Contact, Address As String
         Dim CustomerName As String = String.Empty
 
-        Dim Add As ICustomerMod = requestMsgSet.AppendCustomerModRq()
+        Dim CustomerMod As ICustomerMod = requestMsgSet.AppendCustomerModRq()
 
         'Set field value for ListID 
-        Add.ListID.SetValue(ListID)
+        CustomerMod.ListID.SetValue(ListID)
         'Set field value for EditSequence
-        Add.EditSequence.SetValue(EditSequence)
+        CustomerMod.EditSequence.SetValue(EditSequence)
 
 
         If cpCustomer.CustomerCode = "0" Then
@@ -409,126 +409,126 @@ Public Class Customer
         ' fallback.
         Contact = String.Empty
         If cpCustomer.CoName.Length > 0 Then
-            If cpCustomer.CoName.Length < Add.BillAddress.Addr1.GetMaxLength Then
+            If cpCustomer.CoName.Length < CustomerMod.BillAddress.Addr1.GetMaxLength Then
                 Contact = cpCustomer.CoName
             Else
-                Contact = cpCustomer.CoName.Substring(0, Add.BillAddress.Addr1.GetMaxLength)
+                Contact = cpCustomer.CoName.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
             End If
         Else
             Contact = String.Format("{0} {1}", cpCustomer.Name, cpCustomer.Surname).Trim
-            If Contact.Length > Add.BillAddress.Addr1.GetMaxLength Then
-                Contact = Contact.Substring(0, Add.BillAddress.Addr1.GetMaxLength)
+            If Contact.Length > CustomerMod.BillAddress.Addr1.GetMaxLength Then
+                Contact = Contact.Substring(0, CustomerMod.BillAddress.Addr1.GetMaxLength)
             End If
         End If
 
-        If cpCustomer.CoName.Length > Add.CompanyName.GetMaxLength Then
-            cpCustomer.CoName = cpCustomer.CoName.Substring(0, Add.CompanyName.GetMaxLength)
+        If cpCustomer.CoName.Length > CustomerMod.CompanyName.GetMaxLength Then
+            cpCustomer.CoName = cpCustomer.CoName.Substring(0, CustomerMod.CompanyName.GetMaxLength)
         End If
-        If cpCustomer.Name.Length > Add.FirstName.GetMaxLength Then
-            cpCustomer.Name = cpCustomer.Name.Substring(0, Add.FirstName.GetMaxLength)
+        If cpCustomer.Name.Length > CustomerMod.FirstName.GetMaxLength Then
+            cpCustomer.Name = cpCustomer.Name.Substring(0, CustomerMod.FirstName.GetMaxLength)
         End If
-        If cpCustomer.Surname.Length > Add.LastName.GetMaxLength Then
-            cpCustomer.Surname = cpCustomer.Surname.Substring(0, Add.LastName.GetMaxLength)
+        If cpCustomer.Surname.Length > CustomerMod.LastName.GetMaxLength Then
+            cpCustomer.Surname = cpCustomer.Surname.Substring(0, CustomerMod.LastName.GetMaxLength)
         End If
 
 
-        If cpCustomer.Add.Length > Add.BillAddress.Addr3.GetMaxLength Then
-            cpCustomer.Add = cpCustomer.Add.Substring(0, Add.BillAddress.Addr3.GetMaxLength)
+        If cpCustomer.Add.Length > CustomerMod.BillAddress.Addr3.GetMaxLength Then
+            cpCustomer.Add = cpCustomer.Add.Substring(0, CustomerMod.BillAddress.Addr3.GetMaxLength)
         End If
 
         Address = cpCustomer.Add1 + IIf(cpCustomer.Add2 <> String.Empty, ", " + cpCustomer.Add2, "")
-        If Address.Length > Add.BillAddress.Addr4.GetMaxLength Then
-            Address = Address.Substring(0, Add.BillAddress.Addr4.GetMaxLength)
+        If Address.Length > CustomerMod.BillAddress.Addr4.GetMaxLength Then
+            Address = Address.Substring(0, CustomerMod.BillAddress.Addr4.GetMaxLength)
         End If
 
         'Set field value for Name
-        Add.Name.SetValue(CustomerName)
+        CustomerMod.Name.SetValue(CustomerName)
         'Set field value for AccountNumber
-        Add.AccountNumber.SetValue(cpCustomer.CustomerCode)
+        CustomerMod.AccountNumber.SetValue(cpCustomer.CustomerCode)
         'Set field value for IsActive
         If cpCustomer.INACTIVE.ToLower = "true" Then
             ' This is the same rule as the add request: only "true" makes the record inactive.
-            Add.IsActive.SetValue(False)
+            CustomerMod.IsActive.SetValue(False)
         ElseIf cpCustomer.INACTIVE.ToLower = "false" Then
-            Add.IsActive.SetValue(True)
+            CustomerMod.IsActive.SetValue(True)
         Else
-            Add.IsActive.SetValue(True)
+            CustomerMod.IsActive.SetValue(True)
         End If
         'Set field value for CompanyName
-        Add.CompanyName.SetValue(cpCustomer.CoName)
+        CustomerMod.CompanyName.SetValue(cpCustomer.CoName)
         'Set field value for Salutation
-        Add.Salutation.SetValue(cpCustomer.Title)
+        CustomerMod.Salutation.SetValue(cpCustomer.Title)
         'Set field value for FirstName
-        Add.FirstName.SetValue(cpCustomer.Name)
+        CustomerMod.FirstName.SetValue(cpCustomer.Name)
         'Set field value for LastName
-        Add.LastName.SetValue(cpCustomer.Surname)
+        CustomerMod.LastName.SetValue(cpCustomer.Surname)
 
         'Set billing address
-        Add.BillAddress.Addr1.SetValue(cpCustomer.CoName)
-        Add.BillAddress.Addr2.SetValue(Contact)
-        Add.BillAddress.Addr3.SetValue(cpCustomer.Add)
-        Add.BillAddress.Addr4.SetValue(Address)
-        Add.BillAddress.City.SetValue(cpCustomer.Sub)
-        Add.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
+        CustomerMod.BillAddress.Addr1.SetValue(cpCustomer.CoName)
+        CustomerMod.BillAddress.Addr2.SetValue(Contact)
+        CustomerMod.BillAddress.Addr3.SetValue(cpCustomer.Add)
+        CustomerMod.BillAddress.Addr4.SetValue(Address)
+        CustomerMod.BillAddress.City.SetValue(cpCustomer.Sub)
+        CustomerMod.BillAddress.PostalCode.SetValue(cpCustomer.PCODE)
 
         If cpCustomer.SHNAME <> String.Empty Then
-            If cpCustomer.SHNAME.Length > Add.ShipAddress.Addr1.GetMaxLength Then
-                cpCustomer.SHNAME = cpCustomer.SHNAME.Substring(0, Add.ShipAddress.Addr1.GetMaxLength)
+            If cpCustomer.SHNAME.Length > CustomerMod.ShipAddress.Addr1.GetMaxLength Then
+                cpCustomer.SHNAME = cpCustomer.SHNAME.Substring(0, CustomerMod.ShipAddress.Addr1.GetMaxLength)
             End If
-            Add.ShipAddress.Addr1.SetValue(cpCustomer.SHNAME)
+            CustomerMod.ShipAddress.Addr1.SetValue(cpCustomer.SHNAME)
         Else
-            Add.ShipAddress.Addr1.SetValue(cpCustomer.CoName)
+            CustomerMod.ShipAddress.Addr1.SetValue(cpCustomer.CoName)
         End If
 
         If cpCustomer.SHATTENTION <> String.Empty Then
-            If cpCustomer.SHATTENTION.Length > Add.ShipAddress.Addr2.GetMaxLength Then
-                cpCustomer.SHATTENTION = cpCustomer.SHATTENTION.Substring(0, Add.ShipAddress.Addr2.GetMaxLength)
+            If cpCustomer.SHATTENTION.Length > CustomerMod.ShipAddress.Addr2.GetMaxLength Then
+                cpCustomer.SHATTENTION = cpCustomer.SHATTENTION.Substring(0, CustomerMod.ShipAddress.Addr2.GetMaxLength)
             End If
-            Add.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
+            CustomerMod.ShipAddress.Addr2.SetValue(cpCustomer.SHATTENTION)
         Else
-            Add.ShipAddress.Addr2.SetValue(Contact)
+            CustomerMod.ShipAddress.Addr2.SetValue(Contact)
         End If
 
         If cpCustomer.SHADD <> String.Empty Then
-            If cpCustomer.SHADD.Length > Add.ShipAddress.Addr3.GetMaxLength Then
-                cpCustomer.SHADD = cpCustomer.SHADD.Substring(0, Add.ShipAddress.Addr3.GetMaxLength)
+            If cpCustomer.SHADD.Length > CustomerMod.ShipAddress.Addr3.GetMaxLength Then
+                cpCustomer.SHADD = cpCustomer.SHADD.Substring(0, CustomerMod.ShipAddress.Addr3.GetMaxLength)
             End If
-            Add.ShipAddress.Addr3.SetValue(cpCustomer.SHADD)
+            CustomerMod.ShipAddress.Addr3.SetValue(cpCustomer.SHADD)
         Else
-            Add.ShipAddress.Addr3.SetValue(cpCustomer.Add)
+            CustomerMod.ShipAddress.Addr3.SetValue(cpCustomer.Add)
         End If
 
         If cpCustomer.SHADD1 <> String.Empty Then
             shAddress = cpCustomer.SHADD1 + IIf(cpCustomer.SHADD2 <> String.Empty, ", " + cpCustomer.SHADD2, "")
-            If shAddress.Length > Add.ShipAddress.Addr4.GetMaxLength Then
-                shAddress = shAddress.Substring(0, Add.ShipAddress.Addr4.GetMaxLength)
+            If shAddress.Length > CustomerMod.ShipAddress.Addr4.GetMaxLength Then
+                shAddress = shAddress.Substring(0, CustomerMod.ShipAddress.Addr4.GetMaxLength)
             End If
-            Add.ShipAddress.Addr4.SetValue(shAddress)
+            CustomerMod.ShipAddress.Addr4.SetValue(shAddress)
         Else
-            Add.ShipAddress.Addr4.SetValue(Address)
+            CustomerMod.ShipAddress.Addr4.SetValue(Address)
         End If
 
         If cpCustomer.SHSUB <> String.Empty Then
-            Add.ShipAddress.City.SetValue(cpCustomer.SHSUB)
+            CustomerMod.ShipAddress.City.SetValue(cpCustomer.SHSUB)
         Else
-            Add.ShipAddress.City.SetValue(cpCustomer.Sub)
+            CustomerMod.ShipAddress.City.SetValue(cpCustomer.Sub)
         End If
         If cpCustomer.SHPCODE <> String.Empty Then
-            Add.ShipAddress.PostalCode.SetValue(cpCustomer.SHPCODE)
+            CustomerMod.ShipAddress.PostalCode.SetValue(cpCustomer.SHPCODE)
         Else
-            Add.ShipAddress.PostalCode.SetValue(cpCustomer.PCODE)
+            CustomerMod.ShipAddress.PostalCode.SetValue(cpCustomer.PCODE)
         End If
 
         ' Unlike the add request, phones are not chosen by preference. Phone is always COPH and
         ' AltPhone is always CUSTMOB, so home and work numbers are not sent on update.
-        Add.Phone.SetValue(cpCustomer.COPH)
-        Add.AltPhone.SetValue(cpCustomer.CUSTMOB)
-        Add.Fax.SetValue(cpCustomer.CoFax)
-        Add.Email.SetValue(cpCustomer.CoEmail)
-        Add.Contact.SetValue(cpCustomer.SHATTENTION)
+        CustomerMod.Phone.SetValue(cpCustomer.COPH)
+        CustomerMod.AltPhone.SetValue(cpCustomer.CUSTMOB)
+        CustomerMod.Fax.SetValue(cpCustomer.CoFax)
+        CustomerMod.Email.SetValue(cpCustomer.CoEmail)
+        CustomerMod.Contact.SetValue(cpCustomer.SHATTENTION)
 
         If ConfigurationManager.AppSettings("paramDefaultTerms_QB") IsNot Nothing AndAlso ConfigurationManager.AppSettings("paramDefaultTerms_QB") <> String.Empty Then
-            Add.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
+            CustomerMod.TermsRef.FullName.SetValue(ConfigurationManager.AppSettings("paramDefaultTerms_QB"))
         End If
 
     End Sub
