@@ -23,23 +23,23 @@ Namespace QuickBooksAPI
         ''' empty word from a leading or doubled space, makes Substring throw.
         ''' </summary>
         Public Shared Function Insert(ByVal listid As String, ByVal fullname As String) As IResponse
-            Dim intialstring As String = String.Empty
+            Dim Initial As String = String.Empty
             If fullname.Split(" ").Length > 1 Then
-                intialstring = fullname.Split(" ")(0).Substring(0, 1) + fullname.Split(" ")(1).Substring(0, 1)
+                Initial = fullname.Split(" ")(0).Substring(0, 1) + fullname.Split(" ")(1).Substring(0, 1)
             Else
-                intialstring = fullname.Substring(0, 1)
+                Initial = fullname.Substring(0, 1)
             End If
 
             ' If the initial is taken, appends the lowest free number from 1. For example, with
             ' "JS" and "JS1" taken, the result is "JS2".
-            If Existed_Initial(intialstring) Then
+            If Existed_Initial(Initial) Then
                 Dim _num As Integer = 1
-                While Existed_Initial(intialstring + _num.ToString)
+                While Existed_Initial(Initial + _num.ToString)
                     _num += 1
                 End While
-                intialstring += _num.ToString
+                Initial += _num.ToString
             End If
-            Return SalesRepAdd(listid, intialstring)
+            Return SalesRepAdd(listid, Initial)
         End Function
 
         ''' <summary>
@@ -56,14 +56,14 @@ Namespace QuickBooksAPI
                 Dim responseMsgSet As IMsgSetResponse = Utility.sessionManager.DoRequests(requestMsgSet)
 
                 If responseMsgSet IsNot Nothing AndAlso responseMsgSet.ResponseList.Count > 0 Then
-                    For num As Integer = 0 To responseMsgSet.ResponseList.Count - 1
-                        Dim response As IResponse = responseMsgSet.ResponseList.GetAt(num)
+                    For x As Integer = 0 To responseMsgSet.ResponseList.Count - 1
+                        Dim response As IResponse = responseMsgSet.ResponseList.GetAt(x)
                         ' Responses with a non-zero status are skipped rather than raised, so a
                         ' failed query reads the same as "not found".
                         If response.StatusCode = 0 Then
                             Dim retList As ISalesRepRetList = response.Detail
-                            For index2 As Integer = 0 To retList.Count - 1
-                                Dim item As ISalesRepRet = retList.GetAt(index2)
+                            For y As Integer = 0 To retList.Count - 1
+                                Dim item As ISalesRepRet = retList.GetAt(y)
                                 ' Reps without an entity reference cannot match and are skipped.
                                 If item IsNot Nothing AndAlso item.SalesRepEntityRef IsNot Nothing Then
                                     If item.SalesRepEntityRef.FullName.GetValue = FullName Then
@@ -174,12 +174,12 @@ Namespace QuickBooksAPI
             Dim SalesRepQueryRq As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
         End Sub
 
-        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal FullName As String)
+        Private Shared Sub BuildSalesRepQueryRq_Initial(ByVal requestMsgSet As IMsgSetRequest, ByVal Initial As String)
             Dim SalesRepQueryRq As ISalesRepQuery = requestMsgSet.AppendSalesRepQueryRq()
             ' Starts-with rather than exact match, so longer initials sharing the prefix also
             ' satisfy the query.
             SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.MatchCriterion.SetValue(ENMatchCriterion.mcStartsWith)
-            SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(FullName)
+            SalesRepQueryRq.ORListQuery.ListFilter.ORNameFilter.NameFilter.Name.SetValue(Initial)
             SalesRepQueryRq.IncludeRetElementList.Add("ListID")
         End Sub
 
