@@ -260,7 +260,7 @@ Label:
                 UpdateStatusMessage("Download Started...")
                 ' The button is disabled before the thread starts, so a second click cannot start
                 ' a second concurrent download.
-                EnableInegarteButtonInvoke(False)
+                EnableIntegrateButtonInvoke(False)
                 downloadThread = New Thread(AddressOf DonloadFiles)
                 downloadThread.Start()
         End Select

@@ -109,7 +109,7 @@ Partial Public Class Download
                 Case IntegrationType.quickbooks
                     QuickBooksAPI.Utility.CloseConnection()
             End Select
-            EnableInegarteButtonInvoke(True)
+            EnableIntegrateButtonInvoke(True)
 
         End Try
 

@@ -94,7 +94,7 @@ Partial Public Class Download
                     QuickBooksAPI.Utility.CloseConnection()
             End Select
 
-            EnableInegarteButtonInvoke(True)
+            EnableIntegrateButtonInvoke(True)
         End Try
 
         ' The report is shown after Finally, so it also appears after a caught error.

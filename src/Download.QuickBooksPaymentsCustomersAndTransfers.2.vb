@@ -610,7 +610,7 @@ Partial Public Class Download
     ''' This can be called from a worker thread. Controls must only be touched on the UI thread, so
     ''' the call is marshalled there.
     ''' </summary>
-    Public Sub EnableInegarteButtonInvoke(ByVal status As Boolean)
+    Public Sub EnableIntegrateButtonInvoke(ByVal status As Boolean)
         If btnIntegrate.InvokeRequired Then
             Dim d As New EnableDisableIntegrationBtn(AddressOf EnableIntegrateButton)
             Me.Invoke(d, New Object() {status})

@@ -53,7 +53,7 @@ Partial Public Class Download
 #End Region
 
 #Region "Invoke method for Button Enable"
-    Public Sub EnableInegarteButtonInvoke(ByVal status As Boolean)
+    Public Sub EnableIntegrateButtonInvoke(ByVal status As Boolean)
         If btnIntegrate.InvokeRequired Then
             Dim btndelegate As EnableDisableIntegrationBtn = AddressOf EnableIntegrateButton
             Me.Invoke(btndelegate, New Object() {status})

@@ -328,7 +328,7 @@ Partial Public Class Download
 
         UpdateStatusMessage("Download Started...")
         ' Disabled before the worker starts so a second click cannot launch a parallel transfer.
-        EnableInegarteButtonInvoke(False)
+        EnableIntegrateButtonInvoke(False)
 
         ''start download on a separate thread
         downloadThread = New Thread(AddressOf DonloadFiles)
