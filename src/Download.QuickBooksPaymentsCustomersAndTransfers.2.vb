@@ -577,7 +577,7 @@ Partial Public Class Download
     End Sub
 
 
-    Public Sub ShowErrorOptions(ByVal exmessgae As String)
+    Public Sub ShowErrorOptions(ByVal exMessage As String)
 
         ' An empty strHelpSite means no specific help is set, so the user is offered an e-mail
         ' report instead.
@@ -588,7 +588,7 @@ Partial Public Class Download
                 ' Mail is sent only if at least one of the two addresses is set. The recipient
                 ' passed is AdminEmail.
                 If Configuration.ConfigurationManager.AppSettings("AdminEmail") <> String.Empty OrElse Configuration.ConfigurationManager.AppSettings("ValsaVexEmail") <> String.Empty Then
-                    Me.SendEmail(Configuration.ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & Configuration.ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" + ControlChars.CrLf + exmessgae + ControlChars.CrLf + strLastErrorSql + ControlChars.CrLf + txtStatusBox.Text, Configuration.ConfigurationManager.AppSettings("EmailCC"), Configuration.ConfigurationManager.AppSettings("EmailBCC"), Configuration.ConfigurationManager.AppSettings("FromEmail"), False)
+                    Me.SendEmail(Configuration.ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & Configuration.ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" + ControlChars.CrLf + exMessage + ControlChars.CrLf + strLastErrorSql + ControlChars.CrLf + txtStatusBox.Text, Configuration.ConfigurationManager.AppSettings("EmailCC"), Configuration.ConfigurationManager.AppSettings("EmailBCC"), Configuration.ConfigurationManager.AppSettings("FromEmail"), False)
                 End If
             End If
         Else

@@ -21,7 +21,7 @@ Partial Public Class Download
     ''' With no help site set, asks the user and emails the report. Otherwise shows the help dialog
     ''' on the UI thread.
     ''' </summary>
-    Public Sub ShowErrorOptions(ByVal exmessgae As String)
+    Public Sub ShowErrorOptions(ByVal exMessage As String)
 
         Dim result As DialogResult
         Dim delegate1 As ShowErrorCallBack
@@ -33,7 +33,7 @@ Partial Public Class Download
                 ' Mail is sent only if AdminEmail or ValsaVexEmail is set. SendEmail falls back to
                 ' ValsaVexEmail when AdminEmail is empty.
                 If (ConfigurationManager.AppSettings("AdminEmail") <> String.Empty) OrElse (ConfigurationManager.AppSettings("ValsaVexEmail") <> String.Empty) Then
-                    SendEmail(ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" & ControlChars.NewLine & exmessgae & _
+                    SendEmail(ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" & ControlChars.NewLine & exMessage & _
                   ControlChars.NewLine & strLastErrorSql & ControlChars.NewLine & txtStatusBox.Text, ConfigurationManager.AppSettings("EmailCC"), ConfigurationManager.AppSettings("EmailBCC"), ConfigurationManager.AppSettings("FromEmail"), False)
 
                 End If
