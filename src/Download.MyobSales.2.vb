@@ -48,7 +48,7 @@ Partial Public Class Download
                         itemno = Me.paramMiscStock
                     End If
 
-                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & QuoteSqlText(itemno) & "'")
+                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemno) & "'")
                     If rs.Rows.Count = 0 Then
                         If Not missingItemList.Contains(itemno) Then
                             missingItemList.Add(itemno)
@@ -120,7 +120,7 @@ Partial Public Class Download
                         ' rsdefault.Rows(0) is read right after, so this must return at least one
                         ' customer row. A card created here takes Lastname and fixed terms:
                         ' PaymentIsDue 3, DiscountDays 1 and BalanceDueDays 1.
-                        Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & QuoteSqlText(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & QuoteSqlText(Cardid) & "','" & QuoteSqlText(Lastname) & "','3','1','1','0','0','GST','Y','P')")
+                        Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & EscapeSql(Cardid) & "','" & EscapeSql(Lastname) & "','3','1','1','0','0','GST','Y','P')")
                         ' rs2 starts as the misc-stock item row. The else branch below relies on
                         ' this, and rs2 is replaced when the line has its own item number.
                         Dim rs2 As DataTable = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
@@ -135,24 +135,24 @@ Partial Public Class Download
                             rsterms = SelectMyob("select * from Terms where TermsId='" & rsdefault.Rows(0).Item("TermsId").ToString & "'")
                         End If
 
-                        strsql.Append(QuoteSqlText(Lastname))
+                        strsql.Append(EscapeSql(Lastname))
                         strsql.Append("','")
 
                         invoiceno = ReFormatInvoiceNo(invoiceno)
-                        strsql.Append(QuoteSqlText(invoiceno))
+                        strsql.Append(EscapeSql(invoiceno))
                         strsql.Append("','")
                         ' SaleDate is parsed by CDate under the current culture and rewritten in
                         ' the configured accounting date format.
                         strsql.Append(CDate(invoicedate).ToString(Me.strMyobDateFormat))
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(ordernumber))
+                        strsql.Append(EscapeSql(ordernumber))
                         strsql.Append("','")
                         If itemnumber <> "" Then
-                            rs2 = SelectMyob("select * from Items where ItemNumber='" + QuoteSqlText(itemnumber) + "'")
+                            rs2 = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(itemnumber) + "'")
                             If rs2.Rows.Count = 0 Then
                                 Throw New InformationException(" " & itemnumber & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                             End If
-                            strsql.Append(QuoteSqlText(itemnumber))
+                            strsql.Append(EscapeSql(itemnumber))
                         Else
                             If rs2.Rows.Count = 0 Then
                                 Throw New InformationException(Me.paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
@@ -167,7 +167,7 @@ Partial Public Class Download
                         ee = IIf(qty > 0, 1, -1)
                         strsql.Append(ee.ToString)
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(desc))
+                        strsql.Append(EscapeSql(desc))
                         strsql.Append("','")
                         ' The tax code comes from the selected item's SellTaxCodeID and is written
                         ' again as FreightTaxCode. Freight amounts are always zero.
@@ -183,13 +183,13 @@ Partial Public Class Download
                         strsql.Append("','")
                         strsql.Append((CDbl(inctaxprice) * ee).ToString)
                         strsql.Append("','")
-                        strsql.Append("Sale " & QuoteSqlText(custfirst))
+                        strsql.Append("Sale " & EscapeSql(custfirst))
                         strsql.Append("','")
                         ' GSTAmount is the signed inc-tax total minus the signed ex-tax total, so
                         ' it carries the same sign as the line.
                         strsql.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(Cardid))
+                        strsql.Append(EscapeSql(Cardid))
                         strsql.Append("','")
                         strsql.Append(rsdefault.Rows(0).Item("CardRecordId").ToString)
                         strsql.Append("','")
@@ -236,7 +236,7 @@ Partial Public Class Download
                             strsql.Append("1")
                         End If
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(job))
+                        strsql.Append(EscapeSql(job))
                         strsql.Append("','")
                         ' Runs for every line item, so an invoice with several lines passes the
                         ' same job and branch several times.
@@ -306,7 +306,7 @@ Partial Public Class Download
                     Else
                         itemno = Me.paramMiscStock
                     End If
-                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & QuoteSqlText(itemno) & "'")
+                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemno) & "'")
                     If rs.Rows.Count = 0 Then
                         If Not missingItemList.Contains(itemno) Then
                             missingItemList.Add(itemno)
@@ -339,7 +339,7 @@ Partial Public Class Download
 
                 ' A cash-sale card is created with paramCashSale as its name, not the customer's
                 ' name.
-                Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & QuoteSqlText(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & QuoteSqlText(Cardid) & "','" & Me.paramCashSale & "','3','1','1','0','0','GST','Y','P')")
+                Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & EscapeSql(Cardid) & "','" & Me.paramCashSale & "','3','1','1','0','0','GST','Y','P')")
                 ' Terms and customer are looked up once per invoice, outside the line loop,
                 ' because every line of a cash sale shares them.
                 Dim rs2 As DataTable = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
@@ -378,18 +378,18 @@ Partial Public Class Download
                     ' empty.
                     stItems.Append(Me.paramCashSale)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(invoiceno))
+                    stItems.Append(EscapeSql(invoiceno))
                     stItems.Append("','")
                     stItems.Append(CDate(invoicedate).ToString(Me.strMyobDateFormat))
                     stItems.Append("','")
                     stItems.Append("") 'OrderNo
                     stItems.Append("','")
                     If itemnumber <> "" Then
-                        rs2 = SelectMyob("select * from Items where ItemNumber='" + QuoteSqlText(itemnumber) + "'")
+                        rs2 = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(itemnumber) + "'")
                         If rs2.Rows.Count = 0 Then
                             Throw New InformationException(itemnumber & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        stItems.Append(QuoteSqlText(itemnumber))
+                        stItems.Append(EscapeSql(itemnumber))
                     Else
                         rs2 = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
                         If rs2.Rows.Count = 0 Then
@@ -402,7 +402,7 @@ Partial Public Class Download
                     ee = IIf(qty > 0, 1, -1)
                     stItems.Append(ee.ToString)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(desc))
+                    stItems.Append(EscapeSql(desc))
                     stItems.Append("','")
                     Dim taxcode As Object = Me.GetTaxCode(rs2.Rows(0).Item("SellTaxCodeID").ToString) 'For items; where each item has  a defined tax code; also for misc items. 
                     stItems.Append(taxcode)
@@ -418,11 +418,11 @@ Partial Public Class Download
                     stItems.Append("','")
                     ' The memo uses the company name, where the account-sale import uses the first
                     ' name.
-                    stItems.Append("Sale " & QuoteSqlText(custlast))
+                    stItems.Append("Sale " & EscapeSql(custlast))
                     stItems.Append("','")
                     stItems.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(Cardid))
+                    stItems.Append(EscapeSql(Cardid))
                     stItems.Append("','")
                     stItems.Append(rsdefault.Rows(0).Item("CardRecordId").ToString) 'Record ID
                     stItems.Append("','")
@@ -466,7 +466,7 @@ Partial Public Class Download
                         stItems.Append("1")
                     End If
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(job))
+                    stItems.Append(EscapeSql(job))
                     stItems.Append("','")
                     InsertJob(job, branchname)
                     stItems.Append("0','") 'FreightNonGSTLCTAmount
@@ -491,14 +491,5 @@ Partial Public Class Download
             Throw New Exception("Error Occurred during processing of file " & filename, ex)
         End Try
 
-    End Function
-
-    ''' <summary>
-    ''' Doubles single quotes so a value can sit inside a single-quoted SQL literal. Nothing becomes
-    ''' an empty string.
-    ''' </summary>
-    Private Shared Function QuoteSqlText(ByVal value As Object) As String
-        If value Is Nothing Then Return ""
-        Return value.ToString().Replace("'", "''")
     End Function
 End Class

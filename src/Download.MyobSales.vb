@@ -8,13 +8,6 @@ Imports System.Text
 Partial Public Class Download
     Inherits System.Windows.Forms.Form
 
-    Private Shared Function EscapeSqlText(ByVal value As Object) As String
-        If value Is Nothing Then
-            Return ""
-        End If
-        Return value.ToString().Replace("'", "''")
-    End Function
-
     Public Function ImportStep2_Sales(ByVal filename As String) As Boolean
         Dim myobstmts As New List(Of String)
         Dim first As Boolean
@@ -40,7 +33,7 @@ Partial Public Class Download
                     If node.SelectNodes("ItemCode").Count > 0 AndAlso node.SelectSingleNode("ItemCode").InnerText <> String.Empty Then
                         itemcode = node.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
-                    Dim dt As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSqlText(itemcode) & "'")
+                    Dim dt As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemcode) & "'")
                     If dt.Rows.Count = 0 Then
                         If Not itemscodelist.Contains(itemcode) Then
                             itemscodelist.Add(itemcode)
@@ -102,10 +95,10 @@ Partial Public Class Download
 
                         Dim lastname As String
                         lastname = IIf(coname <> "", coname, name & " " & surname)
-                        temp = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSqlText(code) & "'", _
+                        temp = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(code) & "'", _
                                                   "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays," & _
                                             "PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)" & _
-                                            "values ('" & EscapeSqlText(code) & "','" & EscapeSqlText(lastname) & "','3','1','1','0','0','GST','Y','P')")
+                                            "values ('" & EscapeSql(code) & "','" & EscapeSql(lastname) & "','3','1','1','0','0','GST','Y','P')")
 
                         Dim tempdt As DataTable = SelectMyob("select * from Items where ItemNumber='" & paramMiscStock & "'")
                         Dim termsdt As DataTable
@@ -115,21 +108,21 @@ Partial Public Class Download
                             termsdt = SelectMyob("select * from Terms where TermsId='" & temp.Rows(0)("TermsId").ToString() & "'")
                         End If
 
-                        builder.Append(EscapeSqlText(lastname))
+                        builder.Append(EscapeSql(lastname))
                         builder.Append("','")
                         Invno = ReFormatInvoiceNo(Invno)
-                        builder.Append(EscapeSqlText(Invno))
+                        builder.Append(EscapeSql(Invno))
                         builder.Append("','")
                         builder.Append(CDate(salesdate).ToString(strMyobDateFormat))
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(Orderno))
+                        builder.Append(EscapeSql(Orderno))
                         builder.Append("','")
                         If itemcode <> "" Then
-                            tempdt = SelectMyob("select * from Items where ItemNumber='" & EscapeSqlText(itemcode) & "'")
+                            tempdt = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(itemcode) & "'")
                             If tempdt.Rows.Count = 0 Then
                                 Throw New InformationException(" " & itemcode & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                             End If
-                            builder.Append(EscapeSqlText(itemcode))
+                            builder.Append(EscapeSql(itemcode))
                         Else
                             If tempdt.Rows.Count = 0 Then
                                 Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
@@ -142,7 +135,7 @@ Partial Public Class Download
                         qty = IIf(ItemPrice > 0, 1, -1)
                         builder.Append(qty.ToString())
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(itemdesc))
+                        builder.Append(EscapeSql(itemdesc))
                         builder.Append("','")
                         Dim taxcode As Object = GetTaxCode(tempdt.Rows(0)("SellTaxCodeID").ToString())
 
@@ -157,11 +150,11 @@ Partial Public Class Download
                         builder.Append("','")
                         builder.Append((CDbl(saloctotal) * qty).ToString())
                         builder.Append("','")
-                        builder.Append("Sale " & EscapeSqlText(name))
+                        builder.Append("Sale " & EscapeSql(name))
                         builder.Append("','")
                         builder.Append(((CDbl(saloctotal) * qty) - (CDbl(Subtot) * qty)).ToString())
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(code))
+                        builder.Append(EscapeSql(code))
                         builder.Append("','")
                         builder.Append(temp.Rows(0)("CardRecordId").ToString())
                         builder.Append("','")
@@ -214,7 +207,7 @@ Partial Public Class Download
                             builder.Append("1")
                         End If
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(saleslocationcode))
+                        builder.Append(EscapeSql(saleslocationcode))
                         builder.Append("','")
                         InsertJob(saleslocationcode, Saleslocation)
                         ' Job
@@ -273,7 +266,7 @@ Partial Public Class Download
                     If node.SelectNodes("ItemCode").Count > 0 AndAlso node.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ") <> String.Empty Then
                         itemcode = node.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
-                    Dim dt As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSqlText(itemcode) & "'")
+                    Dim dt As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemcode) & "'")
                     If dt.Rows.Count = 0 Then
                         If Not itemscodelist.Contains(itemcode) Then
                             itemscodelist.Add(itemcode)
@@ -312,10 +305,10 @@ Partial Public Class Download
                     saleslocationcode = node.SelectSingleNode("SaleLocationCode").InnerText
                     Saleslocation = node.SelectSingleNode("SaleLocation").InnerText
 
-                    temp = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSqlText(code) & "'", _
+                    temp = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(code) & "'", _
                                 "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays," & _
                         "PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)" & _
-                        "values ('" & EscapeSqlText(code) & "','" & paramCashSale & "','3','1','1','0','0','GST','Y','P')")
+                        "values ('" & EscapeSql(code) & "','" & paramCashSale & "','3','1','1','0','0','GST','Y','P')")
 
                     tempdt = SelectMyob("select * from Items where ItemNumber='" & paramMiscStock & "'")
                     Dim termsdt As DataTable
@@ -356,7 +349,7 @@ Partial Public Class Download
                         builder.Append(paramCashSale)
 
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(Invno))
+                        builder.Append(EscapeSql(Invno))
 
                         builder.Append("','")
                         builder.Append(CDate(salesdate).ToString(strMyobDateFormat))
@@ -366,11 +359,11 @@ Partial Public Class Download
 
                         builder.Append("','")
                         If itemcode <> "" Then
-                            tempdt = SelectMyob("select * from Items where ItemNumber='" & EscapeSqlText(itemcode) & "'")
+                            tempdt = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(itemcode) & "'")
                             If tempdt.Rows.Count = 0 Then
                                 Throw New InformationException(itemcode & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                             End If
-                            builder.Append(EscapeSqlText(itemcode))
+                            builder.Append(EscapeSql(itemcode))
                         Else
                             tempdt = SelectMyob("select * from Items where ItemNumber='" & paramMiscStock & "'")
                             If tempdt.Rows.Count = 0 Then
@@ -384,7 +377,7 @@ Partial Public Class Download
                         qty = IIf(ItemPrice > 0, 1, -1)
                         builder.Append(qty.ToString())
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(itemdesc))
+                        builder.Append(EscapeSql(itemdesc))
                         builder.Append("','")
                         Dim taxcode As Object = GetTaxCode(tempdt.Rows(0)("SellTaxCodeID").ToString())
                         builder.Append(taxcode)
@@ -404,13 +397,13 @@ Partial Public Class Download
                         builder.Append((CDbl(saloctotal) * qty).ToString())
                         builder.Append("','")
                         ' Memo
-                        builder.Append("Sale " & EscapeSqlText(coname))
+                        builder.Append("Sale " & EscapeSql(coname))
                         builder.Append("','")
                         ' GSTAmount
                         builder.Append(((CDbl(saloctotal) * qty) - (CDbl(Subtot) * qty)).ToString())
                         builder.Append("','")
                         ' CardID
-                        builder.Append(EscapeSqlText(code))
+                        builder.Append(EscapeSql(code))
                         builder.Append("','")
                         ' RecordID
                         builder.Append(temp.Rows(0)("CardRecordId").ToString())
@@ -463,7 +456,7 @@ Partial Public Class Download
                             builder.Append("1")
                         End If
                         builder.Append("','")
-                        builder.Append(EscapeSqlText(saleslocationcode))
+                        builder.Append(EscapeSql(saleslocationcode))
                         builder.Append("','")
                         ' Job
                         InsertJob(saleslocationcode, Saleslocation)

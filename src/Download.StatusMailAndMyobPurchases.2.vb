@@ -138,7 +138,7 @@ Partial Public Class Download
 
             ItemNodeList = xmlDoc.SelectNodes("/valsavex/Purchase")
             Dim sql As New Text.StringBuilder
-            dtItem = SelectMyob("select * from Items where ItemNumber='" & SqlText(paramMiscStock) & "'")
+            dtItem = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(paramMiscStock) & "'")
             Dim aItemNotFound As New ArrayList
             ' This first pass only collects missing item codes, each once, so every missing code
             ' is reported in one message before any row is written.
@@ -151,7 +151,7 @@ Partial Public Class Download
                     If xItemNode.SelectNodes("ItemCode").Count > 0 Then ItemCode = xItemNode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     If ItemCode <> String.Empty Then
                         Dim dtMyobExist As DataTable
-                        dtMyobExist = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                        dtMyobExist = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                         If dtMyobExist.Rows.Count = 0 Then
                             If Not aItemNotFound.Contains(ItemCode) Then
                                 aItemNotFound.Add(ItemCode)
@@ -206,7 +206,7 @@ Partial Public Class Download
                     'insert detail item data here
                     Dim drItem As DataRow = Nothing
                     Dim dtMyob As DataTable
-                    dtMyob = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                    dtMyob = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                     drItem = drmisc
                     If dtMyob.Rows.Count <> 0 Then
                         drItem = dtMyob.Rows(0)
@@ -237,18 +237,18 @@ Partial Public Class Download
                     Dim dtSupplier As DataTable
                     ' Card ids are stored with a leading zero; for SupplierId "123" this matches
                     ' CardIdentification "0123".
-                    dtSupplier = SelectMyob("select * from suppliers where Name='" & SqlText(SupplierName) & "' and CardIdentification='0" & SqlText(SupplierId) & "'")
+                    dtSupplier = SelectMyob("select * from suppliers where Name='" & EscapeSql(SupplierName) & "' and CardIdentification='0" & EscapeSql(SupplierId) & "'")
                     If dtSupplier.Rows.Count = 0 Then
-                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('" & "0" & SqlText(SupplierId) & "','" & SqlText(SupplierName) & "','3','1','1','0','GST','P')")
+                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('" & "0" & EscapeSql(SupplierId) & "','" & EscapeSql(SupplierName) & "','3','1','1','0','GST','P')")
                         ' After creating the card, the lookup is by name only, and the next line
                         ' needs at least one row.
-                        dtSupplier = SelectMyob("select * from suppliers where Name='" & SqlText(SupplierName) & "'")
+                        dtSupplier = SelectMyob("select * from suppliers where Name='" & EscapeSql(SupplierName) & "'")
                     End If
                     CardID = dtSupplier.Rows(0).Item("CardIdentification")
                     ' CoLastName, PurchaseDate, SuppliersNumber and CardID are written only on the
                     ' first row of a purchase; later rows leave those positions as empty strings.
                     If blnFirstRow = True Then
-                        sql.Append(SqlText(dtSupplier.Rows(0).Item("NAME").ToString))
+                        sql.Append(EscapeSql(dtSupplier.Rows(0).Item("NAME").ToString))
                     End If
                     sql.Append("','")
                     If blnFirstRow = True Then
@@ -257,7 +257,7 @@ Partial Public Class Download
                     sql.Append("','")
                     If Not filename.Contains("direct") Then
                         If blnFirstRow = True Then
-                            sql.Append(SqlText(InvoiceNo))
+                            sql.Append(EscapeSql(InvoiceNo))
                         End If
                         sql.Append("','")
                     End If
@@ -266,17 +266,17 @@ Partial Public Class Download
                     ' An item is checked again here, so an item removed since the first pass stops
                     ' the import before anything is inserted.
                     If ItemCode <> "" Then
-                        dtItem = SelectMyob("select * from Items where ItemNumber='" & SqlText(ItemCode) & "'")
+                        dtItem = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(ItemCode) & "'")
                         If dtItem.Rows.Count = 0 Then
                             Throw New InformationException(" " & ItemCode & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sql.Append(SqlText(ItemCode))
+                        sql.Append(EscapeSql(ItemCode))
                     Else
-                        dtItem = SelectMyob("select * from Items where ItemNumber='" & SqlText(paramMiscStock) & "'")
+                        dtItem = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(paramMiscStock) & "'")
                         If dtItem.Rows.Count = 0 Then
                             Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sql.Append(SqlText(paramMiscStock))
+                        sql.Append(EscapeSql(paramMiscStock))
                     End If
                     sql.Append("','")
                     Dim rowcount As Integer = 1
@@ -289,7 +289,7 @@ Partial Public Class Download
                     End If
                     sql.Append(rowcount)
                     sql.Append("','")
-                    sql.Append(SqlText(Description))
+                    sql.Append(EscapeSql(Description))
                     sql.Append("','")
 
                     Dim TaxCode = GetTaxCode(drItem("SellTaxCodeID").ToString)
@@ -314,13 +314,13 @@ Partial Public Class Download
                     sql.Append("','")
                     sql.Append(CDbl(TotalAmount).ToString)
                     sql.Append("','")
-                    sql.Append(SqlText(LocationCode))
+                    sql.Append(EscapeSql(LocationCode))
                     sql.Append("','")
                     ' The location code doubles as the Job, so InsertJob runs for every row.
                     InsertJob(LocationCode, LocationDescription)
-                    sql.Append(SqlText("Purchase " & SupplierName))
+                    sql.Append(EscapeSql("Purchase " & SupplierName))
                     sql.Append("','")
-                    sql.Append(SqlText(GstAmount))
+                    sql.Append(EscapeSql(GstAmount))
                     sql.Append("','")
                     sql.Append("0")
                     sql.Append("','")
@@ -390,14 +390,6 @@ Partial Public Class Download
             ' the status message.
             Throw New Exception("Error Occurred during processing of file " & filename, ex)
         End Try
-    End Function
-
-    ''' <summary>
-    ''' Doubling single quotes lets a value sit inside a quoted SQL literal, so O'Brien becomes
-    ''' O''Brien. Nothing becomes an empty string.
-    ''' </summary>
-    Private Shared Function SqlText(ByVal value As Object) As String
-        Return Convert.ToString(value).Replace("'", "''")
     End Function
 
     ''' <summary>

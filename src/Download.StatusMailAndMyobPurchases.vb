@@ -269,7 +269,7 @@ Partial Public Class Download
             Dim dbStatement As New StringBuilder
             ' The misc stock item is looked up once. Its row is the fallback for tax code and
             ' inventoried flag when a line's item is not found.
-            Dim myobStockItem As DataTable = SelectMyob("select * from Items where ItemNumber='" + SqlText(paramMiscStock) + "'")
+            Dim myobStockItem As DataTable = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
             Dim drstock As DataRow
 
             Dim updatelistAmt As XmlNodeList
@@ -290,7 +290,7 @@ Partial Public Class Download
                     End If
 
                     If ItemCode <> String.Empty Then
-                        dtItemCode = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                        dtItemCode = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                         If dtItemCode.Rows.Count = 0 Then
                             If Not NotFoundItems.Contains(ItemCode) Then
                                 NotFoundItems.Add(ItemCode)
@@ -365,7 +365,7 @@ Partial Public Class Download
 
 
                     Dim bitem As DataRow = Nothing
-                    Dim myobItem As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                    Dim myobItem As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                     bitem = drstock
                     If myobItem.Rows.Count <> 0 Then
                         bitem = myobItem.Rows(0)
@@ -399,18 +399,18 @@ Partial Public Class Download
                     ' (CPSID 123 gives '0123'). If none matches, a supplier card is imported and
                     ' the supplier is looked up again by name only. Rows(0) then throws if it is
                     ' still absent.
-                    Dim dtnewsupplier As DataTable = SelectMyob("select * from suppliers where Name='" + SqlText(SupplierCode) + "' and CardIdentification='0" + SqlText(CPSID) + "'")
+                    Dim dtnewsupplier As DataTable = SelectMyob("select * from suppliers where Name='" + EscapeSql(SupplierCode) + "' and CardIdentification='0" + EscapeSql(CPSID) + "'")
                     If dtnewsupplier.Rows.Count = 0 Then
                         'Create new supplier with new number
-                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('0" + SqlText(CPSID) + "','" + SqlText(SupplierCode) + "','3','1','1','0','GST','P')")
-                        dtnewsupplier = SelectMyob("select * from suppliers where Name='" + SqlText(SupplierCode) + "'")
+                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('0" + EscapeSql(CPSID) + "','" + EscapeSql(SupplierCode) + "','3','1','1','0','GST','P')")
+                        dtnewsupplier = SelectMyob("select * from suppliers where Name='" + EscapeSql(SupplierCode) + "'")
                     End If
                     custCardid = dtnewsupplier.Rows(0)("CardIdentification")
 
                     ' Only the first line of a purchase carries supplier name, date, invoice
                     ' number and card ID. Later lines leave those fields empty.
                     If firstAmt = True Then
-                        sb.Append(SqlText(dtnewsupplier.Rows(0)("NAME").ToString()))
+                        sb.Append(EscapeSql(dtnewsupplier.Rows(0)("NAME").ToString()))
                     End If
 
                     sb.Append("','")
@@ -424,24 +424,24 @@ Partial Public Class Download
                     sb.Append("','")
                     If Not filename.Contains("direct") Then
                         If firstAmt = True Then
-                            sb.Append(SqlText(InvoiceNo))
+                            sb.Append(EscapeSql(InvoiceNo))
                         End If
                         sb.Append("','")
                     End If
                     sb.Append("A")
                     sb.Append("','")
                     If ItemCode <> "" Then
-                        myobItem = SelectMyob("select * from Items where ItemNumber='" & SqlText(ItemCode) & "'")
+                        myobItem = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(ItemCode) & "'")
                         If myobItem.Rows.Count = 0 Then
                             Throw New InformationException(" " & ItemCode & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sb.Append(SqlText(ItemCode))
+                        sb.Append(EscapeSql(ItemCode))
                     Else
-                        myobItem = SelectMyob("select * from Items where ItemNumber='" + SqlText(paramMiscStock) + "'")
+                        myobItem = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
                         If myobItem.Rows.Count = 0 Then
                             Throw New InformationException("" & paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sb.Append(SqlText(paramMiscStock))
+                        sb.Append(EscapeSql(paramMiscStock))
                     End If
 
 
@@ -455,7 +455,7 @@ Partial Public Class Download
                     End If
                     sb.Append(Quantity)
                     sb.Append("','")
-                    sb.Append(SqlText(Desc))
+                    sb.Append(EscapeSql(Desc))
                     sb.Append("','")
                     ' Uses the item's sell tax code, or the misc stock item's code when the line's
                     ' item was not found.
@@ -465,13 +465,13 @@ Partial Public Class Download
                     If CDbl(SubTotal) < 0 Then
                         sb.Append((CDbl(SubTotal) * -1).ToString)
                     Else
-                        sb.Append(SqlText(SubTotal))
+                        sb.Append(EscapeSql(SubTotal))
                     End If
                     sb.Append("','")
                     If CDbl(Total) < 0 Then
                         sb.Append((CDbl(Total) * -1).ToString)
                     Else
-                        sb.Append(SqlText(Total))
+                        sb.Append(EscapeSql(Total))
 
                     End If
                     sb.Append("','")
@@ -483,12 +483,12 @@ Partial Public Class Download
                     sb.Append("','")
                     ' The location code is written as the Job, and InsertJob is called for it on
                     ' every line.
-                    sb.Append(SqlText(LocationCode))
+                    sb.Append(EscapeSql(LocationCode))
                     sb.Append("','")
                     InsertJob(LocationCode, LocationDesc)
-                    sb.Append("Purchase " + SqlText(SupplierCode))
+                    sb.Append("Purchase " + EscapeSql(SupplierCode))
                     sb.Append("','")
-                    sb.Append(SqlText(Tax))
+                    sb.Append(EscapeSql(Tax))
                     sb.Append("','")
                     sb.Append("0")
                     sb.Append("','")
@@ -564,14 +564,6 @@ Partial Public Class Download
             Throw New Exception("Error Occurred during processing of file " & filename, ex)
         End Try
 
-    End Function
-
-    ''' <summary>
-    ''' Doubles single quotes for SQL literals: O'Brien becomes O''Brien. Nothing becomes an empty
-    ''' string.
-    ''' </summary>
-    Private Function SqlText(ByVal value As Object) As String
-        Return Convert.ToString(value).Replace("'", "''")
     End Function
 
     ''' <summary>
