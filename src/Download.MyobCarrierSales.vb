@@ -27,9 +27,9 @@ Partial Public Class Download
         Dim XmlDoc As XmlDocument
 
         Dim coll As ArrayList
-        Dim RebateItemCode, AdvertItemCode, CommissionItemCode As Object
+        Dim RebateItemCode, CommissionItemCode, AddDedItemCode As Object
 
-        Dim commissionItems, rebateItems, advertItems As DataTable
+        Dim addDedItems, rebateItems, commissionItems As DataTable
 
         Dim MysqlAll As New Generic.List(Of String)
         Dim mysqlInv As StringBuilder
@@ -90,21 +90,7 @@ Partial Public Class Download
                     End If
                 End If
                 If Not salesnode.SelectSingleNode("CommissionAmts/ItemCode") Is Nothing AndAlso Not salesnode.SelectSingleNode("CommissionAmts/ItemCode").InnerText Is Nothing Then
-                    ' AdvertItemCode holds the CommissionAmts code here.
-                    AdvertItemCode = salesnode.SelectSingleNode("CommissionAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                    If salesnode.SelectNodes("ItemCode").Count > 0 Then
-                        AdvertItemCode = salesnode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
-                    End If
-                    advertItems = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & CStr(AdvertItemCode).Replace("'", "''") & "'")
-                    If advertItems.Rows.Count = 0 Then
-                        If Not coll.Contains(AdvertItemCode) Then
-                            coll.Add(AdvertItemCode)
-                        End If
-                    End If
-                End If
-                If Not salesnode.SelectSingleNode("AddDedAmts/ItemCode") Is Nothing AndAlso Not salesnode.SelectSingleNode("AddDedAmts/ItemCode").InnerText Is Nothing Then
-                    ' CommissionItemCode holds the AddDedAmts code here.
-                    CommissionItemCode = salesnode.SelectSingleNode("AddDedAmts/ItemCode").InnerText.Replace("&  ", "& ")
+                    CommissionItemCode = salesnode.SelectSingleNode("CommissionAmts/ItemCode").InnerText.Replace("&  ", "& ")
                     If salesnode.SelectNodes("ItemCode").Count > 0 Then
                         CommissionItemCode = salesnode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
@@ -112,6 +98,18 @@ Partial Public Class Download
                     If commissionItems.Rows.Count = 0 Then
                         If Not coll.Contains(CommissionItemCode) Then
                             coll.Add(CommissionItemCode)
+                        End If
+                    End If
+                End If
+                If Not salesnode.SelectSingleNode("AddDedAmts/ItemCode") Is Nothing AndAlso Not salesnode.SelectSingleNode("AddDedAmts/ItemCode").InnerText Is Nothing Then
+                    AddDedItemCode = salesnode.SelectSingleNode("AddDedAmts/ItemCode").InnerText.Replace("&  ", "& ")
+                    If salesnode.SelectNodes("ItemCode").Count > 0 Then
+                        AddDedItemCode = salesnode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
+                    End If
+                    addDedItems = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & CStr(AddDedItemCode).Replace("'", "''") & "'")
+                    If addDedItems.Rows.Count = 0 Then
+                        If Not coll.Contains(AddDedItemCode) Then
+                            coll.Add(AddDedItemCode)
                         End If
                     End If
                 End If
@@ -356,8 +354,8 @@ Partial Public Class Download
                             .Append("")
                             .Append("','")
                             itemnumber = salesnode.SelectSingleNode("CommissionAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            Dim xCommision As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
-                            If xCommision.Rows.Count = 0 Then
+                            Dim xCommission As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
+                            If xCommission.Rows.Count = 0 Then
                                 Throw New InformationException(itemnumber + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
                             .Append(CStr(itemnumber).Replace("'", "''"))
@@ -374,7 +372,7 @@ Partial Public Class Download
                             .Append("','")
                             .Append(salesnode.SelectSingleNode("CommissionAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
-                            taxCode = GetTaxCode(xCommision.Rows(0).Item("SellTaxCodeID").ToString())
+                            taxCode = GetTaxCode(xCommission.Rows(0).Item("SellTaxCodeID").ToString())
                             .Append(taxCode)
                             .Append("','")
                             If salesCommissionTotal < 0 Then salesCommissionTotal = CDbl(salesCommissionTotal) * -1
@@ -403,7 +401,7 @@ Partial Public Class Download
                             .Append("0")
                             .Append("','")
                             If mutilocation Then
-                                If xCommision.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
+                                If xCommission.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
                                     .Append(paramLocation)
                                     .Append("','")
                                 Else
@@ -483,8 +481,8 @@ Partial Public Class Download
                             .Append("")
                             .Append("','")
                             itemnumber = salesnode.SelectSingleNode("AddDedAmts/ItemCode").InnerText.Replace("&  ", "& ")
-                            Dim xAdvert As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
-                            If xAdvert.Rows.Count = 0 Then
+                            Dim xAddDed As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
+                            If xAddDed.Rows.Count = 0 Then
                                 Throw New InformationException(itemnumber + "  stock item is missing from MYOB.  Please create it within MYOB ", "")
                             End If
                             .Append(CStr(itemnumber).Replace("'", "''"))
@@ -499,7 +497,7 @@ Partial Public Class Download
                             .Append("','")
                             .Append(salesnode.SelectSingleNode("AddDedAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
-                            taxCode = GetTaxCode(xAdvert.Rows(0).Item("SellTaxCodeID").ToString())
+                            taxCode = GetTaxCode(xAddDed.Rows(0).Item("SellTaxCodeID").ToString())
                             .Append(taxCode)
                             .Append("','")
                             If salesTotal < 0 Then salesTotal = CDbl(salesTotal) * -1
@@ -529,7 +527,7 @@ Partial Public Class Download
                             .Append("0")
                             .Append("','")
                             If mutilocation Then
-                                If xAdvert.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
+                                If xAddDed.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
                                     .Append(paramLocation)
                                     .Append("','")
                                 Else
@@ -610,8 +608,8 @@ Partial Public Class Download
                             ' applied to the other sections.
                             itemnumber = salesnode.SelectSingleNode("BonusAmts/ItemCode").InnerText
 
-                            Dim xAdvert As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
-                            If xAdvert.Rows.Count = 0 Then
+                            Dim xBonus As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
+                            If xBonus.Rows.Count = 0 Then
                                 Throw New InformationException(itemnumber + "  stock item is missing from MYOB. Please create it within MYOB ", "")
                             End If
                             .Append(CStr(itemnumber).Replace("'", "''"))
@@ -625,7 +623,7 @@ Partial Public Class Download
                             .Append("','")
                             .Append(salesnode.SelectSingleNode("BonusAmts/ItemDescription").InnerText.Replace("'", "''"))
                             .Append("','")
-                            taxCode = GetTaxCode(xAdvert.Rows(0).Item("SellTaxCodeID").ToString())
+                            taxCode = GetTaxCode(xBonus.Rows(0).Item("SellTaxCodeID").ToString())
                             .Append(taxCode)
                             .Append("','")
                             If salesTotal < 0 Then salesTotal = CDbl(salesTotal) * -1
@@ -656,7 +654,7 @@ Partial Public Class Download
                             .Append("','")
 
                             If mutilocation Then
-                                If xAdvert.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
+                                If xBonus.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
                                     .Append(paramLocation)
                                     .Append("','")
                                 Else
@@ -737,8 +735,8 @@ Partial Public Class Download
                             .Append("")
                             .Append("','")
                             itemnumber = paramMiscStock
-                            Dim xAdvert As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
-                            If xAdvert.Rows.Count = 0 Then
+                            Dim xMiscStock As DataTable = SelectMyob("select * from Items where ItemNumber='" & CStr(itemnumber).Replace("'", "''") & "'")
+                            If xMiscStock.Rows.Count = 0 Then
                                 Throw New InformationException(itemnumber + "  stock item is missing from MYOB.  Please create it within MYOB ")
                             End If
                             .Append(CStr(itemnumber).Replace("'", "''"))
@@ -753,7 +751,7 @@ Partial Public Class Download
                             .Append("','")
                             .Append("")
                             .Append("','")
-                            taxCode = GetTaxCode(xAdvert.Rows(0).Item("SellTaxCodeID").ToString())
+                            taxCode = GetTaxCode(xMiscStock.Rows(0).Item("SellTaxCodeID").ToString())
                             .Append(taxCode)
                             .Append("','")
                             If salesTotal < 0 Then salesTotal = CDbl(salesTotal) * -1
@@ -783,7 +781,7 @@ Partial Public Class Download
                             .Append("0")
                             .Append("','")
                             If mutilocation Then
-                                If xAdvert.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
+                                If xMiscStock.Rows(0).Item("ItemIsInventoried").ToString() = "Y" Then
                                     .Append(paramLocation)
                                     .Append("','")
                                 Else
