@@ -317,10 +317,10 @@ Partial Public Class Download
 
                     'Commission
                     If Invoices.SelectNodes("CommissionAmts").Count > 0 Then
-                        Dim CommssioinTaxEx As Object = Invoices.SelectSingleNode("CommissionAmts/SalesSubtotal").InnerText
+                        Dim CommissionTaxEx As Object = Invoices.SelectSingleNode("CommissionAmts/SalesSubtotal").InnerText
                         Dim CommissionTaxIn As Object = Invoices.SelectSingleNode("CommissionAmts/SalesTotal").InnerText
 
-                        If CommssioinTaxEx <> 0 Then
+                        If CommissionTaxEx <> 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -370,14 +370,14 @@ Partial Public Class Download
                             TaxCode = GetTaxCode(dtMyob.Rows(0)("SellTaxCodeID").ToString)
                             .Append(TaxCode)
                             .Append("','")
-                            If CommssioinTaxEx < 0 Then
-                                CommssioinTaxEx = CDbl(CommssioinTaxEx) * -1
+                            If CommissionTaxEx < 0 Then
+                                CommissionTaxEx = CDbl(CommissionTaxEx) * -1
                             End If
                             If CommissionTaxIn < 0 Then
                                 CommissionTaxIn = CDbl(CommissionTaxIn) * -1
                             End If
                             'exTaxPrice
-                            .Append(CommssioinTaxEx)
+                            .Append(CommissionTaxEx)
                             .Append("','")
 
                             'IncTaxPrice
@@ -388,7 +388,7 @@ Partial Public Class Download
                             .Append("0','")
 
                             'ExtaxTotal
-                            .Append((CDbl(CommssioinTaxEx) * Qty).ToString)
+                            .Append((CDbl(CommissionTaxEx) * Qty).ToString)
                             .Append("','")
 
                             'IncTaxTotal
@@ -400,7 +400,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'GSTAMount
-                            .Append((CDbl(CommissionTaxIn) * Qty - CDbl(CommssioinTaxEx) * Qty).ToString)
+                            .Append((CDbl(CommissionTaxIn) * Qty - CDbl(CommissionTaxEx) * Qty).ToString)
                             .Append("','")
 
                             'CardID
@@ -864,10 +864,10 @@ Partial Public Class Download
 
                         ' Miscellaneous stock if TotalSale is greater than zero
 
-                        Dim ToatalExIncTax As Object = Invoices.SelectSingleNode("TotalSale").InnerText
-                        Dim ToatalExIncTaxMS As Object = Invoices.SelectSingleNode("TotalSale").InnerText
+                        Dim TotalSaleTaxEx As Object = Invoices.SelectSingleNode("TotalSale").InnerText
+                        Dim TotalSaleTaxIn As Object = Invoices.SelectSingleNode("TotalSale").InnerText
 
-                        If ToatalExIncTax > 0 Then
+                        If TotalSaleTaxEx > 0 Then
                             If firstline Then
                                 .AppendLine("INSERT INTO Import_Item_Sales (CoLastName,InvoiceNumber,SaleDate,CustomersNumber,ItemNumber,Quantity,Description,TaxCode,ExTaxPrice,IncTaxPrice,Discount,ExTaxTotal,IncTaxTotal,Memo,GSTAmount,CardID,FreightTaxCode,FreightExTaxAmount,FreightIncTaxAmount," + IIf(mutilocation, "Location,", "") + "PaymentIsDue,SaleStatus,DeliveryStatus,PercentDiscount,DiscountDays,BalanceDueDays,Job,FreightNonGSTLCTAmount,FreightGSTAmount,FreightLCTAmount,PercentMonthlyCharge,AmountPaid)")
                                 .Append("VALUES (")
@@ -905,8 +905,8 @@ Partial Public Class Download
 
                             'QtySold
                             Dim Qty As Integer
-                            Dim hlyOne As Object = 1
-                            Qty = IIf(CDbl(hlyOne) > 0, 1, -1)
+                            Dim itemPrice As Object = 1
+                            Qty = IIf(CDbl(itemPrice) > 0, 1, -1)
                             .Append(Qty)
                             .Append("','")
 
@@ -919,30 +919,30 @@ Partial Public Class Download
                             .Append(TaxCode)
                             .Append("','")
 
-                            If ToatalExIncTax < 0 Then
-                                ToatalExIncTax = CDbl(ToatalExIncTax) * -1
+                            If TotalSaleTaxEx < 0 Then
+                                TotalSaleTaxEx = CDbl(TotalSaleTaxEx) * -1
                             End If
-                            If ToatalExIncTaxMS < 0 Then
-                                ToatalExIncTaxMS = CDbl(ToatalExIncTaxMS) * -1
+                            If TotalSaleTaxIn < 0 Then
+                                TotalSaleTaxIn = CDbl(TotalSaleTaxIn) * -1
                             End If
 
                             'exTaxPrice
-                            .Append(ToatalExIncTax)
+                            .Append(TotalSaleTaxEx)
                             .Append("','")
 
                             'IncTaxPrice
-                            .Append(ToatalExIncTaxMS)
+                            .Append(TotalSaleTaxIn)
                             .Append("','")
 
                             'Discount
                             .Append("0','")
 
                             'ExtaxTotal
-                            .Append((CDbl(ToatalExIncTax) * Qty).ToString)
+                            .Append((CDbl(TotalSaleTaxEx) * Qty).ToString)
                             .Append("','")
 
                             'IncTaxTotal
-                            .Append((CDbl(ToatalExIncTaxMS) * Qty).ToString)
+                            .Append((CDbl(TotalSaleTaxIn) * Qty).ToString)
                             .Append("','")
 
                             'memo
@@ -950,7 +950,7 @@ Partial Public Class Download
                             .Append("','")
 
                             'GSTAMount
-                            .Append((CDbl(ToatalExIncTaxMS) * Qty - CDbl(ToatalExIncTax) * Qty).ToString)
+                            .Append((CDbl(TotalSaleTaxIn) * Qty - CDbl(TotalSaleTaxEx) * Qty).ToString)
                             .Append("','")
 
                             'CardID
