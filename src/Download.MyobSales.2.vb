@@ -6,7 +6,7 @@ Partial Public Class Download
     Inherits System.Windows.Forms.Form
 
     Public Function ImportStep2_Sales(ByVal filename As String) As Boolean
-        Dim cardlist As New List(Of String)
+        Dim myobstmts As New List(Of String)
         Dim blnFirst As Boolean = True
         Try
             Dim xmlDoc As New XmlDocument()
@@ -91,7 +91,7 @@ Partial Public Class Download
                             itemnumber = xmlNode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
 
-                        Dim qty As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
+                        Dim itemPrice As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
                         Dim desc As Object = xmlNode.SelectSingleNode("ItemDescription").InnerText
                         Dim extaxprice As Object = xmlNode.SelectSingleNode("SalesSubtotal").InnerText
                         Dim inctaxprice As Object = xmlNode.SelectSingleNode("SalesTotal").InnerText
@@ -160,12 +160,12 @@ Partial Public Class Download
                             strsql.Append(Me.paramMiscStock)
                         End If
                         strsql.Append("','")
-                        Dim ee As Integer = 0
+                        Dim qty As Integer = 0
                         ' Quantity is always 1 or -1, taken from the sign of SalesTotal rather
                         ' than a count. A SalesTotal of exactly zero gives -1, but the totals stay
                         ' 0.
-                        ee = IIf(qty > 0, 1, -1)
-                        strsql.Append(ee.ToString)
+                        qty = IIf(itemPrice > 0, 1, -1)
+                        strsql.Append(qty.ToString)
                         strsql.Append("','")
                         strsql.Append(EscapeSql(desc))
                         strsql.Append("','")
@@ -179,15 +179,15 @@ Partial Public Class Download
                         strsql.Append(inctaxprice.ToString)
                         strsql.Append("','")
                         strsql.Append("0','")
-                        strsql.Append((CDbl(extaxprice) * ee).ToString)
+                        strsql.Append((CDbl(extaxprice) * qty).ToString)
                         strsql.Append("','")
-                        strsql.Append((CDbl(inctaxprice) * ee).ToString)
+                        strsql.Append((CDbl(inctaxprice) * qty).ToString)
                         strsql.Append("','")
                         strsql.Append("Sale " & EscapeSql(custfirst))
                         strsql.Append("','")
                         ' GSTAmount is the signed inc-tax total minus the signed ex-tax total, so
                         ' it carries the same sign as the line.
-                        strsql.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
+                        strsql.Append((CDbl(inctaxprice) * qty - CDbl(extaxprice) * qty).ToString)
                         strsql.Append("','")
                         strsql.Append(EscapeSql(Cardid))
                         strsql.Append("','")
@@ -251,7 +251,7 @@ Partial Public Class Download
                     ' wraps the whole row list.
                     strsql.Append(")")
                     ' An invoice with no InvoiceAmts adds no statement.
-                    cardlist.Add(strsql.ToString)
+                    myobstmts.Add(strsql.ToString)
                 End If
                 ' Resets the builder and the comma flag so each invoice starts a fresh statement.
                 strsql = New StringBuilder
@@ -260,7 +260,7 @@ Partial Public Class Download
 
             ' All invoices are sent together, and the export is moved only when InsertMyob returns
             ' True. On False the file stays in place.
-            If InsertMyob(cardlist) Then
+            If InsertMyob(myobstmts) Then
                 MoveFile(filename)
                 Return (True)
             Else
@@ -276,7 +276,7 @@ Partial Public Class Download
     End Function
 
     Public Function ImportStep2_SalesCash(ByVal filename As String) As Boolean
-        Dim cardlist As New List(Of String)
+        Dim myobstmts As New List(Of String)
         Try
             Dim xmlDoc As New XmlDocument()
             xmlDoc.Load(filename)
@@ -365,7 +365,7 @@ Partial Public Class Download
                         itemnumber = xmlNode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
 
-                    Dim qty As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
+                    Dim itemPrice As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
                     Dim desc As Object = xmlNode.SelectSingleNode("ItemDescription").InnerText
                     Dim extaxprice As Object = xmlNode.SelectSingleNode("SalesSubtotal").InnerText
                     Dim inctaxprice As Object = xmlNode.SelectSingleNode("SalesTotal").InnerText
@@ -398,9 +398,9 @@ Partial Public Class Download
                         stItems.Append(Me.paramMiscStock)
                     End If
                     stItems.Append("','")
-                    Dim ee As Integer = 0
-                    ee = IIf(qty > 0, 1, -1)
-                    stItems.Append(ee.ToString)
+                    Dim qty As Integer = 0
+                    qty = IIf(itemPrice > 0, 1, -1)
+                    stItems.Append(qty.ToString)
                     stItems.Append("','")
                     stItems.Append(EscapeSql(desc))
                     stItems.Append("','")
@@ -412,15 +412,15 @@ Partial Public Class Download
                     stItems.Append(inctaxprice)
                     stItems.Append("','")
                     stItems.Append("0','") 'discount entered in percent
-                    stItems.Append((CDbl(extaxprice) * ee).ToString)
+                    stItems.Append((CDbl(extaxprice) * qty).ToString)
                     stItems.Append("','")
-                    stItems.Append((CDbl(inctaxprice) * ee).ToString)
+                    stItems.Append((CDbl(inctaxprice) * qty).ToString)
                     stItems.Append("','")
                     ' The memo uses the company name, where the account-sale import uses the first
                     ' name.
                     stItems.Append("Sale " & EscapeSql(custlast))
                     stItems.Append("','")
-                    stItems.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
+                    stItems.Append((CDbl(inctaxprice) * qty - CDbl(extaxprice) * qty).ToString)
                     stItems.Append("','")
                     stItems.Append(EscapeSql(Cardid))
                     stItems.Append("','")
@@ -477,12 +477,12 @@ Partial Public Class Download
                 Next
 
                 stItems.Append(")")
-                cardlist.Add(stItems.ToString)
+                myobstmts.Add(stItems.ToString)
                 stItems = Nothing
             Next
             ' When InsertMyob returns False the function ends without a Return, so it yields False
             ' and the file stays in place.
-            If InsertMyob(cardlist) Then
+            If InsertMyob(myobstmts) Then
                 MoveFile(filename)
                 Return True
             End If
