@@ -60,7 +60,7 @@ Partial Public Class Download
                         End If
 
                         Dim code, coname, name, surname, Invno, salesdate, Orderno, itemcode, ItemPrice, saleslocationcode, Saleslocation As String
-                        Dim itemdesc, Subtot, saloctotal As Object
+                        Dim itemdesc, Subtot, salestotal As Object
                         code = node.SelectSingleNode("CustomerCode").InnerText
                         coname = node.SelectSingleNode("Customer/CoName").InnerText
                         name = node.SelectSingleNode("Customer/Name").InnerText
@@ -78,13 +78,13 @@ Partial Public Class Download
                         ItemPrice = Amt.SelectSingleNode("SalesTotal").InnerText
                         itemdesc = Amt.SelectSingleNode("ItemDescription").InnerText
                         Subtot = Amt.SelectSingleNode("SalesSubtotal").InnerText
-                        saloctotal = Amt.SelectSingleNode("SalesTotal").InnerText
+                        salestotal = Amt.SelectSingleNode("SalesTotal").InnerText
 
                         If (Subtot < 0) Then
                             Subtot = CDbl(Subtot) * -1
                         End If
-                        If (saloctotal < 0) Then
-                            saloctotal = CDbl(saloctotal) * -1
+                        If (salestotal < 0) Then
+                            salestotal = CDbl(salestotal) * -1
                         End If
 
                         saleslocationcode = node.SelectSingleNode("SaleLocationCode").InnerText
@@ -143,16 +143,16 @@ Partial Public Class Download
                         builder.Append("','")
                         builder.Append(Subtot.ToString())
                         builder.Append("','")
-                        builder.Append(saloctotal.ToString())
+                        builder.Append(salestotal.ToString())
                         builder.Append("','")
                         builder.Append("0','")
                         builder.Append((CDbl(Subtot) * qty).ToString())
                         builder.Append("','")
-                        builder.Append((CDbl(saloctotal) * qty).ToString())
+                        builder.Append((CDbl(salestotal) * qty).ToString())
                         builder.Append("','")
                         builder.Append("Sale " & EscapeSql(name))
                         builder.Append("','")
-                        builder.Append(((CDbl(saloctotal) * qty) - (CDbl(Subtot) * qty)).ToString())
+                        builder.Append(((CDbl(salestotal) * qty) - (CDbl(Subtot) * qty)).ToString())
                         builder.Append("','")
                         builder.Append(EscapeSql(code))
                         builder.Append("','")
@@ -281,7 +281,7 @@ Partial Public Class Download
                 Dim builder As StringBuilder = New StringBuilder()
 
                 Dim code, coname, Invno, salesdate, itemcode, ItemPrice, saleslocationcode, Saleslocation As String
-                Dim itemdesc, Subtot, saloctotal As Object
+                Dim itemdesc, Subtot, salestotal As Object
                 Dim tempdt As DataTable
 
                 If node.SelectNodes("InvoiceAmts").Count <> 0 Then
@@ -336,13 +336,13 @@ Partial Public Class Download
                         ItemPrice = Amt.SelectSingleNode("SalesTotal").InnerText
                         itemdesc = Amt.SelectSingleNode("ItemDescription").InnerText
                         Subtot = Amt.SelectSingleNode("SalesSubtotal").InnerText
-                        saloctotal = Amt.SelectSingleNode("SalesTotal").InnerText
+                        salestotal = Amt.SelectSingleNode("SalesTotal").InnerText
 
                         If (Subtot < 0) Then
                             Subtot = CDbl(Subtot) * -1
                         End If
-                        If (saloctotal < 0) Then
-                            saloctotal = CDbl(saloctotal) * -1
+                        If (salestotal < 0) Then
+                            salestotal = CDbl(salestotal) * -1
                         End If
 
                         builder.Append("('")
@@ -386,7 +386,7 @@ Partial Public Class Download
                         builder.Append(Subtot)
                         builder.Append("','")
                         ' IncTaxPrice
-                        builder.Append(saloctotal)
+                        builder.Append(salestotal)
                         builder.Append("','")
                         ' Discount
                         builder.Append("0','")
@@ -394,13 +394,13 @@ Partial Public Class Download
                         builder.Append((CDbl(Subtot) * qty).ToString())
                         builder.Append("','")
                         ' IncTaxTotal
-                        builder.Append((CDbl(saloctotal) * qty).ToString())
+                        builder.Append((CDbl(salestotal) * qty).ToString())
                         builder.Append("','")
                         ' Memo
                         builder.Append("Sale " & EscapeSql(coname))
                         builder.Append("','")
                         ' GSTAmount
-                        builder.Append(((CDbl(saloctotal) * qty) - (CDbl(Subtot) * qty)).ToString())
+                        builder.Append(((CDbl(salestotal) * qty) - (CDbl(Subtot) * qty)).ToString())
                         builder.Append("','")
                         ' CardID
                         builder.Append(EscapeSql(code))
