@@ -386,13 +386,13 @@ Partial Public Class Download
                     End If
 
                     sb.Append("('")
-                    Dim custCardid As String = ""
+                    Dim supplierCardId As String = ""
                     If SupplierCode = "" Then
                         SupplierCode = "Unknown Supplier"
                     End If
 
                     If SupplierCode = "Unknown Supplier" Then
-                        custCardid = "99999"
+                        supplierCardId = "99999"
                     End If
 
                     ' The supplier must match on both name and card, with card = "0" + CPSID
@@ -405,7 +405,7 @@ Partial Public Class Download
                         InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('0" + EscapeSql(CPSID) + "','" + EscapeSql(SupplierCode) + "','3','1','1','0','GST','P')")
                         dtnewsupplier = SelectMyob("select * from suppliers where Name='" + EscapeSql(SupplierCode) + "'")
                     End If
-                    custCardid = dtnewsupplier.Rows(0)("CardIdentification")
+                    supplierCardId = dtnewsupplier.Rows(0)("CardIdentification")
 
                     ' Only the first line of a purchase carries supplier name, date, invoice
                     ' number and card ID. Later lines leave those fields empty.
@@ -459,8 +459,8 @@ Partial Public Class Download
                     sb.Append("','")
                     ' Uses the item's sell tax code, or the misc stock item's code when the line's
                     ' item was not found.
-                    Dim epTaxex = GetTaxCode(bitem("SellTaxCodeID").ToString())
-                    sb.Append(epTaxex)
+                    Dim taxCode = GetTaxCode(bitem("SellTaxCodeID").ToString())
+                    sb.Append(taxCode)
                     sb.Append("','")
                     If CDbl(SubTotal) < 0 Then
                         sb.Append((CDbl(SubTotal) * -1).ToString)
@@ -534,7 +534,7 @@ Partial Public Class Download
                     End If
 
                     If firstAmt = True Then
-                        sb.Append("" & custCardid)
+                        sb.Append("" & supplierCardId)
                     End If
 
                     sb.Append("')")
