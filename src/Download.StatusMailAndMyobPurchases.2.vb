@@ -279,15 +279,15 @@ Partial Public Class Download
                         sql.Append(EscapeSql(paramMiscStock))
                     End If
                     sql.Append("','")
-                    Dim rowcount As Integer = 1
+                    Dim Quantity As Integer = 1
                     ' A negative subtotal is written as quantity -1 with positive unit prices,
                     ' while the totals keep their sign. For Subtotal -50 and Total -55 this gives
                     ' Quantity -1, ExTaxPrice 50, IncTaxPrice 55, ExTaxTotal -50 and IncTaxTotal
                     ' -55.
                     If SubtotalAmount < 0 Then
-                        rowcount = -1
+                        Quantity = -1
                     End If
-                    sql.Append(rowcount)
+                    sql.Append(Quantity)
                     sql.Append("','")
                     sql.Append(EscapeSql(Description))
                     sql.Append("','")
