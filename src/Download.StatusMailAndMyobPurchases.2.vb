@@ -297,13 +297,13 @@ Partial Public Class Download
                     sql.Append(TaxCode)
                     sql.Append("','")
                     If SubtotalAmount < 0 Then
-                        sql.Append((CDbl(SubtotalAmount) * CDbl(-1)).ToString)
+                        sql.Append((CDbl(SubtotalAmount) * -1).ToString)
                     Else
                         sql.Append(SubtotalAmount)
                     End If
                     sql.Append("','")
                     If TotalAmount < 0 Then
-                        sql.Append((CDbl(TotalAmount) * CDbl(-1)).ToString)
+                        sql.Append((CDbl(TotalAmount) * -1).ToString)
                     Else
                         sql.Append(TotalAmount)
                     End If
