@@ -365,7 +365,7 @@ Partial Public Class Download
                         sql.Append("','")
                     End If
                     If blnFirstRow = True Then
-                        sql.Append("" & CardID)
+                        sql.Append(CardID)
                     End If
                     sql.Append("')")
                     blnFirstRow = False

@@ -307,7 +307,7 @@ Partial Public Class Download
             ' Checked even when every line has its own item code, so a missing misc stock item
             ' always aborts the file.
             If myobStockItem.Rows.Count = 0 Then
-                Throw New InformationException("" & paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
+                Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
             End If
             drstock = myobStockItem.Rows(0)
 
@@ -439,7 +439,7 @@ Partial Public Class Download
                     Else
                         myobItem = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
                         If myobItem.Rows.Count = 0 Then
-                            Throw New InformationException("" & paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
+                            Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
                         sb.Append(EscapeSql(paramMiscStock))
                     End If
@@ -534,7 +534,7 @@ Partial Public Class Download
                     End If
 
                     If firstAmt = True Then
-                        sb.Append("" & supplierCardId)
+                        sb.Append(supplierCardId)
                     End If
 
                     sb.Append("')")
@@ -573,7 +573,7 @@ Partial Public Class Download
         If NotFoundItems.Count > 0 Then
             Select Case FinancialType
                 Case Download.IntegrationType.MYOB
-                    Throw New InformationException("" & "[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) not found in MYOB Items List, Please enter the item(s) in to Myob.")
+                    Throw New InformationException("[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) not found in MYOB Items List, Please enter the item(s) in to Myob.")
                 Case Download.IntegrationType.quickbooks
                     Throw New InformationException("[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) is missing from Quickbooks.  Please create it within Quickbooks")
             End Select
