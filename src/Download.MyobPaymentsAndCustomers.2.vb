@@ -438,14 +438,14 @@ Partial Public Class Download
 
                 strErrMessage = "No errors with Insert statement"
 
-            Catch exOEle As Odbc.OdbcException
+            Catch oODBCex As Odbc.OdbcException
                 'Something has gone wrong we need to rollback
 
                 'Rollback the transaction
                 objODBCTransaction.Rollback()
 
                 'Error to be displayed in the sql Tool
-                strErrMessage = GetADONETError(exOEle)
+                strErrMessage = GetADONETError(oODBCex)
 
 
             Catch ex As Exception
@@ -495,19 +495,19 @@ Partial Public Class Download
             objODBCTransaction.Commit()
 
 
-        Catch exOEle As Odbc.OdbcException
+        Catch oODBCex As Odbc.OdbcException
 
             'Something has gone wrong we need to rollback
 
             'Rollback the transaction
             objODBCTransaction.Rollback()
             strLastErrorSql = query
-            Dim errMessage As String = GetADONETError(exOEle)
+            Dim errMessage As String = GetADONETError(oODBCex)
             UpdateStatusMessage(errMessage)
             Log(errMessage)
 
             'Throw the exception back to the calling function
-            Throw exOEle
+            Throw oODBCex
 
 
         Catch ex As Exception
@@ -559,19 +559,19 @@ Partial Public Class Download
             objODBCTransaction.Commit()
             UpdateStatusMessage("No errors with Insert statement")
 #End Region
-        Catch exOEle As Odbc.OdbcException
+        Catch oODBCex As Odbc.OdbcException
             strLastErrorSql = sqlstring.ToString
-            strErrorMessage = GetADONETError(exOEle)
+            strErrorMessage = GetADONETError(oODBCex)
             UpdateStatusMessage(strErrorMessage)
             Log(strErrorMessage)
 
             'A serious error rolls back, any other commits what already ran; both are thrown back
-            If CheckADONETError(exOEle) Then
+            If CheckADONETError(oODBCex) Then
                 objODBCTransaction.Rollback()
             Else
                 objODBCTransaction.Commit()
             End If
-            Throw exOEle
+            Throw oODBCex
         Catch ex As Exception
             'Dispose rolls back a transaction still open and leaves a committed one as it is
             objODBCTransaction.Dispose()
