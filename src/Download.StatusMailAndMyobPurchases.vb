@@ -266,7 +266,7 @@ Partial Public Class Download
             End If
             Dim receiptNodes As XmlNodeList = xmlReceipt.SelectNodes("/valsavex/Purchase")
 
-            Dim dbStatement As New StringBuilder
+            Dim sb As New StringBuilder
             ' The misc stock item is looked up once. Its row is the fallback for tax code and
             ' inventoried flag when a line's item is not found.
             Dim myobStockItem As DataTable = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
@@ -322,10 +322,8 @@ Partial Public Class Download
                 ' One builder per Purchase, giving one multi-row INSERT per purchase. Only the
                 ' first line writes the column list and "VALUES (". Later lines start with a
                 ' comma.
-                dbStatement = New StringBuilder
+                sb = New StringBuilder
                 For Each updateNodeAmt As Xml.XmlNode In listAmt
-
-                    Dim sb As StringBuilder = dbStatement
 
                     'Read values.
                     Dim Desc As String
@@ -538,13 +536,12 @@ Partial Public Class Download
                     End If
 
                     sb.Append("')")
-                    sb = Nothing
                     firstAmt = False
                 Next
                 ' Closes the "VALUES (" opened on the first line. A purchase with no PurchaseAmts
                 ' yields just ")".
-                dbStatement.Append(")")
-                activeList.Add(dbStatement.ToString())
+                sb.Append(")")
+                activeList.Add(sb.ToString())
             Next
 
             ' All purchases in the file go in one call. The file is archived only when that call
