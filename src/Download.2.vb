@@ -260,7 +260,7 @@ StartDownload:
                 UpdateStatusMessage("Download Started...")
                 ' The button is disabled before the thread starts, so a second click cannot start
                 ' a second concurrent download.
-                EnableInegarteButtonInvoke(False)
+                EnableIntegrateButtonInvoke(False)
                 downloadThread = New Thread(AddressOf DownloadFiles)
                 downloadThread.Start()
         End Select

@@ -6,7 +6,7 @@ Partial Public Class Download
     Inherits System.Windows.Forms.Form
 
     Public Function ImportStep2_Sales(ByVal filename As String) As Boolean
-        Dim cardlist As New List(Of String)
+        Dim myobstmts As New List(Of String)
         Dim blnFirst As Boolean = True
         Try
             Dim xmlDoc As New XmlDocument()
@@ -48,7 +48,7 @@ Partial Public Class Download
                         itemno = Me.paramMiscStock
                     End If
 
-                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & QuoteSqlText(itemno) & "'")
+                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemno) & "'")
                     If rs.Rows.Count = 0 Then
                         If Not missingItemList.Contains(itemno) Then
                             missingItemList.Add(itemno)
@@ -91,7 +91,7 @@ Partial Public Class Download
                             itemnumber = xmlNode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                         End If
 
-                        Dim qty As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
+                        Dim itemPrice As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
                         Dim desc As Object = xmlNode.SelectSingleNode("ItemDescription").InnerText
                         Dim extaxprice As Object = xmlNode.SelectSingleNode("SalesSubtotal").InnerText
                         Dim inctaxprice As Object = xmlNode.SelectSingleNode("SalesTotal").InnerText
@@ -120,7 +120,7 @@ Partial Public Class Download
                         ' rsdefault.Rows(0) is read right after, so this must return at least one
                         ' customer row. A card created here takes Lastname and fixed terms:
                         ' PaymentIsDue 3, DiscountDays 1 and BalanceDueDays 1.
-                        Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & QuoteSqlText(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & QuoteSqlText(Cardid) & "','" & QuoteSqlText(Lastname) & "','3','1','1','0','0','GST','Y','P')")
+                        Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & EscapeSql(Cardid) & "','" & EscapeSql(Lastname) & "','3','1','1','0','0','GST','Y','P')")
                         ' rs2 starts as the misc-stock item row. The else branch below relies on
                         ' this, and rs2 is replaced when the line has its own item number.
                         Dim rs2 As DataTable = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
@@ -135,24 +135,24 @@ Partial Public Class Download
                             rsterms = SelectMyob("select * from Terms where TermsId='" & rsdefault.Rows(0).Item("TermsId").ToString & "'")
                         End If
 
-                        strsql.Append(QuoteSqlText(Lastname))
+                        strsql.Append(EscapeSql(Lastname))
                         strsql.Append("','")
 
                         invoiceno = ReFormatInvoiceNo(invoiceno)
-                        strsql.Append(QuoteSqlText(invoiceno))
+                        strsql.Append(EscapeSql(invoiceno))
                         strsql.Append("','")
                         ' SaleDate is parsed by CDate under the current culture and rewritten in
                         ' the configured accounting date format.
                         strsql.Append(CDate(invoicedate).ToString(Me.strMyobDateFormat))
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(ordernumber))
+                        strsql.Append(EscapeSql(ordernumber))
                         strsql.Append("','")
                         If itemnumber <> "" Then
-                            rs2 = SelectMyob("select * from Items where ItemNumber='" + QuoteSqlText(itemnumber) + "'")
+                            rs2 = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(itemnumber) + "'")
                             If rs2.Rows.Count = 0 Then
                                 Throw New InformationException(" " & itemnumber & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                             End If
-                            strsql.Append(QuoteSqlText(itemnumber))
+                            strsql.Append(EscapeSql(itemnumber))
                         Else
                             If rs2.Rows.Count = 0 Then
                                 Throw New InformationException(Me.paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
@@ -160,14 +160,14 @@ Partial Public Class Download
                             strsql.Append(Me.paramMiscStock)
                         End If
                         strsql.Append("','")
-                        Dim ee As Integer = 0
+                        Dim qty As Integer = 0
                         ' Quantity is always 1 or -1, taken from the sign of SalesTotal rather
                         ' than a count. A SalesTotal of exactly zero gives -1, but the totals stay
                         ' 0.
-                        ee = IIf(qty > 0, 1, -1)
-                        strsql.Append(ee.ToString)
+                        qty = IIf(itemPrice > 0, 1, -1)
+                        strsql.Append(qty.ToString)
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(desc))
+                        strsql.Append(EscapeSql(desc))
                         strsql.Append("','")
                         ' The tax code comes from the selected item's SellTaxCodeID and is written
                         ' again as FreightTaxCode. Freight amounts are always zero.
@@ -179,17 +179,17 @@ Partial Public Class Download
                         strsql.Append(inctaxprice.ToString)
                         strsql.Append("','")
                         strsql.Append("0','")
-                        strsql.Append((CDbl(extaxprice) * ee).ToString)
+                        strsql.Append((CDbl(extaxprice) * qty).ToString)
                         strsql.Append("','")
-                        strsql.Append((CDbl(inctaxprice) * ee).ToString)
+                        strsql.Append((CDbl(inctaxprice) * qty).ToString)
                         strsql.Append("','")
-                        strsql.Append("Sale " & QuoteSqlText(custfirst))
+                        strsql.Append("Sale " & EscapeSql(custfirst))
                         strsql.Append("','")
                         ' GSTAmount is the signed inc-tax total minus the signed ex-tax total, so
                         ' it carries the same sign as the line.
-                        strsql.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
+                        strsql.Append((CDbl(inctaxprice) * qty - CDbl(extaxprice) * qty).ToString)
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(Cardid))
+                        strsql.Append(EscapeSql(Cardid))
                         strsql.Append("','")
                         strsql.Append(rsdefault.Rows(0).Item("CardRecordId").ToString)
                         strsql.Append("','")
@@ -236,7 +236,7 @@ Partial Public Class Download
                             strsql.Append("1")
                         End If
                         strsql.Append("','")
-                        strsql.Append(QuoteSqlText(job))
+                        strsql.Append(EscapeSql(job))
                         strsql.Append("','")
                         ' Runs for every line item, so an invoice with several lines passes the
                         ' same job and branch several times.
@@ -251,7 +251,7 @@ Partial Public Class Download
                     ' wraps the whole row list.
                     strsql.Append(")")
                     ' An invoice with no InvoiceAmts adds no statement.
-                    cardlist.Add(strsql.ToString)
+                    myobstmts.Add(strsql.ToString)
                 End If
                 ' Resets the builder and the comma flag so each invoice starts a fresh statement.
                 strsql = New StringBuilder
@@ -260,7 +260,7 @@ Partial Public Class Download
 
             ' All invoices are sent together, and the export is moved only when InsertMyob returns
             ' True. On False the file stays in place.
-            If InsertMyob(cardlist) Then
+            If InsertMyob(myobstmts) Then
                 MoveFile(filename)
                 Return (True)
             Else
@@ -276,7 +276,7 @@ Partial Public Class Download
     End Function
 
     Public Function ImportStep2_SalesCash(ByVal filename As String) As Boolean
-        Dim cardlist As New List(Of String)
+        Dim myobstmts As New List(Of String)
         Try
             Dim xmlDoc As New XmlDocument()
             xmlDoc.Load(filename)
@@ -306,7 +306,7 @@ Partial Public Class Download
                     Else
                         itemno = Me.paramMiscStock
                     End If
-                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & QuoteSqlText(itemno) & "'")
+                    rs = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(itemno) & "'")
                     If rs.Rows.Count = 0 Then
                         If Not missingItemList.Contains(itemno) Then
                             missingItemList.Add(itemno)
@@ -339,7 +339,7 @@ Partial Public Class Download
 
                 ' A cash-sale card is created with paramCashSale as its name, not the customer's
                 ' name.
-                Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & QuoteSqlText(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & QuoteSqlText(Cardid) & "','" & Me.paramCashSale & "','3','1','1','0','0','GST','Y','P')")
+                Dim rsdefault As DataTable = InsertSaleCustomer("select * from customers where CARDIDENTIFICATION='" & EscapeSql(Cardid) & "'", "insert into Import_Customer_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,PercentMonthlyCharge,TaxCode,UseCustomersTaxCode,InvoiceDelivery)values ('" & EscapeSql(Cardid) & "','" & Me.paramCashSale & "','3','1','1','0','0','GST','Y','P')")
                 ' Terms and customer are looked up once per invoice, outside the line loop,
                 ' because every line of a cash sale shares them.
                 Dim rs2 As DataTable = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
@@ -365,7 +365,7 @@ Partial Public Class Download
                         itemnumber = xmlNode.SelectSingleNode("ItemCode").InnerText.Replace("&  ", "& ")
                     End If
 
-                    Dim qty As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
+                    Dim itemPrice As String = xmlNode.SelectSingleNode("SalesTotal").InnerText
                     Dim desc As Object = xmlNode.SelectSingleNode("ItemDescription").InnerText
                     Dim extaxprice As Object = xmlNode.SelectSingleNode("SalesSubtotal").InnerText
                     Dim inctaxprice As Object = xmlNode.SelectSingleNode("SalesTotal").InnerText
@@ -378,18 +378,18 @@ Partial Public Class Download
                     ' empty.
                     stItems.Append(Me.paramCashSale)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(invoiceno))
+                    stItems.Append(EscapeSql(invoiceno))
                     stItems.Append("','")
                     stItems.Append(CDate(invoicedate).ToString(Me.strMyobDateFormat))
                     stItems.Append("','")
                     stItems.Append("") 'OrderNo
                     stItems.Append("','")
                     If itemnumber <> "" Then
-                        rs2 = SelectMyob("select * from Items where ItemNumber='" + QuoteSqlText(itemnumber) + "'")
+                        rs2 = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(itemnumber) + "'")
                         If rs2.Rows.Count = 0 Then
                             Throw New InformationException(itemnumber & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        stItems.Append(QuoteSqlText(itemnumber))
+                        stItems.Append(EscapeSql(itemnumber))
                     Else
                         rs2 = SelectMyob("select * from Items where ItemNumber='" & Me.paramMiscStock & "'")
                         If rs2.Rows.Count = 0 Then
@@ -398,11 +398,11 @@ Partial Public Class Download
                         stItems.Append(Me.paramMiscStock)
                     End If
                     stItems.Append("','")
-                    Dim ee As Integer = 0
-                    ee = IIf(qty > 0, 1, -1)
-                    stItems.Append(ee.ToString)
+                    Dim qty As Integer = 0
+                    qty = IIf(itemPrice > 0, 1, -1)
+                    stItems.Append(qty.ToString)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(desc))
+                    stItems.Append(EscapeSql(desc))
                     stItems.Append("','")
                     Dim taxcode As Object = Me.GetTaxCode(rs2.Rows(0).Item("SellTaxCodeID").ToString) 'For items; where each item has  a defined tax code; also for misc items. 
                     stItems.Append(taxcode)
@@ -412,17 +412,17 @@ Partial Public Class Download
                     stItems.Append(inctaxprice)
                     stItems.Append("','")
                     stItems.Append("0','") 'discount entered in percent
-                    stItems.Append((CDbl(extaxprice) * ee).ToString)
+                    stItems.Append((CDbl(extaxprice) * qty).ToString)
                     stItems.Append("','")
-                    stItems.Append((CDbl(inctaxprice) * ee).ToString)
+                    stItems.Append((CDbl(inctaxprice) * qty).ToString)
                     stItems.Append("','")
                     ' The memo uses the company name, where the account-sale import uses the first
                     ' name.
-                    stItems.Append("Sale " & QuoteSqlText(custlast))
+                    stItems.Append("Sale " & EscapeSql(custlast))
                     stItems.Append("','")
-                    stItems.Append((CDbl(inctaxprice) * ee - CDbl(extaxprice) * ee).ToString)
+                    stItems.Append((CDbl(inctaxprice) * qty - CDbl(extaxprice) * qty).ToString)
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(Cardid))
+                    stItems.Append(EscapeSql(Cardid))
                     stItems.Append("','")
                     stItems.Append(rsdefault.Rows(0).Item("CardRecordId").ToString) 'Record ID
                     stItems.Append("','")
@@ -466,7 +466,7 @@ Partial Public Class Download
                         stItems.Append("1")
                     End If
                     stItems.Append("','")
-                    stItems.Append(QuoteSqlText(job))
+                    stItems.Append(EscapeSql(job))
                     stItems.Append("','")
                     InsertJob(job, branchname)
                     stItems.Append("0','") 'FreightNonGSTLCTAmount
@@ -477,12 +477,12 @@ Partial Public Class Download
                 Next
 
                 stItems.Append(")")
-                cardlist.Add(stItems.ToString)
+                myobstmts.Add(stItems.ToString)
                 stItems = Nothing
             Next
             ' When InsertMyob returns False the function ends without a Return, so it yields False
             ' and the file stays in place.
-            If InsertMyob(cardlist) Then
+            If InsertMyob(myobstmts) Then
                 MoveFile(filename)
                 Return True
             End If
@@ -491,14 +491,5 @@ Partial Public Class Download
             Throw New Exception("Error Occurred during processing of file " & filename, ex)
         End Try
 
-    End Function
-
-    ''' <summary>
-    ''' Doubles single quotes so a value can sit inside a single-quoted SQL literal. Nothing becomes
-    ''' an empty string.
-    ''' </summary>
-    Private Shared Function QuoteSqlText(ByVal value As Object) As String
-        If value Is Nothing Then Return ""
-        Return value.ToString().Replace("'", "''")
     End Function
 End Class

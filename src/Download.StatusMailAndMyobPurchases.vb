@@ -21,7 +21,7 @@ Partial Public Class Download
     ''' With no help site set, asks the user and emails the report. Otherwise shows the help dialog
     ''' on the UI thread.
     ''' </summary>
-    Public Sub ShowErrorOptions(ByVal exmessgae As String)
+    Public Sub ShowErrorOptions(ByVal exMessage As String)
 
         Dim result As DialogResult
         Dim delegate1 As ShowErrorCallBack
@@ -33,7 +33,7 @@ Partial Public Class Download
                 ' Mail is sent only if AdminEmail or ValsaVexEmail is set. SendEmail falls back to
                 ' ValsaVexEmail when AdminEmail is empty.
                 If (ConfigurationManager.AppSettings("AdminEmail") <> String.Empty) OrElse (ConfigurationManager.AppSettings("ValsaVexEmail") <> String.Empty) Then
-                    SendEmail(ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" & ControlChars.NewLine & exmessgae & _
+                    SendEmail(ConfigurationManager.AppSettings("AdminEmail"), "Financial Integration Error: " & ConfigurationManager.AppSettings("UserName").ToString, "Integration Error" & ControlChars.NewLine & exMessage & _
                   ControlChars.NewLine & strLastErrorSql & ControlChars.NewLine & txtStatusBox.Text, ConfigurationManager.AppSettings("EmailCC"), ConfigurationManager.AppSettings("EmailBCC"), ConfigurationManager.AppSettings("FromEmail"), False)
 
                 End If
@@ -53,7 +53,7 @@ Partial Public Class Download
 #End Region
 
 #Region "Invoke method for Button Enable"
-    Public Sub EnableInegarteButtonInvoke(ByVal status As Boolean)
+    Public Sub EnableIntegrateButtonInvoke(ByVal status As Boolean)
         If btnIntegrate.InvokeRequired Then
             Dim btndelegate As EnableDisableIntegrationBtn = AddressOf EnableIntegrateButton
             Me.Invoke(btndelegate, New Object() {status})
@@ -266,10 +266,10 @@ Partial Public Class Download
             End If
             Dim receiptNodes As XmlNodeList = xmlReceipt.SelectNodes("/valsavex/Purchase")
 
-            Dim dbStatement As New StringBuilder
+            Dim sb As New StringBuilder
             ' The misc stock item is looked up once. Its row is the fallback for tax code and
             ' inventoried flag when a line's item is not found.
-            Dim myobStockItem As DataTable = SelectMyob("select * from Items where ItemNumber='" + SqlText(paramMiscStock) + "'")
+            Dim myobStockItem As DataTable = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
             Dim drstock As DataRow
 
             Dim updatelistAmt As XmlNodeList
@@ -290,7 +290,7 @@ Partial Public Class Download
                     End If
 
                     If ItemCode <> String.Empty Then
-                        dtItemCode = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                        dtItemCode = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                         If dtItemCode.Rows.Count = 0 Then
                             If Not NotFoundItems.Contains(ItemCode) Then
                                 NotFoundItems.Add(ItemCode)
@@ -307,7 +307,7 @@ Partial Public Class Download
             ' Checked even when every line has its own item code, so a missing misc stock item
             ' always aborts the file.
             If myobStockItem.Rows.Count = 0 Then
-                Throw New InformationException("" & paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
+                Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
             End If
             drstock = myobStockItem.Rows(0)
 
@@ -322,10 +322,8 @@ Partial Public Class Download
                 ' One builder per Purchase, giving one multi-row INSERT per purchase. Only the
                 ' first line writes the column list and "VALUES (". Later lines start with a
                 ' comma.
-                dbStatement = New StringBuilder
+                sb = New StringBuilder
                 For Each updateNodeAmt As Xml.XmlNode In listAmt
-
-                    Dim sb As StringBuilder = dbStatement
 
                     'Read values.
                     Dim Desc As String
@@ -365,7 +363,7 @@ Partial Public Class Download
 
 
                     Dim bitem As DataRow = Nothing
-                    Dim myobItem As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & SqlText(ItemCode) & "'")
+                    Dim myobItem As DataTable = SelectMyob("SELECT * FROM ITEMS where ItemNumber = '" & EscapeSql(ItemCode) & "'")
                     bitem = drstock
                     If myobItem.Rows.Count <> 0 Then
                         bitem = myobItem.Rows(0)
@@ -386,31 +384,31 @@ Partial Public Class Download
                     End If
 
                     sb.Append("('")
-                    Dim custCardid As String = ""
+                    Dim supplierCardId As String = ""
                     If SupplierCode = "" Then
                         SupplierCode = "Unknown Supplier"
                     End If
 
                     If SupplierCode = "Unknown Supplier" Then
-                        custCardid = "99999"
+                        supplierCardId = "99999"
                     End If
 
                     ' The supplier must match on both name and card, with card = "0" + CPSID
                     ' (CPSID 123 gives '0123'). If none matches, a supplier card is imported and
                     ' the supplier is looked up again by name only. Rows(0) then throws if it is
                     ' still absent.
-                    Dim dtnewsupplier As DataTable = SelectMyob("select * from suppliers where Name='" + SqlText(SupplierCode) + "' and CardIdentification='0" + SqlText(CPSID) + "'")
+                    Dim dtnewsupplier As DataTable = SelectMyob("select * from suppliers where Name='" + EscapeSql(SupplierCode) + "' and CardIdentification='0" + EscapeSql(CPSID) + "'")
                     If dtnewsupplier.Rows.Count = 0 Then
                         'Create new supplier with new number
-                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('0" + SqlText(CPSID) + "','" + SqlText(SupplierCode) + "','3','1','1','0','GST','P')")
-                        dtnewsupplier = SelectMyob("select * from suppliers where Name='" + SqlText(SupplierCode) + "'")
+                        InsertMyob("insert into Import_Supplier_Cards (CardId,CoLastName,PaymentIsDue,DiscountDays,BalanceDueDays,PercentDiscount,TaxCode,PurchaseDelivery) values ('0" + EscapeSql(CPSID) + "','" + EscapeSql(SupplierCode) + "','3','1','1','0','GST','P')")
+                        dtnewsupplier = SelectMyob("select * from suppliers where Name='" + EscapeSql(SupplierCode) + "'")
                     End If
-                    custCardid = dtnewsupplier.Rows(0)("CardIdentification")
+                    supplierCardId = dtnewsupplier.Rows(0)("CardIdentification")
 
                     ' Only the first line of a purchase carries supplier name, date, invoice
                     ' number and card ID. Later lines leave those fields empty.
                     If firstAmt = True Then
-                        sb.Append(SqlText(dtnewsupplier.Rows(0)("NAME").ToString()))
+                        sb.Append(EscapeSql(dtnewsupplier.Rows(0)("NAME").ToString()))
                     End If
 
                     sb.Append("','")
@@ -424,24 +422,24 @@ Partial Public Class Download
                     sb.Append("','")
                     If Not filename.Contains("direct") Then
                         If firstAmt = True Then
-                            sb.Append(SqlText(InvoiceNo))
+                            sb.Append(EscapeSql(InvoiceNo))
                         End If
                         sb.Append("','")
                     End If
                     sb.Append("A")
                     sb.Append("','")
                     If ItemCode <> "" Then
-                        myobItem = SelectMyob("select * from Items where ItemNumber='" & SqlText(ItemCode) & "'")
+                        myobItem = SelectMyob("select * from Items where ItemNumber='" & EscapeSql(ItemCode) & "'")
                         If myobItem.Rows.Count = 0 Then
                             Throw New InformationException(" " & ItemCode & "  Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sb.Append(SqlText(ItemCode))
+                        sb.Append(EscapeSql(ItemCode))
                     Else
-                        myobItem = SelectMyob("select * from Items where ItemNumber='" + SqlText(paramMiscStock) + "'")
+                        myobItem = SelectMyob("select * from Items where ItemNumber='" + EscapeSql(paramMiscStock) + "'")
                         If myobItem.Rows.Count = 0 Then
-                            Throw New InformationException("" & paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
+                            Throw New InformationException(paramMiscStock & " Item not found in MYOB Items List, Please enter the item in to Myob.")
                         End If
-                        sb.Append(SqlText(paramMiscStock))
+                        sb.Append(EscapeSql(paramMiscStock))
                     End If
 
 
@@ -455,23 +453,23 @@ Partial Public Class Download
                     End If
                     sb.Append(Quantity)
                     sb.Append("','")
-                    sb.Append(SqlText(Desc))
+                    sb.Append(EscapeSql(Desc))
                     sb.Append("','")
                     ' Uses the item's sell tax code, or the misc stock item's code when the line's
                     ' item was not found.
-                    Dim epTaxex = GetTaxCode(bitem("SellTaxCodeID").ToString())
-                    sb.Append(epTaxex)
+                    Dim taxCode = GetTaxCode(bitem("SellTaxCodeID").ToString())
+                    sb.Append(taxCode)
                     sb.Append("','")
                     If CDbl(SubTotal) < 0 Then
                         sb.Append((CDbl(SubTotal) * -1).ToString)
                     Else
-                        sb.Append(SqlText(SubTotal))
+                        sb.Append(EscapeSql(SubTotal))
                     End If
                     sb.Append("','")
                     If CDbl(Total) < 0 Then
                         sb.Append((CDbl(Total) * -1).ToString)
                     Else
-                        sb.Append(SqlText(Total))
+                        sb.Append(EscapeSql(Total))
 
                     End If
                     sb.Append("','")
@@ -483,12 +481,12 @@ Partial Public Class Download
                     sb.Append("','")
                     ' The location code is written as the Job, and InsertJob is called for it on
                     ' every line.
-                    sb.Append(SqlText(LocationCode))
+                    sb.Append(EscapeSql(LocationCode))
                     sb.Append("','")
                     InsertJob(LocationCode, LocationDesc)
-                    sb.Append("Purchase " + SqlText(SupplierCode))
+                    sb.Append("Purchase " + EscapeSql(SupplierCode))
                     sb.Append("','")
-                    sb.Append(SqlText(Tax))
+                    sb.Append(EscapeSql(Tax))
                     sb.Append("','")
                     sb.Append("0")
                     sb.Append("','")
@@ -534,17 +532,16 @@ Partial Public Class Download
                     End If
 
                     If firstAmt = True Then
-                        sb.Append("" & custCardid)
+                        sb.Append(supplierCardId)
                     End If
 
                     sb.Append("')")
-                    sb = Nothing
                     firstAmt = False
                 Next
                 ' Closes the "VALUES (" opened on the first line. A purchase with no PurchaseAmts
                 ' yields just ")".
-                dbStatement.Append(")")
-                activeList.Add(dbStatement.ToString())
+                sb.Append(")")
+                activeList.Add(sb.ToString())
             Next
 
             ' All purchases in the file go in one call. The file is archived only when that call
@@ -567,21 +564,13 @@ Partial Public Class Download
     End Function
 
     ''' <summary>
-    ''' Doubles single quotes for SQL literals: O'Brien becomes O''Brien. Nothing becomes an empty
-    ''' string.
-    ''' </summary>
-    Private Function SqlText(ByVal value As Object) As String
-        Return Convert.ToString(value).Replace("'", "''")
-    End Function
-
-    ''' <summary>
     ''' Example: codes A1 and B2 give "[A1, B2], Item(s) not found in MYOB Items List...".
     ''' </summary>
     Private Sub CheckException(ByVal NotFoundItems As ArrayList)
         If NotFoundItems.Count > 0 Then
             Select Case FinancialType
                 Case Download.IntegrationType.MYOB
-                    Throw New InformationException("" & "[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) not found in MYOB Items List, Please enter the item(s) in to Myob.")
+                    Throw New InformationException("[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) not found in MYOB Items List, Please enter the item(s) in to Myob.")
                 Case Download.IntegrationType.quickbooks
                     Throw New InformationException("[" & String.Join(", ", DirectCast(NotFoundItems.ToArray(GetType(String)), String())) & "], Item(s) is missing from Quickbooks.  Please create it within Quickbooks")
             End Select
