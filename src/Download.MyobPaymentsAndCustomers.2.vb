@@ -717,7 +717,7 @@ Partial Public Class Download
     End Sub
     Private Sub Download_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Select Case FinancialType
-            Case IntegrationType.Animo
+            Case IntegrationType.myob
                 Label3.Text = "1. Please log off all users from MYOB"
                 SQLTesterToolStripMenuItem.Visible = True
 
