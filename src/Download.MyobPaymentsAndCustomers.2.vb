@@ -679,7 +679,7 @@ Partial Public Class Download
 
     End Function
 
-    Public Function RemoveAsciiChars(ByVal inputString As String) As String
+    Public Function RemoveNonAsciiChars(ByVal inputString As String) As String
 
         ' Remove any NON-ASCII characters since MYOB can't handle them.
         Dim result As String = System.Text.Encoding.ASCII.GetString(System.Text.Encoding.Convert(System.Text.Encoding.UTF8, System.Text.Encoding.GetEncoding(System.Text.Encoding.ASCII.EncodingName, New System.Text.EncoderReplacementFallback(String.Empty), New System.Text.DecoderExceptionFallback()), System.Text.Encoding.UTF8.GetBytes(inputString)))

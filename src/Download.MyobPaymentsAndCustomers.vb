@@ -623,7 +623,7 @@ Partial Public Class Download
 
 
     ' This function translate inputstring to ASCII string 
-    Public Function RemoveAsciiChars(ByVal inputString As String) As String
+    Public Function RemoveNonAsciiChars(ByVal inputString As String) As String
 
         ' Characters outside ASCII are dropped rather than replaced, so "Café" becomes "Caf".
         Return System.Text.Encoding.ASCII.GetString(System.Text.Encoding.Convert(Encoding.UTF8, Encoding.GetEncoding(Encoding.ASCII.EncodingName, New EncoderReplacementFallback(String.Empty), New DecoderExceptionFallback()), Encoding.UTF8.GetBytes(inputString)))

@@ -139,7 +139,7 @@ Public Class FileUtility
     ''' <summary>
     ''' Drops every character outside ASCII instead of substituting one, so "café" becomes "caf".
     ''' </summary>
-    Public Shared Function RemoveAsciiChars(ByVal inputString As String) As String
+    Public Shared Function RemoveNonAsciiChars(ByVal inputString As String) As String
         Return System.Text.Encoding.ASCII.GetString( _
             System.Text.Encoding.Convert( _
                 System.Text.Encoding.UTF8, _

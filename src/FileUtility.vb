@@ -158,7 +158,7 @@ Public Class FileUtility
     ''' Keeps only ASCII characters. Any other character is dropped without substitution, so "Café"
     ''' becomes "Caf".
     ''' </summary>
-    Public Shared Function RemoveAsciiChars(ByVal inputString As String) As String
+    Public Shared Function RemoveNonAsciiChars(ByVal inputString As String) As String
         Dim toRet As String = System.Text.Encoding.ASCII.GetString(System.Text.Encoding.Convert( _
         System.Text.Encoding.UTF8, _
         System.Text.Encoding.GetEncoding( _

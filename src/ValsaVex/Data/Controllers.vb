@@ -35,7 +35,7 @@ Public Class Controllers
                 ' The last field of each record is skipped. With 38 fields, indexes 0 to 36 are
                 ' copied into the first 37 columns by position, not by header name.
                 For j As Short = 0 To Reader.FieldCount - 2 Step 1
-                    dr(j) = FileUtility.RemoveAsciiChars(Reader(j))
+                    dr(j) = FileUtility.RemoveNonAsciiChars(Reader(j))
                 Next
                 dt.Rows.Add(dr)
                 i += 1

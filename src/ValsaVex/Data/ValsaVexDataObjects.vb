@@ -62,7 +62,7 @@ Namespace ValsaVex.Data
                     ' than dt throws on dRow(i).
                     While i < Reader.FieldCount - 1
 
-                        dRow(i) = FileUtility.RemoveAsciiChars(Reader(i))
+                        dRow(i) = FileUtility.RemoveNonAsciiChars(Reader(i))
 
                         i = i + 1
                     End While
